@@ -1,0 +1,3 @@
+Partial Class UINImageList
+
+End Class

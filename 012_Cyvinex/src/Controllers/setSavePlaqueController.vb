@@ -1,0 +1,42 @@
+Imports System.Web.Http
+Imports Cyvinex.ModelClass
+
+Namespace Controllers
+Public Class SetSavePlaqueController
+    Inherits ApiController
+
+    Function PostParm(<FromBody> ld As RequesutData) As ReturnData
+        Dim returnValue As New ReturnData
+        Dim g As New GlobalRegistry(, True, True)
+        Dim BS As BaseSettingInfo = g.BS
+        If ld.Pla IsNot Nothing Then
+            Dim k As String = IO.Path.Combine(g.GetPatientFolder(ld.Pla.KNo), "Clinical\PLAQUE" & ld.Pla.Kensabi.ToString("yyyyMMdd") & ".xml")
+            If GlobalRegistry.NXmlClass.SaveXmlClass(k, ld.Pla, GetType(PlaqueItem)) Then
+                returnValue.ReturnBool = True
+                g.SetLog("TPMobile - Plaque", ld.Pla.KNo, , ld.Pla.Kensabi.ToString("yyyyMMdd") & "のデータを保存しました")
+                Try
+                    Dim printDir As String = IO.Path.Combine(g.GetBaseFolder(), "TPMobile")
+                    If Not IO.Directory.Exists(printDir) Then
+                        IO.Directory.CreateDirectory(printDir)
+                    End If
+                    Using sw As New IO.StreamWriter(IO.Path.Combine(printDir, "Plaque" & ld.Pla.Kensabi.ToString("yyyyMMdd") & "_" & ld.Pla.KNo & ".txt"))
+                        If ld.PrintFlg Then
+                            sw.Write("Print")
+                            g.SetLog("TPMobile - Plaque", ld.Pla.KNo, , ld.Pla.Kensabi.ToString("yyyyMMdd") & "印刷指示を出しました")
+                        End If
+                        sw.Flush()
+                        sw.Close()
+                    End Using
+                Catch ex As Exception
+
+                End Try
+            Else
+                returnValue.ReturnBool = False
+            End If
+        Else
+            returnValue.ReturnBool = False
+        End If
+        Return returnValue
+    End Function
+End Class
+End Namespace

@@ -1,0 +1,52 @@
+''' <summary>
+''' Values are implicit, running 0 to 43 in order. Append new members only at the end.
+''' </summary>
+Public Enum ExeIDEnum
+    TW
+    TW3D
+    TatsujinPlus
+    DBSWin
+    Cliniview
+    Xera
+    Xera3D
+    FineCube
+    Plaque
+    Pocket
+    Picture
+    Quotation
+    SetPicture
+    ''' <summary>
+    ''' Other is 13, not the highest value.
+    ''' </summary>
+    Other
+    iVIEW
+    NAOMI
+    PDF
+    Video
+    VideoOld
+    VideoOther
+    KokuJyoho
+    RC
+    Diagnodent
+    EuroPerio
+    Sirona
+    Asahi
+    GC
+    Kavo
+    QRware
+    XeraOne
+    VideoMP4
+    VideoMILKIN
+    VideoShikon
+    VistaSoft
+    SURGEONE
+    InformDocument
+    ProfitMyPage
+    OD01V1
+    MEDIT
+    JMM
+    iCAT
+    RayScan
+    Osada
+    XOther
+End Enum

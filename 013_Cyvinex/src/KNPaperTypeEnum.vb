@@ -1,0 +1,7 @@
+''' <summary>
+''' Note is 0, so an unset field reads as Note.
+''' </summary>
+Public Enum KNPaperTypeEnum
+    Note
+    Paper
+End Enum

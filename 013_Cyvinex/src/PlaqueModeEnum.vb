@@ -1,0 +1,7 @@
+''' <summary>
+''' OLeary is 0, so an unset field selects it.
+''' </summary>
+Public Enum PlaqueModeEnum
+    OLeary
+    Tsuho
+End Enum

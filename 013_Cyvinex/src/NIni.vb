@@ -7,7 +7,7 @@ Imports System.Runtime.InteropServices
 ''' by path. Values longer than BUFF_LEN, 4096 characters, are truncated. A missing key with no
 ''' default yields "".
 ''' </summary>
-Class NIni
+Public Class NIni
     'FYI: http://www.pinvoke.net/default.aspx/kernel32.GetPrivateProfileString
 
     Private Const BUFF_LEN As Integer = 4096

@@ -6,7 +6,7 @@ Imports System.Data.OleDb
 ''' a time, and every query method enlists in it. Errors are never thrown to the caller: they are
 ''' printed with Debug.Print and reported as False, Nothing or 0.
 ''' </summary>
-Class NOleDb
+Public Class NOleDb
     Implements IDisposable
 
     Private disposed As Boolean = False

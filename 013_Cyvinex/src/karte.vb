@@ -1,7 +1,6 @@
 Option Strict Off
 Imports System
 Imports System.Collections.Generic
-Imports System.Xml.Serialization.IXmlSerializable
 Imports System.Xml.Schema
 Imports System.Xml
 Imports System.Xml.Serialization

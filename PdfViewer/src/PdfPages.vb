@@ -1,5 +1,4 @@
 Imports Docnet.Core
-Imports Docnet.Core.Converters
 Imports Docnet.Core.Models
 
 ''' <summary>
@@ -24,15 +23,15 @@ Friend Class PdfPages
     End Sub
 
     ''' <summary>
-    ''' Every page at Scale pixels per PDF point (a point is 1/72 inch), on a white background.
+    ''' Every page at Scale pixels per PDF point (a point is 1/72 inch). Where the page paints
+    ''' nothing its pixels stay transparent; the viewer shows the page on white.
     ''' </summary>
     Friend Function Render(Scale As Double) As List(Of PageImage)
         Dim List As New List(Of PageImage)
         Using Doc = DocLib.Instance.GetDocReader(Data, New PageDimensions(Scale))
             For i As Integer = 0 To Doc.GetPageCount() - 1
                 Using Page = Doc.GetPageReader(i)
-                    List.Add(New PageImage With {.Width = Page.GetPageWidth(), .Height = Page.GetPageHeight(),
-                                                 .Pixels = Page.GetImage(New NaiveTransparencyRemover(255, 255, 255))})
+                    List.Add(New PageImage With {.Width = Page.GetPageWidth(), .Height = Page.GetPageHeight(), .Pixels = Page.GetImage()})
                 End Using
             Next
         End Using

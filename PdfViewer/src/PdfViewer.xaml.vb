@@ -10,6 +10,8 @@ Partial Public Class PdfViewer
     Private Const PageGap As Double = 8
 
     Private Doc As PdfPages
+    ''' <summary>The first page is wider than high: it is printed in landscape.</summary>
+    Private Landscape As Boolean
     Private _FileName As String = ""
 
     ''' <summary>The file shown, or "" when none is.</summary>
@@ -28,10 +30,11 @@ Partial Public Class PdfViewer
         Dim Images = NewDoc.Render(ScreenDpi / 72)
         Pages.Children.Clear()
         For Each Page In Images
-            Pages.Children.Add(New Image With {.Source = ToBitmap(Page, ScreenDpi), .Stretch = Stretch.Uniform,
-                                               .HorizontalAlignment = HorizontalAlignment.Center, .Margin = New Thickness(PageGap)})
+            Pages.Children.Add(New Border With {.Background = Brushes.White, .HorizontalAlignment = HorizontalAlignment.Center, .Margin = New Thickness(PageGap),
+                                                .Child = New Image With {.Source = ToBitmap(Page, ScreenDpi), .Stretch = Stretch.Uniform}})
         Next
         Doc = NewDoc
+        Landscape = Images.Count > 0 AndAlso Images(0).Width > Images(0).Height
         _FileName = FileName
         FitPages()
         Scr.ScrollToTop()
@@ -60,8 +63,7 @@ Partial Public Class PdfViewer
     ''' <summary>A print dialog on the default printer, turned to landscape when the first page is wider than high.</summary>
     Private Function NewPrintDialog() As PrintDialog
         Dim Dlg As New PrintDialog
-        Dim First = Doc.Render(1 / 72)(0)
-        If First.Width > First.Height Then Dlg.PrintTicket.PageOrientation = PageOrientation.Landscape
+        If Landscape Then Dlg.PrintTicket.PageOrientation = PageOrientation.Landscape
         Return Dlg
     End Function
 

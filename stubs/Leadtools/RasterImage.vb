@@ -41,12 +41,12 @@ Public Class RasterImage
     ''' <summary>
     ''' A copy of any System.Drawing image, with its bit depth and, for indexed images, its palette.
     ''' </summary>
-    Friend Shared Function FromImage(image As Image) As RasterImage
+    Friend Shared Function FromImage(source As Image) As RasterImage
         Dim palette As RasterColor() = Nothing
-        If (image.PixelFormat And PixelFormat.Indexed) <> 0 Then
-            palette = image.Palette.Entries.Select(Function(c) New RasterColor(c.R, c.G, c.B)).ToArray()
+        If (source.PixelFormat And PixelFormat.Indexed) <> 0 Then
+            palette = source.Palette.Entries.Select(Function(c) New RasterColor(c.R, c.G, c.B)).ToArray()
         End If
-        Return New RasterImage(New Bitmap(image), Image.GetPixelFormatSize(image.PixelFormat), palette)
+        Return New RasterImage(New Bitmap(source), Image.GetPixelFormatSize(source.PixelFormat), palette)
     End Function
 
     Public ReadOnly Property BitsPerPixel As Integer
@@ -159,6 +159,19 @@ Public Class RasterImage
     Public Sub AddEllipseToRegion(xform As RasterRegionXForm, rc As LeadRect, combineMode As RasterRegionCombineMode)
         Dim rx = rc.Width / 2, ry = rc.Height / 2
         CombineRegion(Shape(xform, Function(x, y) ((x + 0.5 - rc.X - rx) / rx) ^ 2 + ((y + 0.5 - rc.Y - ry) / ry) ^ 2 <= 1), combineMode)
+    End Sub
+
+    ''' <summary>
+    ''' The polygon through points, filled by fillMode (Winding, or 0 for alternate).
+    ''' </summary>
+    Public Sub AddPolygonToRegion(xform As RasterRegionXForm, points As LeadPoint(), fillMode As LeadFillMode, combineMode As RasterRegionCombineMode)
+        Dim w = Width, h = Height, px As Integer()
+        Using drawn As New Bitmap(w, h, PixelFormat.Format32bppArgb), g = Graphics.FromImage(drawn)
+            g.FillPolygon(Brushes.White, points.Select(Function(p) New Point(p.X, p.Y)).ToArray(),
+                          If(fillMode = LeadFillMode.Winding, Drawing2D.FillMode.Winding, Drawing2D.FillMode.Alternate))
+            px = New RasterImage(drawn, 32, Nothing).ReadPixels()
+        End Using
+        CombineRegion(Shape(xform, Function(x, y) x < w AndAlso y < h AndAlso px(y * w + x) <> 0), combineMode)
     End Sub
 
     ''' <summary>

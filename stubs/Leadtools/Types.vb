@@ -185,6 +185,13 @@ Public Enum RasterRegionCombineMode
     [Or]
 End Enum
 
+''' <summary>
+''' How a polygon is filled: Winding, or 0 for alternate.
+''' </summary>
+Public Enum LeadFillMode
+    Winding = 1
+End Enum
+
 Public Enum RasterSizeFlags
     Bicubic = 1
 End Enum

@@ -30,6 +30,7 @@ Public Class RasterImageViewer
         End Get
         Set(value As RasterImage)
             _image = value
+            Shown?.Dispose()
             Shown = If(value Is Nothing, Nothing, RasterImageConverter.ConvertToImage(value, ConvertToImageOptions.None))
             Invalidate()
         End Set

@@ -450,8 +450,8 @@ Public Class FrmMain
                 gr.regkey.SetValue("AutoBackupFolder", tA.Text, Microsoft.Win32.RegistryValueKind.String)
                 gr.regkey.SetValue("AutoBackupCheck", ChkA.Checked, Microsoft.Win32.RegistryValueKind.DWord)
                 ' The index is stored as a string and read back with CInt in FrmMain_Load; -1
-                ' means no time was chosen.
-                gr.regkey.SetValue("AutoBackupTimeIndex", CmbTime.SelectedIndex, Microsoft.Win32.RegistryValueKind.String)
+                ' means no time was chosen. Mono's registry takes only a String for that kind.
+                gr.regkey.SetValue("AutoBackupTimeIndex", CStr(CmbTime.SelectedIndex), Microsoft.Win32.RegistryValueKind.String)
 
                 Try
                     System.Diagnostics.Process.Start("Taskschd.msc")
@@ -804,9 +804,8 @@ Public Class FrmMain
         PB.Visible = False
         If rtn <= 1 Then
 
-            ' This path writes LOG\LastBack.txt, while the manual backup writes
-            ' LOG\LastBackup.txt.
-            Using FLB As New IO.StreamWriter(NFil.GetFullPath(gr.GetBaseFolder, "LOG\LastBack.txt"), False)
+            ' The same LOG\LastBackup.txt as the manual backup writes, which DE reads.
+            Using FLB As New IO.StreamWriter(NFil.GetFullPath(gr.GetBaseFolder, "LOG\LastBackup.txt"), False)
                 With FLB
                     .WriteLine(Today.ToString("yyyy/MM/dd"))
                     .Flush()

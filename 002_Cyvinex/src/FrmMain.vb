@@ -94,8 +94,8 @@ Public Class FrmMain
                 MessageBox.Show("バックアップタスクの登録に失敗しました。" + vbCrLf + "何度も失敗する場合はサポートセンターへお問い合わせください" + vbCrLf + "-----------------------------------------" + results, "")
             Else
                 ' The index is stored as a string. Load assigns it straight back to SelectedIndex,
-                ' so it must stay within 0 to 22.
-                gr.regkey.SetValue("CLOUD_BACKUP_TIME_INDEX", CmbCloudBackupTime.SelectedIndex, Microsoft.Win32.RegistryValueKind.String)
+                ' so it must stay within 0 to 22. Mono's registry takes only a String for that kind.
+                gr.regkey.SetValue("CLOUD_BACKUP_TIME_INDEX", CStr(CmbCloudBackupTime.SelectedIndex), Microsoft.Win32.RegistryValueKind.String)
                 MessageBox.Show("タスクスケジューラを起動します。確認してください（スケジュール名：DCFCloudBackUp）")
                 System.Diagnostics.Process.Start("Taskschd.msc")
             End If

@@ -186,11 +186,11 @@ Public Class ClsPP
                         End Select
                     Next
                     Ini.SetIniString("POCKET", "SHISHIKI", StrBuf)
-                    ' SOKUTEIHO gives the point count of the recorded form. Mode1 writes 1, Mode2
-                    ' writes 4, and every other mode, Mode3 included, writes 6.
+                    ' SOKUTEIHO gives the point count of the recorded form. Mode1 writes 1, Mode4
+                    ' writes 4, and every other mode, Mode6 included, writes 6.
                     If PocketXml.PMode = PocketModeEnum.Mode1 Then
                         Ini.SetIniString("POCKET", "SOKUTEIHO", "1")
-                    ElseIf PocketXml.PMode = PocketModeEnum.Mode2 Then
+                    ElseIf PocketXml.PMode = PocketModeEnum.Mode4 Then
                         Ini.SetIniString("POCKET", "SOKUTEIHO", "4")
                     Else
                         Ini.SetIniString("POCKET", "SOKUTEIHO", "6")
@@ -238,7 +238,7 @@ Public Class ClsPP
                         ' 1P takes the per-tooth maximum of all six rows, and 1S and 1H take their
                         ' OR. Rows 5 and 6 must therefore hold full numeric data here, even though
                         ' the 4-point keys use rows 1 to 4 only.
-                        Case PocketModeEnum.Mode2
+                        Case PocketModeEnum.Mode4
                             'Mode2は単にデータをMAXするだけで、初期値のモードと同じ処理でいけそう
 
                             If Not Ini.SetIniString("POCKET", "1P", GetMaxP(PocketXml.PocketSave.Item(1), PocketXml.PocketSave.Item(2), PocketXml.PocketSave.Item(3), PocketXml.PocketSave.Item(4), PocketXml.PocketSave.Item(5), PocketXml.PocketSave.Item(6))) Then Throw New Exception
@@ -248,7 +248,7 @@ Public Class ClsPP
                             Dim i As Int32
                             For i = 1 To 4
                                 If Not Ini.SetIniString("POCKET", "4P" & i, PocketXml.PocketSave.Item(i)) Then Throw New Exception
-                                If PocketXml.BMode = PocketBloodModeEnum.Mode1 Then     '診療録出血Mode=1(BMode=列全体で１日(0))ならSaveは１列目共通
+                                If PocketXml.BMode = PocketBloodModeEnum.PocketBloodHa Then     '診療録出血Mode=1(BMode=列全体で１日(0))ならSaveは１列目共通
                                     If Not Ini.SetIniString("POCKET", "4S" & i, PocketXml.SyuketsuSave.Item(1)) Then Throw New Exception
                                     If Not Ini.SetIniString("POCKET", "4H" & i, PocketXml.HainoSave.Item(1)) Then Throw New Exception
                                 Else                  '  Mode2の場合は、Save分けて扱う
@@ -267,7 +267,7 @@ Public Class ClsPP
                                         If Not Ini.SetIniString("POCKET", "6P1", PocketXml.PocketSave.Item(1)) Then Throw New Exception
                                         If Not Ini.SetIniString("POCKET", "6P4", PocketXml.PocketSave.Item(1)) Then Throw New Exception
 
-                                        If PocketXml.BMode = PocketBloodModeEnum.Mode1 Then     '診療録出血Mode=1(BMode=列全体で１日(0))ならSaveは１列目共通
+                                        If PocketXml.BMode = PocketBloodModeEnum.PocketBloodHa Then     '診療録出血Mode=1(BMode=列全体で１日(0))ならSaveは１列目共通
                                             If Not Ini.SetIniString("POCKET", "6S1", PocketXml.SyuketsuSave.Item(1)) Then Throw New Exception
                                             If Not Ini.SetIniString("POCKET", "6H1", PocketXml.HainoSave.Item(1)) Then Throw New Exception
                                             If Not Ini.SetIniString("POCKET", "6S4", PocketXml.SyuketsuSave.Item(1)) Then Throw New Exception
@@ -282,7 +282,7 @@ Public Class ClsPP
                                         'Pocket
                                         If Not Ini.SetIniString("POCKET", "6P2", PocketXml.PocketSave.Item(2)) Then Throw New Exception
                                         'Syuketsu
-                                        If PocketXml.BMode = PocketBloodModeEnum.Mode1 Then     '診療録出血Mode=1(BMode=列全体で１日(0))ならSaveは１列目共通
+                                        If PocketXml.BMode = PocketBloodModeEnum.PocketBloodHa Then     '診療録出血Mode=1(BMode=列全体で１日(0))ならSaveは１列目共通
                                             If Not Ini.SetIniString("POCKET", "6S2", PocketXml.SyuketsuSave.Item(1)) Then Throw New Exception
                                             If Not Ini.SetIniString("POCKET", "6H2", PocketXml.HainoSave.Item(1)) Then Throw New Exception
                                         Else                  '  Mode2の場合は、Save分けて扱う
@@ -294,7 +294,7 @@ Public Class ClsPP
                                         If Not Ini.SetIniString("POCKET", "6P3", PocketXml.PocketSave.Item(3)) Then Throw New Exception
                                         If Not Ini.SetIniString("POCKET", "6P6", PocketXml.PocketSave.Item(3)) Then Throw New Exception
 
-                                        If PocketXml.BMode = PocketBloodModeEnum.Mode1 Then     '診療録出血Mode=1(BMode=列全体で１日(0))ならSaveは１列目共通
+                                        If PocketXml.BMode = PocketBloodModeEnum.PocketBloodHa Then     '診療録出血Mode=1(BMode=列全体で１日(0))ならSaveは１列目共通
                                             If Not Ini.SetIniString("POCKET", "6S3", PocketXml.SyuketsuSave.Item(1)) Then Throw New Exception
                                             If Not Ini.SetIniString("POCKET", "6H3", PocketXml.HainoSave.Item(1)) Then Throw New Exception
                                             If Not Ini.SetIniString("POCKET", "6S6", PocketXml.SyuketsuSave.Item(1)) Then Throw New Exception
@@ -309,12 +309,12 @@ Public Class ClsPP
                                         'Pocket
                                         If Not Ini.SetIniString("POCKET", "6P5", PocketXml.PocketSave.Item(4)) Then Throw New Exception
 
-                                        If PocketXml.BMode = PocketBloodModeEnum.Mode1 Then     '診療録出血Mode=1(BMode=列全体で１日(0))ならSaveは１列目共通
+                                        If PocketXml.BMode = PocketBloodModeEnum.PocketBloodHa Then     '診療録出血Mode=1(BMode=列全体で１日(0))ならSaveは１列目共通
                                             If Not Ini.SetIniString("POCKET", "6S5", PocketXml.SyuketsuSave.Item(1)) Then Throw New Exception
                                             If Not Ini.SetIniString("POCKET", "6H5", PocketXml.HainoSave.Item(1)) Then Throw New Exception
                                         Else                  '  Mode2の場合は、Save分けて扱う
-                                            If Not Ini.SetIniString("POCKET", "6S5", PocketXml.SyuketsuSave.Item(5)) Then Throw New Exception
-                                            If Not Ini.SetIniString("POCKET", "6H5", PocketXml.HainoSave.Item(5)) Then Throw New Exception
+                                            If Not Ini.SetIniString("POCKET", "6S5", PocketXml.SyuketsuSave.Item(4)) Then Throw New Exception
+                                            If Not Ini.SetIniString("POCKET", "6H5", PocketXml.HainoSave.Item(4)) Then Throw New Exception
                                         End If
                                 End Select
                             Next
@@ -325,8 +325,8 @@ Public Class ClsPP
 
                         ' The 4-point form merges pairs of the six rows. 4P1 is the per-tooth
                         ' maximum of rows 1 and 4, and 4P3 of rows 3 and 6, while 4P2 and 4P4 copy
-                        ' rows 2 and 4. The 6-point keys take rows 1 to 6 unchanged.
-                        Case PocketModeEnum.Mode3
+                        ' rows 2 and 5, as 4S4 and 4H4 do. The 6-point keys take rows 1 to 6 unchanged.
+                        Case PocketModeEnum.Mode6
 
                             'Mode3Dual処理 1-4が上顎 4-6が下顎を表している
 
@@ -339,10 +339,10 @@ Public Class ClsPP
                             If Not Ini.SetIniString("POCKET", "4P1", GetDualP(PocketXml.PocketSave.Item(1), PocketXml.PocketSave.Item(4))) Then Throw New Exception
                             If Not Ini.SetIniString("POCKET", "4P2", PocketXml.PocketSave.Item(2)) Then Throw New Exception
                             If Not Ini.SetIniString("POCKET", "4P3", GetDualP(PocketXml.PocketSave.Item(3), PocketXml.PocketSave.Item(6))) Then Throw New Exception
-                            If Not Ini.SetIniString("POCKET", "4P4", PocketXml.PocketSave.Item(4)) Then Throw New Exception
+                            If Not Ini.SetIniString("POCKET", "4P4", PocketXml.PocketSave.Item(5)) Then Throw New Exception
 
                             Dim i As Int32
-                            If PocketXml.BMode = PocketBloodModeEnum.Mode1 Then     '診療録出血Mode=1(BMode=列全体で１日(0))ならSaveは１列目共通
+                            If PocketXml.BMode = PocketBloodModeEnum.PocketBloodHa Then     '診療録出血Mode=1(BMode=列全体で１日(0))ならSaveは１列目共通
                                 For i = 1 To 4
                                     If Not Ini.SetIniString("POCKET", "4S" & i, PocketXml.SyuketsuSave.Item(1)) Then Throw New Exception
                                     If Not Ini.SetIniString("POCKET", "4H" & i, PocketXml.HainoSave.Item(1)) Then Throw New Exception
@@ -365,7 +365,7 @@ Public Class ClsPP
                             '6mm
                             For i = 1 To 6
                                 If Not Ini.SetIniString("POCKET", "6P" & i, PocketXml.PocketSave.Item(i)) Then Throw New Exception
-                                If PocketXml.BMode = PocketBloodModeEnum.Mode1 Then     '診療録出血Mode=1(BMode=列全体で１日(0))ならSaveは１列目共通
+                                If PocketXml.BMode = PocketBloodModeEnum.PocketBloodHa Then     '診療録出血Mode=1(BMode=列全体で１日(0))ならSaveは１列目共通
                                     If Not Ini.SetIniString("POCKET", "6S" & i, PocketXml.SyuketsuSave.Item(1)) Then Throw New Exception
                                     If Not Ini.SetIniString("POCKET", "6H" & i, PocketXml.HainoSave.Item(1)) Then Throw New Exception
                                 Else                  '  Mode2の場合は、Save分けて扱う

@@ -92,11 +92,12 @@ Module ModMain
                 Throw New Exception
             End If
 
-            ErrorCode = 118 '正常終了
-
+            ' A failed final write is an ini failure (103), not the normal end.
+            ErrorCode = 103
             If ini.SetIniString("GLOBAL", "ERROR", "999") = False Then   '終了コード
                 Throw New Exception
             End If
+            ErrorCode = 118 '正常終了
             ini.Close()
         Catch myException As Exception
             ' Codes 101 and 102 occur before the ini is opened, so they only reach the console.

@@ -36,56 +36,59 @@ Public Class FrmMain
         Dim S_Error As String = ""
 
         ' The form stays disabled for the whole run because the DoEvents loops below would
-        ' otherwise let the buttons be clicked again mid-run. Every exit path must re-enable it.
+        ' otherwise let the buttons be clicked again mid-run. The Finally re-enables it on every
+        ' exit path, an error included.
         Me.Enabled = False
+        Try
 
-        Dim XFiles As New List(Of DirectoryInfo)()
+            Dim XFiles As New List(Of DirectoryInfo)()
 
-        Dim Bitrate As Long
-        ' The bitrate is passed in bits per second, so "4000kbps" at index 2 becomes 4000000. With
-        ' no selection it falls back to 2000000.
-        Select Case Cmbbitrate.SelectedIndex
-            Case 0
-                Bitrate = 1000000
-            Case 1
-                Bitrate = 2000000
-            Case 2
-                Bitrate = 4000000
-            Case 3
-                Bitrate = 8000000
-            Case Else
-                Bitrate = 2000000
-        End Select
+            Dim Bitrate As Long
+            ' The bitrate is passed in bits per second, so "4000kbps" at index 2 becomes 4000000. With
+            ' no selection it falls back to 2000000.
+            Select Case Cmbbitrate.SelectedIndex
+                Case 0
+                    Bitrate = 1000000
+                Case 1
+                    Bitrate = 2000000
+                Case 2
+                    Bitrate = 4000000
+                Case 3
+                    Bitrate = 8000000
+                Case Else
+                    Bitrate = 2000000
+            End Select
 
-        If Not ChkAll.Checked Then
-            If ts.Text = "" OrElse Not IsNumeric(ts.Text) Then
-                MessageBox.Show("開始番号を入力してください")
-                Me.Enabled = True
-                Exit Sub
-            End If
-            ' The end number is optional and defaults to the start, so a single patient needs only
-            ' one field. If the end is below the start, the loop adds no folders and the run still
-            ' reports completion.
-            If te.Text = "" OrElse Not IsNumeric(te.Text) Then
-                te.Text = ts.Text
-            End If
-            For i As Integer = CLng(ts.Text) To CLng(te.Text)
-                XFiles.Add(New DirectoryInfo(gr.GetPatientFolder(CStr(i))))
-            Next
-        Else
-            Dim ABCDir As New DirectoryInfo(gr.GetBaseFolder())
-            For Each XDirectoryInfo As DirectoryInfo In ABCDir.GetDirectories()
-                ' Only folders with numeric names are taken as patient folders.
-                If IsNumeric(XDirectoryInfo.Name) Then
-                    XFiles.Add(XDirectoryInfo)
+            If Not ChkAll.Checked Then
+                If ts.Text = "" OrElse Not IsNumeric(ts.Text) Then
+                    MessageBox.Show("開始番号を入力してください")
+                    Me.Enabled = True
+                    Exit Sub
                 End If
-            Next
-        End If
+                ' The end number is optional and defaults to the start, so a single patient needs only
+                ' one field. If the end is below the start, the loop adds no folders and the run still
+                ' reports completion.
+                If te.Text = "" OrElse Not IsNumeric(te.Text) Then
+                    te.Text = ts.Text
+                End If
+                For i As Integer = CLng(ts.Text) To CLng(te.Text)
+                    XFiles.Add(New DirectoryInfo(gr.GetPatientFolder(CStr(i))))
+                Next
+            Else
+                Dim ABCDir As New DirectoryInfo(gr.GetBaseFolder())
+                For Each XDirectoryInfo As DirectoryInfo In ABCDir.GetDirectories()
+                    ' Only folders with numeric names are taken as patient folders.
+                    If IsNumeric(XDirectoryInfo.Name) Then
+                        XFiles.Add(XDirectoryInfo)
+                    End If
+                Next
+            End If
 
-        PB1.Maximum = XFiles.Count + 1
-        PB1.Value = 0
+            PB1.Maximum = XFiles.Count + 1
+            PB1.Value = 0
 
-        Using KeyC As RegistryKey = Registry.CurrentUser.CreateSubKey("Software\Cyvinex\DE\Temp")
+            ' Mono keeps an open key's values in memory and never sees what the converter writes,
+            ' so the key is opened anew before and after each conversion.
             For Each XPatientDir As DirectoryInfo In XFiles
                 ' A number in the range may have no folder, and such numbers are skipped.
                 If XPatientDir.Exists Then
@@ -112,7 +115,9 @@ Public Class FrmMain
                                 ' Conversion counts as successful only when this value reads 1
                                 ' afterwards. Resetting it first keeps an earlier file's success
                                 ' from counting for this one.
-                                KeyC.SetValue("ONE_VIDEO_CONVERT_FLG", 0, RegistryValueKind.DWord)
+                                Using KeyC As RegistryKey = Registry.CurrentUser.CreateSubKey("Software\Cyvinex\DE\Temp")
+                                    KeyC.SetValue("ONE_VIDEO_CONVERT_FLG", 0, RegistryValueKind.DWord)
+                                End Using
 
                                 '起動パス、起動オプションの設定 
                                 Dim psi As New ProcessStartInfo(ConPath)
@@ -131,7 +136,11 @@ Public Class FrmMain
                                     System.Threading.Thread.Sleep(300)
                                     System.Windows.Forms.Application.DoEvents()
                                 End While
-                                If KeyC.GetValue("ONE_VIDEO_CONVERT_FLG", 0) = 1 Then
+                                Dim Converted As Boolean
+                                Using KeyC As RegistryKey = Registry.CurrentUser.CreateSubKey("Software\Cyvinex\DE\Temp")
+                                    Converted = KeyC.GetValue("ONE_VIDEO_CONVERT_FLG", 0) = 1
+                                End Using
+                                If Converted Then
                                     ' Only the file name is stored, without the folder.
                                     IInfo.SourceFile = Path.GetFileNameWithoutExtension(XFile.Name) + ".mp4"
                                     IInfo.ExeID = ExeIDEnum.VideoMP4
@@ -157,23 +166,26 @@ Public Class FrmMain
                 PB1.Value += 1
             Next
 
-            KeyC.Close()
-        End Using
+            PB1.Value = PB1.Maximum
+            PB2.Value = PB2.Maximum
 
-        PB1.Value = PB1.Maximum
-        PB2.Value = PB2.Maximum
+            If Not F_Error Then
+                MessageBox.Show("コンバートが完了しました")
+            Else
+                MessageBox.Show("エラーが発生しています。")
+                Dim F As New FrmLog()
+                F.Txt.Text = S_Error
+                F.ShowDialog()
+            End If
 
-        If Not F_Error Then
-            MessageBox.Show("コンバートが完了しました")
-        Else
-            MessageBox.Show("エラーが発生しています。")
-            Dim F As New FrmLog()
-            F.TextBox1.Text = S_Error
-            F.ShowDialog()
-        End If
+            Me.Enabled = True
+        Finally
+            Me.Enabled = True
+        End Try
+    End Sub
 
-        Me.Enabled = True
-
+    Private Sub CmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmdCancel.Click
+        Close()
     End Sub
 
     ''' <summary>

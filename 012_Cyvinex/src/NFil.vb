@@ -150,4 +150,11 @@ Public Class NFil
 		Return shortPath.ToString()
 	End Function
 
+	''' <summary>
+	''' 二つのパスが同じか（大文字小文字を区別しない）
+	''' </summary>
+	Public Shared Function PathCompare(ByVal Path1 As String, ByVal Path2 As String) As Boolean
+		Return String.Equals(Path1, Path2, StringComparison.OrdinalIgnoreCase)
+	End Function
+
 End Class

@@ -320,6 +320,11 @@ Public Class PocketItem
     Public Count4ha As Int32 = 0
     <XmlAttribute()>
     Public Count6ha As Int32 = 0
+    ''' <summary>Share (%) and count of the sites deeper than 6 mm, as the old data converter counts them.</summary>
+    <XmlAttribute()>
+    Public PI7 As Int32 = 0
+    <XmlAttribute()>
+    Public Count7 As Int32 = 0
     <XmlAttribute()>
     Public Countb As Int32 = 0
     <XmlAttribute()>

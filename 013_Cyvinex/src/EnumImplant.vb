@@ -5,4 +5,5 @@ Public Enum EnumImplant
     Implant
     Isyoku
     Remove
+    Complete
 End Enum

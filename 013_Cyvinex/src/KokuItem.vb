@@ -126,4 +126,8 @@ Public Class KokuSubItem
     ''' <summary>インパクトポイント</summary>
     <System.Xml.Serialization.XmlAttribute()> _
     Public Imp As Integer = 0
+
+    ''' <summary>Bridge abutment (old data's master entry 30).</summary>
+    <System.Xml.Serialization.XmlAttribute()> _
+    Public IP As Integer = 0
 End Class

@@ -5,4 +5,5 @@ Public Enum MedicineKbnEnum
     Naifuku
     Gaiyo
     Tonpuku
+    Injection
 End Enum

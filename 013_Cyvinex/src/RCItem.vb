@@ -102,6 +102,18 @@ Public Class RCMasterItem
     <System.Xml.Serialization.XmlAttribute()> Public UseValue As Boolean = False
     <System.Xml.Serialization.XmlAttribute()> Public StdValue As Integer
     <System.Xml.Serialization.XmlElement()> Public SubItems As List(Of RCMasterSubItem)
+
+    ''' <summary>
+    ''' The reading an item's value is taken from (Relation). 0, the default, is none.
+    ''' </summary>
+    Public Enum RelationEnum
+        PCR = 1
+        PI4
+        PI6
+        BOP
+        CPI
+        Nenrei
+    End Enum
 End Class
 ''' <summary>
 ''' Named band with Min and Max limits, stored as Single.

@@ -158,17 +158,17 @@ Partial Public Class FrmMain
                     ' nothing to AllCount.
                     Select Case NGetSqlObject.SetInteger(dr("PMODE"))
                         Case 1
-                            pi.PMode = PocketModeEnum.Pocket1
+                            pi.PMode = PocketModeEnum.Mode1
                         Case 4
-                            pi.PMode = PocketModeEnum.Pocket4
+                            pi.PMode = PocketModeEnum.Mode4
                         Case 6
-                            pi.PMode = PocketModeEnum.Pocket6
+                            pi.PMode = PocketModeEnum.Mode6
                     End Select
                     ' Only 0 selects Normal; any other value selects Kanzi.
                     If NGetSqlObject.SetInteger(dr("BMODE")) = 0 Then
-                        pi.BMode = PocketBloodModeEnum.Normal
+                        pi.BMode = PocketBloodModeEnum.PocketBloodHa
                     Else
-                        pi.BMode = PocketBloodModeEnum.Kanzi
+                        pi.BMode = PocketBloodModeEnum.PocketBloodBui
                     End If
                     pi.Kensabi = NGetSqlObject.SetDate(dr("SHINRYOBI"))
 
@@ -247,18 +247,18 @@ Partial Public Class FrmMain
                             If pi.Kensashi(TNo) = 1 Or pi.Kensashi(TNo) = 2 Then
                                 ToothCount = ToothCount + 1
                                 Select Case pi.PMode
-                                    Case PocketModeEnum.Pocket1
+                                    Case PocketModeEnum.Mode1
                                         AllCount = AllCount + 1
-                                    Case PocketModeEnum.Pocket4
+                                    Case PocketModeEnum.Mode4
                                         AllCount = AllCount + 4
-                                    Case PocketModeEnum.Pocket6
+                                    Case PocketModeEnum.Mode6
                                         AllCount = AllCount + 6
                                 End Select
 
                                 ' In Kanzi mode all six sites are checked one by one. Otherwise
                                 ' only site 1 is checked, and a hit counts for as many sites as
                                 ' the mode measures.
-                                If pi.BMode = PocketBloodModeEnum.Kanzi Then
+                                If pi.BMode = PocketBloodModeEnum.PocketBloodBui Then
                                     For OBLp As Integer = 1 To 6
                                         If (pi.Syuketsu(OBLp, TNo) = 1 Or pi.Haino(OBLp, TNo) = 1) Then
                                             PI10 = PI10 + 1
@@ -267,11 +267,11 @@ Partial Public Class FrmMain
                                 Else
                                     If (pi.Syuketsu(1, TNo) = 1 Or pi.Haino(1, TNo) = 1) Then
                                         Select Case pi.PMode
-                                            Case PocketModeEnum.Pocket1
+                                            Case PocketModeEnum.Mode1
                                                 PI10 = PI10 + 1
-                                            Case PocketModeEnum.Pocket4
+                                            Case PocketModeEnum.Mode4
                                                 PI10 = PI10 + 4
-                                            Case PocketModeEnum.Pocket6
+                                            Case PocketModeEnum.Mode6
                                                 PI10 = PI10 + 6
                                         End Select
                                     End If
@@ -307,7 +307,7 @@ Partial Public Class FrmMain
                     Dim sPath = Path.Combine(gr.GetPatientFolder(KNo), "Clinical\POCKET" & pi.Kensabi.ToString("yyyyMMdd") & ".xml")
                     If GlobalRegistry.NXmlClass.SaveXmlClass(sPath, pi, GetType(PocketItem), False) = False Then
                         ' A failed save is logged only when the patient is found in KLst.
-                        Dim ki = KLst.Where(Function(n) n.KNo = KNo).FirstOrDefault
+                        Dim ki = KLst.Where(Function(n) n.KaruteNo = KNo).FirstOrDefault
                         If Not ki Is Nothing Then
                             Dim sb As New StringBuilder
                             sb.Append("（ポケット）")
@@ -360,7 +360,7 @@ Partial Public Class FrmMain
                         ' not yet present.
                         If CheckEXTTanto(1, NGetSqlObject.SetString(dr("MEISYO"))) = False Then
                             Dim ti = New TantosyaItem
-                            ti.Kbn = TantosyaEnum.Ishi
+                            ti.Kbn = TantosyaEnum.Dr
                             ti.Meisyo = NGetSqlObject.SetString(dr("MEISYO"))
                             ti.Muko = False
                             BS.Tantosya.Add(ti)
@@ -370,7 +370,7 @@ Partial Public Class FrmMain
                         Eiseishi.Add(NGetSqlObject.SetInteger(dr("KANRI_ID")), NGetSqlObject.SetString(dr("MEISYO")))
                         If CheckEXTTanto(2, NGetSqlObject.SetString(dr("MEISYO"))) = False Then
                             Dim ti = New TantosyaItem
-                            ti.Kbn = TantosyaEnum.Eiseishi
+                            ti.Kbn = TantosyaEnum.Dh
                             ti.Meisyo = NGetSqlObject.SetString(dr("MEISYO"))
                             ti.Muko = False
                             BS.Tantosya.Add(ti)

@@ -20,9 +20,9 @@ Partial Public Class FrmMain
         Dim TitleMaster As New List(Of BikoMasterItem)
         Dim SyusoMaster As New List(Of BikoMasterItem)
 
-        MYLIST_N = CType(GlobalRegistry.NXmlClass.LoadXmlClass(Path.Combine(GetBaseFolder(), "Master\KokuBiko.xml"), GetType(List(Of BikoMasterItem))), List(Of BikoMasterItem))
-        TitleMaster = CType(GlobalRegistry.NXmlClass.LoadXmlClass(Path.Combine(GetBaseFolder(), "Master\KokuTitle.xml"), GetType(List(Of BikoMasterItem))), List(Of BikoMasterItem))
-        SyusoMaster = CType(GlobalRegistry.NXmlClass.LoadXmlClass(Path.Combine(GetBaseFolder(), "Master\KokuSyuso.xml"), GetType(List(Of BikoMasterItem))), List(Of BikoMasterItem))
+        MYLIST_N = CType(GlobalRegistry.NXmlClass.LoadXmlClass(Path.Combine(gr.GetBaseFolder(), "Master\KokuBiko.xml"), GetType(List(Of BikoMasterItem))), List(Of BikoMasterItem))
+        TitleMaster = CType(GlobalRegistry.NXmlClass.LoadXmlClass(Path.Combine(gr.GetBaseFolder(), "Master\KokuTitle.xml"), GetType(List(Of BikoMasterItem))), List(Of BikoMasterItem))
+        SyusoMaster = CType(GlobalRegistry.NXmlClass.LoadXmlClass(Path.Combine(gr.GetBaseFolder(), "Master\KokuSyuso.xml"), GetType(List(Of BikoMasterItem))), List(Of BikoMasterItem))
         ' A Nothing result from loading is replaced with an empty list, so a first run starts from
         ' empty masters instead of failing.
         If MYLIST_N Is Nothing Then
@@ -35,7 +35,7 @@ Partial Public Class FrmMain
             SyusoMaster = New List(Of BikoMasterItem)
         End If
 
-        Dim KokuMaster As KokuMaster = CType(GlobalRegistry.NXmlClass.LoadXmlClass(Path.Combine(GetBaseFolder(), "Master\Koku.xml"), GetType(KokuMaster)), KokuMaster)
+        Dim KokuMaster As KokuMaster = CType(GlobalRegistry.NXmlClass.LoadXmlClass(Path.Combine(gr.GetBaseFolder(), "Master\Koku.xml"), GetType(KokuMaster)), KokuMaster)
         If KokuMaster Is Nothing Then
             KokuMaster = New KokuMaster
         End If
@@ -76,7 +76,7 @@ Partial Public Class FrmMain
 
                 ' The master is rewritten only when at least one new name was appended.
                 If MYLIST_N_UPDATE Then
-                    If GlobalRegistry.NXmlClass.SaveXmlClass(Path.Combine(GetBaseFolder, "Master\KokuTitle.xml"), TitleMaster, GetType(List(Of BikoMasterItem)), False) = False Then
+                    If GlobalRegistry.NXmlClass.SaveXmlClass(Path.Combine(gr.GetBaseFolder, "Master\KokuTitle.xml"), TitleMaster, GetType(List(Of BikoMasterItem)), False) = False Then
                         Log.WriteLine("口腔内情報印刷物タイトルマスタを保存できませんでした")
                         ErrFlg = True
                     End If
@@ -102,7 +102,7 @@ Partial Public Class FrmMain
                     End If
                 Next
                 If MYLIST_N_UPDATE Then
-                    If GlobalRegistry.NXmlClass.SaveXmlClass(Path.Combine(GetBaseFolder, "Master\KokuBiko.xml"), MYLIST_N, GetType(List(Of BikoMasterItem)), False) = False Then
+                    If GlobalRegistry.NXmlClass.SaveXmlClass(Path.Combine(gr.GetBaseFolder, "Master\KokuBiko.xml"), MYLIST_N, GetType(List(Of BikoMasterItem)), False) = False Then
                         Log.WriteLine("口腔内情報備考マスタを保存できませんでした")
                         ErrFlg = True
                     End If
@@ -149,7 +149,7 @@ Partial Public Class FrmMain
 
                 ' This save sits inside the SYOJYO block, so it runs whenever that table loads,
                 ' even with no additions, and not at all if that table fails to load.
-                If GlobalRegistry.NXmlClass.SaveXmlClass(Path.Combine(GetBaseFolder, "Master\KokuSyuso.xml"), SyusoMaster, GetType(List(Of BikoMasterItem)), False) = False Then
+                If GlobalRegistry.NXmlClass.SaveXmlClass(Path.Combine(gr.GetBaseFolder, "Master\KokuSyuso.xml"), SyusoMaster, GetType(List(Of BikoMasterItem)), False) = False Then
                     Log.WriteLine("口腔内情報備考マスタを保存できませんでした")
                     ErrFlg = True
                 End If
@@ -249,7 +249,7 @@ Partial Public Class FrmMain
                 Next
 
                 If MYLIST_N_UPDATE Then
-                    If GlobalRegistry.NXmlClass.SaveXmlClass(Path.Combine(GetBaseFolder, "Master\Koku.xml"), KokuMaster, GetType(KokuMaster), False) = False Then
+                    If GlobalRegistry.NXmlClass.SaveXmlClass(Path.Combine(gr.GetBaseFolder, "Master\Koku.xml"), KokuMaster, GetType(KokuMaster), False) = False Then
                         Log.WriteLine("口腔内情報マスタを保存できませんでした")
                         ErrFlg = True
                     End If
@@ -278,7 +278,7 @@ Partial Public Class FrmMain
                     ' A visit whose patient cannot be found is skipped without writing anything or
                     ' advancing PB.
                     If KANA = "" Then Continue For
-                    KANJYA_DATA = CommonModule.GetKanjya(KANA, True)
+                    KANJYA_DATA = gr.GetKanjya(KANA, True)
                     ' The fallback is 50 characters long, so every Substring below stays in range.
                     If String.IsNullOrEmpty(KANJYA_DATA.ShishikiSave) Then KANJYA_DATA.ShishikiSave = "00000000001111111700111111170011111117001111111700"
 
@@ -548,7 +548,7 @@ Partial Public Class FrmMain
                         KANJYA_DATA.ShishikiSave &= KANJYA_DATA.Shishiki(Z)
                     Next
                     ' A failed patient save is logged, and the visit file is still written.
-                    If SetKanjya(KANJYA_DATA) = False Then
+                    If gr.SetKanjya(KANJYA_DATA) = False Then
                         Dim sb As New StringBuilder
                         sb.Append("（口腔情報）")
                         sb.Append(KANJYA_DATA.KanjyaMei)
@@ -563,7 +563,7 @@ Partial Public Class FrmMain
                     End If
                     ' The file name holds only the visit date, so two visits on the same day share
                     ' one file and the later row overwrites the earlier.
-                    Dim KOKU_FILE As String = Path.Combine(GetPatientFolder(KANA), "Clinical\KOKU" & KOKU_DATA.Shinryobi.ToString("yyyyMMdd") & ".xml")
+                    Dim KOKU_FILE As String = Path.Combine(gr.GetPatientFolder(KANA), "Clinical\KOKU" & KOKU_DATA.Shinryobi.ToString("yyyyMMdd") & ".xml")
                     If GlobalRegistry.NXmlClass.SaveXmlClass(KOKU_FILE, KOKU_DATA, GetType(KokuItem), False) = False Then
                         Dim sb As New StringBuilder
                         sb.Append("（口腔内情報）")

@@ -41,11 +41,11 @@ Partial Public Class FrmMain
         Dim lb As List(Of BikoMasterItem) = _
             GlobalRegistry.NXmlClass.LoadXmlClass(NFil.GetFullPath(gr.GetBaseFolder, "Master\MedicineBiko.xml"), _
                 GetType(List(Of BikoMasterItem)))
-        lb = New List(Of BikoMasterItem)
+        If lb Is Nothing Then lb = New List(Of BikoMasterItem)
         Dim lt As List(Of BikoMasterItem) = _
             GlobalRegistry.NXmlClass.LoadXmlClass(NFil.GetFullPath(gr.GetBaseFolder, "Master\MedicineTitle.xml"), _
                 GetType(List(Of BikoMasterItem)))
-        lt = New List(Of BikoMasterItem)
+        If lt Is Nothing Then lt = New List(Of BikoMasterItem)
 
         Dim mm As MedicineMaster = _
             GlobalRegistry.NXmlClass.LoadXmlClass(NFil.GetFullPath(gr.GetBaseFolder, "Master\MedicineMaster.xml"), _
@@ -164,12 +164,12 @@ Partial Public Class FrmMain
                     Select Case NGetSqlObject.SetInteger(r("KBN"))
                         Case 1
                             '内服薬
-                            ty = MedicineKbnEnum.Utilitude
+                            ty = MedicineKbnEnum.Naifuku
                         Case 2
                             '注射薬
                             ty = MedicineKbnEnum.Injection
                         Case 3
-                            ty = MedicineKbnEnum.OutPeel
+                            ty = MedicineKbnEnum.Gaiyo
                     End Select
                     ' Duplicate key: name, dose, prescription unit, dose unit and category. If any
                     ' of these differs, a new item with a new ID is created.

@@ -214,7 +214,7 @@ Partial Public Class FrmMain
 
                     If Not GlobalRegistry.NXmlClass.SaveXmlClass(NFil.GetFullPath(gr.GetPatientFolder(Kar.KNo), "Clinical\Karte.xml"), Kar, GetType(KarteItem), False) Then
                         Dim Sb1 = (From C In KLst
-                                    Where C.OldCode = CInt(Kar.KNo)).FirstOrDefault
+                                    Where C.KaruteNo = Kar.KNo).FirstOrDefault
                         If Sb1 IsNot Nothing Then
                             Dim SB As New StringBuilder
                             SB.Append("（患者メモ管理）")
@@ -248,6 +248,7 @@ Partial Public Class FrmMain
 
                 For Each R As DataRow In Tbl.Rows
                     eu.KNo = GetKanjya(CInt(R("KANJYA_ID")))
+                    If eu.KNo = "" Then Continue For
                     eu.Kensabi = NGetSqlObject.SetDate(R("SHINRYOBI"))
 
                     Dim Ag(50) As Integer
@@ -311,7 +312,7 @@ Partial Public Class FrmMain
                     ' same day map to the same file.
                     If Not GlobalRegistry.NXmlClass.SaveXmlClass(NFil.GetFullPath(gr.GetPatientFolder(eu.KNo), "Clinical\" & "EURO" & eu.Kensabi.ToString("yyyyMMdd") & ".xml"), eu, GetType(EuroItem), False) Then
                         Dim SC = (From C In KLst
-                                    Where C.OldCode = eu.KNo).FirstOrDefault
+                                    Where C.KaruteNo = eu.KNo).FirstOrDefault
                         If SC IsNot Nothing Then
                             Dim SB As New StringBuilder
                             SB.Append("（ユーロペリオ　患者メモ）")
@@ -372,7 +373,7 @@ Partial Public Class FrmMain
                             Ins.ShishikiSave = NGetSqlObject.SetString(R("SNO"))
                             ' Any JYOKYO_FLG value other than 0 counts as completed.
                             If NGetSqlObject.SetInteger(R("JYOKYO_FLG")) = 0 Then
-                                Ins.Type = EnumImplant.CurrentImp
+                                Ins.Type = EnumImplant.Implant
                             Else
                                 Ins.Type = EnumImplant.Complete
                             End If
@@ -382,7 +383,7 @@ Partial Public Class FrmMain
 
                     If Not GlobalRegistry.NXmlClass.SaveXmlClass(NFil.GetFullPath(gr.GetPatientFolder(Imp.KNo), "Clinical\Implant.xml"), Imp, GetType(ImpItem), False) Then
                         Dim Sb1 = (From C In KLst
-                                    Where C.OldCode = CInt(Imp.KNo)).FirstOrDefault
+                                    Where C.KaruteNo = Imp.KNo).FirstOrDefault
                         If Sb1 IsNot Nothing Then
                             Dim SB As New StringBuilder
                             SB.Append("（インプラント管理）")

@@ -44,15 +44,15 @@ Partial Public Class FrmMain
                         ' Only the first set flag counts, checked in this order. If no flag is
                         ' set, Relation keeps its default.
                         If NGetSqlObject.SetInteger(dr("NENREI_FLG")) = 1 Then
-                            Item.Relation = EnumRCRelation.年齢
+                            Item.Relation = RCMasterItem.RelationEnum.Nenrei
                         ElseIf NGetSqlObject.SetInteger(dr("DIAG_FLG")) = 1 Then
-                            Item.Relation = EnumRCRelation.診断歯
+                            Item.Relation = RCMasterItem.RelationEnum.CPI
                         ElseIf NGetSqlObject.SetInteger(dr("PLAQUE_FLG")) = 1 Then
-                            Item.Relation = EnumRCRelation.プラーク
+                            Item.Relation = RCMasterItem.RelationEnum.PCR
                         ElseIf NGetSqlObject.SetInteger(dr("POCKET_FLG")) = 1 Then
-                            Item.Relation = EnumRCRelation.末端歯周ポケット
+                            Item.Relation = RCMasterItem.RelationEnum.PI4
                         ElseIf NGetSqlObject.SetInteger(dr("BLOOD_FLG")) = 1 Then
-                            Item.Relation = EnumRCRelation.BOP
+                            Item.Relation = RCMasterItem.RelationEnum.BOP
                         End If
                         Item.Meisyo = NGetSqlObject.SetString(dr("MEISYO"))
                         Item.SubItems = New List(Of RCMasterSubItem)
@@ -212,12 +212,12 @@ Partial Public Class FrmMain
                                     Dim sItem As New DiagSubItem
                                     ' Positions 51 to 90 fold onto 11 to 50 and mark that slot
                                     ' with 2, so i=61 is stored as sNo 21. Positions 1 to 50 mark
-                                    ' the slot with their own number.
+                                    ' their own slot with 1.
                                     If i > 50 Then
                                         Item.Kensashi(i - 40) = 2
                                         sItem.sNo = i - 40
                                     Else
-                                        Item.Kensashi(i) = i
+                                        Item.Kensashi(i) = 1
                                         sItem.sNo = i
                                     End If
                                     sItem.Value = Val(i, j, 3)
@@ -253,6 +253,7 @@ Partial Public Class FrmMain
                         Next
                         Item.Point = Total
 
+                        Item.KensashiSave = ""
                         For i = 1 To 50
                             If Item.Kensashi(i) = 0 Then
                                 Item.KensashiSave &= "0"

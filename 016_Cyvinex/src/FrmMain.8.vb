@@ -41,6 +41,7 @@ Partial Public Class FrmMain
                 Sy = New Syorei
                 Update = True
             End If
+            If Sy.Items Is Nothing Then Sy.Items = New List(Of SyoreiItem)
 
             Dim PictureBikoLst As List(Of BikoMasterItem) = GlobalRegistry.NXmlClass.LoadXmlClass(Path.Combine(gr.GetBaseFolder, "Master\PictureBiko.xml"), GetType(List(Of BikoMasterItem)))
             Update = False
@@ -143,7 +144,7 @@ Partial Public Class FrmMain
                 If dt IsNot Nothing Then
                     Dim BikoNo As Integer = 1
                     For Each dr As DataRow In dt.Rows
-                        Dim Biko As IEnumerable(Of BikoMasterItem) = BikoLst.Where(Function(x) x.Biko = NGetSqlObject.SetString(dr.Item("BIKO")))
+                        Dim Biko As IEnumerable(Of BikoMasterItem) = PictureBikoLst.Where(Function(x) x.Biko = NGetSqlObject.SetString(dr.Item("BIKO")))
                         If Biko.FirstOrDefault Is Nothing Then
                             Dim Item As New BikoMasterItem
                             ' The title is the running row number in full-width digits, e.g. the
@@ -226,18 +227,18 @@ Partial Public Class FrmMain
                 PB.Value = 0
                 TotalErrorCount = 0
                 For Each dr As DataRow In dt.Rows
-                    Dim KCD As String = GetKanjya(NOleDb1.SetInteger(dr.Item("KANJYA_NO")))
+                    Dim KCD As String = GetKanjya(NGetSqlObject.SetInteger(dr.Item("KANJYA_NO")))
                     If KCD = "" Then
                         PB.Value += 1
                         Continue For
                     End If
-                    If NOleDb1.SetInteger(dr.Item("MUKO_FLG")) = 1 Then
+                    If NGetSqlObject.SetInteger(dr.Item("MUKO_FLG")) = 1 Then
                         PB.Value += 1
                         Continue For
                     End If
                     ' With ChkX checked, rows that have an ADR_NAME (the ones typed Dental below)
                     ' are not converted.
-                    If ChkX.Checked And NOleDb1.SetString(dr.Item("ADR_NAME")) <> "" Then
+                    If ChkX.Checked And NGetSqlObject.SetString(dr.Item("ADR_NAME")) <> "" Then
                         PB.Value += 1
                         Continue For
                     End If
@@ -248,12 +249,12 @@ Partial Public Class FrmMain
 
                     ' IDs are zero-padded to six digits, e.g. 42 gives "000042"; source and
                     ' destination file names both rely on this padding.
-                    ImageInfo.ID = String.Format("{0:D6}", NOleDb1.SetInteger(dr.Item("PICTURE")))
+                    ImageInfo.ID = String.Format("{0:D6}", NGetSqlObject.SetInteger(dr.Item("PICTURE")))
                     ImageInfo.KNo = KCD
 
                     ' The still image is always the .jpg, even for video rows; the video itself is
                     ' FN1 with Ext.
-                    Dim FN As String = NFil.GetFullPath(NDFolder, "DATA\" & NOleDb1.SetInteger(dr.Item("KANJYA_NO")) & "\" & ImageInfo.ID & ".jpg")
+                    Dim FN As String = NFil.GetFullPath(NDFolder, "DATA\" & NGetSqlObject.SetInteger(dr.Item("KANJYA_NO")) & "\" & ImageInfo.ID & ".jpg")
 
                     ' Rows without a source JPEG are skipped without advancing the progress bar.
                     If NFil.FileExt(FN) = False Then Continue For
@@ -261,7 +262,7 @@ Partial Public Class FrmMain
 
                     ' An AVI_FLG outside 0–4 leaves Ext empty, so the video paths become the bare
                     ' ID.
-                    Select Case NOleDb1.SetInteger(dr.Item("AVI_FLG"))
+                    Select Case NGetSqlObject.SetInteger(dr.Item("AVI_FLG"))
                         Case 0 '画像
                             ImageInfo.ExeID = ExeIDEnum.Picture
                             Ext = ".jpg"
@@ -279,18 +280,18 @@ Partial Public Class FrmMain
                             Ext = ".avi"
                     End Select
 
-                    If NOleDb1.SetInteger(dr.Item("AVI_FLG")) > 0 Then
+                    If NGetSqlObject.SetInteger(dr.Item("AVI_FLG")) > 0 Then
                         ImageInfo.SourceFile = ImageInfo.ID & Ext
                         ImageInfo.ImageType = ImageTypeEnum.Video
                     Else
-                        If NOleDb1.SetString(dr.Item("ADR_NAME")) <> "" Then
+                        If NGetSqlObject.SetString(dr.Item("ADR_NAME")) <> "" Then
                             ImageInfo.ImageType = ImageTypeEnum.Dental
                         Else
                             ImageInfo.ImageType = ImageTypeEnum.IntraOral
                         End If
                     End If
-                    ImageInfo.ImageDate = NOleDb1.SetDate(dr.Item("SATSUEIBI"))
-                    ImageInfo.Biko = NOleDb1.SetString(dr.Item("BIKO"))
+                    ImageInfo.ImageDate = NGetSqlObject.SetDate(dr.Item("SATSUEIBI"))
+                    ImageInfo.Biko = NGetSqlObject.SetString(dr.Item("BIKO"))
 
                     ' These note texts override the ExeID chosen above, for videos as well.
                     If ImageInfo.Biko = "プラーク図" Then
@@ -304,7 +305,7 @@ Partial Public Class FrmMain
                     ImageInfo.Visible = True
 
 
-                    Dim Fusen As String = NOleDb1.SetString(dr.Item("KOMOKU"))
+                    Dim Fusen As String = NGetSqlObject.SetString(dr.Item("KOMOKU"))
                     If Fusen <> "" Then
                         Dim FSN() As String = Fusen.Split(CChar(","))
                         If ImageInfo.Fusen Is Nothing Then ImageInfo.Fusen = New List(Of String)
@@ -325,7 +326,7 @@ Partial Public Class FrmMain
                     ' 10 + position, e.g. SHISHIKI2 position 1 goes to D(21). A value shorter than
                     ' eight characters makes Substring throw, which ends the conversion.
                     For lp As Integer = 1 To 4
-                        Dim Str As String = NOleDb1.SetString(dr.Item("SHISHIKI" & lp))
+                        Dim Str As String = NGetSqlObject.SetString(dr.Item("SHISHIKI" & lp))
                         For lp2 As Integer = 0 To 7
                             ImageInfo.D(lp * 10 + lp2 + 1) = Str.Substring(lp2, 1)
                         Next
@@ -343,7 +344,7 @@ Partial Public Class FrmMain
 
                     ' Sample videos are listed with paths relative to the base folder; a matching
                     ' entry from an earlier run is not added again.
-                    If NOleDb1.SetInteger(dr.Item("SAMPLE_AVI_FLG")) = 1 Then
+                    If NGetSqlObject.SetInteger(dr.Item("SAMPLE_AVI_FLG")) = 1 Then
                         Dim Jpeg As StdMovie = StdLst.Where(Function(x) NFil.PathCompare(x.Jpeg, GetDynamicFileName(FNJ, gr.GetBaseFolder))).FirstOrDefault
                         If Jpeg Is Nothing Then
                             Jpeg = New StdMovie
@@ -355,7 +356,7 @@ Partial Public Class FrmMain
                         End If
                     End If
 
-                    Dim FN1 As String = NFil.GetFullPath(NDFolder, "DATA\" & NOleDb1.SetInteger(dr.Item("KANJYA_NO")) & "\" & ImageInfo.ID & Ext)
+                    Dim FN1 As String = NFil.GetFullPath(NDFolder, "DATA\" & NGetSqlObject.SetInteger(dr.Item("KANJYA_NO")) & "\" & ImageInfo.ID & Ext)
 
                     If NFol.FolderExt(Path.GetDirectoryName(FNJ)) = False Then
                         Try
@@ -419,8 +420,8 @@ Partial Public Class FrmMain
                             fi3.LastWriteTime = ImageInfo.ImageDate
                             'oraltにサムネイル用データを作成するかどうか
                             If ChkThum.Checked Then
-                                Dim FN500 As String = NFil.GetFullPath(gr.GetPatientFolder(KCD), "OralT\Thumbnail\" & ImageInfo.ID & ".jpg")
-                                Dim FN400 As String = NFil.GetFullPath(gr.GetPatientFolder(KCD), "OralT\Thumbnail\" & ImageInfo.ID & ".jpg")
+                                Dim FN500 As String = Path.Combine(gr.GetPatientFolder(KCD), "OralT", "Thumbnail500", ImageInfo.ID & ".jpg")
+                                Dim FN400 As String = Path.Combine(gr.GetPatientFolder(KCD), "OralT", "Thumbnail", ImageInfo.ID & ".jpg")
 
                                 MakeThumbnail.GetThumImage(FNJ, FN400)
                                 MakeThumbnail.GetThumImage500(FNJ, FN500)

@@ -206,7 +206,7 @@ Partial Public Class FrmMain
                     If GlobalRegistry.NXmlClass.SaveXmlClass(QDI.Filename, QDI, GetType(QuotationDataItem), False) = False Then
                         ' A failed save is logged and flagged only when the patient is found in
                         ' KLst. Otherwise the failure passes silently.
-                        Dim qrk = From p In KLst Where p.KanjyaID = Kno Select p
+                        Dim qrk = From p In KLst Where p.KaruteNo = Kno Select p
                         Dim ki As KanjyaItem = qrk.FirstOrDefault
 
                         If ki IsNot Nothing Then

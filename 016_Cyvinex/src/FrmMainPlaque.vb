@@ -115,9 +115,9 @@ Partial Public Class FrmMain
                         item.KNo = ID
                         ' PMODE 0 means All. Any other value means Tooth.
                         If NGetSqlObject.SetInteger(dr.Item("PMODE")) = 0 Then
-                            item.PMode = PlaqueModeEnum.All
+                            item.PMode = PlaqueModeEnum.OLeary
                         Else
-                            item.PMode = PlaqueModeEnum.Tooth
+                            item.PMode = PlaqueModeEnum.Tsuho
                         End If
                         ' Slot 0 is left empty, and PLAQUE1 to PLAQUE5 go to slots 1 to 5.
                         item.PlaqueSave(0) = ""
@@ -224,8 +224,8 @@ Partial Public Class FrmMain
         Dim E As String = ""
 
         LblStatus.Text = "写真データを圧縮中です"
-        If NFol.FolderExt(NFil.GetFullPath(NDFolder, "Data")) Then
-            Dim dir As New System.IO.DirectoryInfo(NFil.GetFullPath(NDFolder, "Data"))
+        If NFol.FolderExt(NFil.GetFullPath(NDFolder, "DATA")) Then
+            Dim dir As New System.IO.DirectoryInfo(NFil.GetFullPath(NDFolder, "DATA"))
             Dim FList As New List(Of System.IO.FileInfo)
             For Each fi As System.IO.FileInfo In dir.GetFiles("*.jpg", System.IO.SearchOption.AllDirectories)
                 Try
@@ -289,8 +289,8 @@ Partial Public Class FrmMain
             PB.Value = PB.Maximum
         End If
 
-        If NFol.FolderExt(NFil.GetFullPath(NDFolder, "Face")) Then
-            Dim dir As New System.IO.DirectoryInfo(NFil.GetFullPath(NDFolder, "Face"))
+        If NFol.FolderExt(NFil.GetFullPath(NDFolder, "FACE")) Then
+            Dim dir As New System.IO.DirectoryInfo(NFil.GetFullPath(NDFolder, "FACE"))
             Dim FList As New List(Of System.IO.FileInfo)
             For Each fi As System.IO.FileInfo In dir.GetFiles("*.tif", System.IO.SearchOption.AllDirectories)
                 Try
@@ -403,8 +403,9 @@ Partial Public Class FrmMain
             End If
         End Using
 
-        ' The lists are cleared and reloaded only on a full conversion. Staff are imported before
-        ' patients, and either failure ends the check.
+        ' The patient lists are cleared and reloaded only on a full conversion; a single patient's
+        ' run reloads the staff alone. Staff are imported before patients, and either failure ends
+        ' the check.
         If NoKanjyaImport = False And KanjyaCode = 0 Then
             Ishi.Clear()
             Eiseishi.Clear()
@@ -414,6 +415,10 @@ Partial Public Class FrmMain
             If TantoImport() = False Then Return False
 
             If KanjyaConvert() = False Then Return False
+        ElseIf NoKanjyaImport = False Then
+            Ishi.Clear()
+            Eiseishi.Clear()
+            If TantoImport() = False Then Return False
         End If
 
         Me.Enabled = False
@@ -518,10 +523,10 @@ Partial Public Class FrmMain
     ''' </summary>
     Private Function CheckEXTTanto(ByVal Kbn As Integer, ByVal Meisyo As String) As Boolean
         For Each Item As TantosyaItem In BS.Tantosya
-            If Kbn = 1 AndAlso Item.Kbn = TantosyaEnum.statShika AndAlso Meisyo = Item.Meisyo Then
+            If Kbn = 1 AndAlso Item.Kbn = TantosyaEnum.Dr AndAlso Meisyo = Item.Meisyo Then
                 Return True
             End If
-            If Kbn = 2 AndAlso Item.Kbn = TantosyaEnum.statEiseishi AndAlso Meisyo = Item.Meisyo Then
+            If Kbn = 2 AndAlso Item.Kbn = TantosyaEnum.Dh AndAlso Meisyo = Item.Meisyo Then
                 Return True
             End If
         Next

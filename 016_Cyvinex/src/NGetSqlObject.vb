@@ -64,14 +64,10 @@ Public Class NGetSqlObject
         End Try
     End Function
 
-    ''' <summary>
-    ''' Returns Integer; CInt rounds half to even, so 2.5 gives 2 and 3.5 gives 4, and values beyond
-    ''' Integer range give 0.
-    ''' </summary>
-    Public Shared Function SetDouble(ByVal OBJ As Object) As Integer
+    Public Shared Function SetDouble(ByVal OBJ As Object) As Double
         Try
             If TypeOf (OBJ) Is System.DBNull Then Return 0
-            Return CInt(CDbl(OBJ))
+            Return CDbl(OBJ)
         Catch ex As Exception
             Return 0
         End Try

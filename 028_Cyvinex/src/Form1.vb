@@ -62,8 +62,8 @@ Public Class Form1
                                 Else
                                     Kj.KanjyaMei = NGetSqlObject.SetString(dr("Given_Name"))
                                 End If
-                                ' Given_Name "F" sets Sex to 2; anything else sets 1.
-                                If NGetSqlObject.SetString(dr("Given_Name")) = "F" Then
+                                ' Sex "F" sets Sex to 2; anything else sets 1.
+                                If NGetSqlObject.SetString(dr("Sex")) = "F" Then
                                     Kj.Sex = 2
                                 Else
                                     Kj.Sex = 1
@@ -96,12 +96,12 @@ Public Class Form1
                         End If
                         Dim NewPath As String = NFil.GetFullPath(PKNo, NGetSqlObject.SetInteger(dr("UID")) & ".jpg")
                         Dim XMLPath As String = NFil.GetFullPath(PKNo, NGetSqlObject.SetInteger(dr("UID")) & ".xml")
-                        ConverFile(tFile, NewPath, f)
+                        If Not ConverFile(tFile, NewPath, f) Then Continue For
                         Dim [IF] As New ImageInfomation
                         [IF].ID = NGetSqlObject.SetInteger(dr("UID"))
-                        [IF].ExeID = ExeIDEnum.Panoramic
+                        [IF].ExeID = ExeIDEnum.XOther
                         [IF].ImageDate = NGetSqlObject.SetDate(dr("SessionDate")).Date
-                        [IF].ImageType = ImageTypeEnum.Panoramic
+                        [IF].ImageType = ImageTypeEnum.Panorama
                         [IF].KNo = GR.GetPatientNo(GLst(NGetSqlObject.SetInteger(dr("Patient_UID"))))
                         GlobalRegistry.NXmlClass.SaveXmlClass(XMLPath, [IF], GetType(ImageInfomation), False, GR)
                         ' The bar advances only for images that succeed; it is forced to full
@@ -150,11 +150,9 @@ Public Class Form1
                 bmp2.Dispose()
             End Using
         Catch ex As Exception
-
+            Return False
         End Try
 
-        ' Exceptions are caught with no handling, so True is returned even when the conversion
-        ' failed.
         Return True
     End Function
     Public Sub New()

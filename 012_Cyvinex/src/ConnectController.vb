@@ -113,6 +113,7 @@ Public Class ConnectController
 	End Function
 	Private Function GetTouchPid(ByVal IInfo As IINInfo) As String
 		Dim On_TEL As String = ""
+		If IInfo Is Nothing Then Return ""
 
 		If IInfo.LightFlg = True Then
 			Dim TEL As String

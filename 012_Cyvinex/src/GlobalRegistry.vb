@@ -16,7 +16,7 @@ Public Class GlobalRegistry
     Public Const BytescoutPDFName As String = "user@contoso.example"
     Public Const BytescoutPDFKey As String = "YOUR-BYTESCOUT-LICENSE-KEY"
 
-    Public Sub New(WriteMode As Boolean, Optional LoadBS As Boolean = False, Optional Noreg2 As Boolean = False, Optional PamMode As Boolean = False)
+    Public Sub New(Optional WriteMode As Boolean = False, Optional LoadBS As Boolean = False, Optional Noreg2 As Boolean = False, Optional PamMode As Boolean = False)
         Dim SubName As String
         If PamMode = True Then
             SubName = "PerioStudio"
@@ -50,7 +50,7 @@ Public Class GlobalRegistry
     End Sub
 
 
-    Public Sub SetLog(App As String, Karute As String, Name As String, Log As String, Optional SaveFlg As Integer = 0, Optional Kensabi As Date = Nothing, Optional QNo As String = "")
+    Public Sub SetLog(App As String, Karute As String, Optional Name As String = "", Optional Log As String = "", Optional SaveFlg As Integer = 0, Optional Kensabi As Date = Nothing, Optional QNo As String = "")
         Try
             Dim cn As String = My.Computer.Name
             Dim LogFolder As String = Path.Combine(_BaseFolder, "LOG\" & Today.ToString("yyyyMMdd"))
@@ -722,12 +722,12 @@ Public Class GlobalRegistry
                                 If iList Is Nothing Then iList = New List(Of ImageInfomation)
 
 
-                                Dim sBaseFolder As String = StrConv(gr.GetBaseFolder(), vbLowerCase)
-                                If Right(sBaseFolder, 1) <> "\" Then sBaseFolder = sBaseFolder & "\"
+                                Dim sBaseFolder As String = gr.GetBaseFolder()
+                                If Right(sBaseFolder, 1) <> Path.DirectorySeparatorChar Then sBaseFolder = sBaseFolder & Path.DirectorySeparatorChar
 
-                                ImgInfo.RelativeXMLFileName = Replace(StrConv(FileName, vbLowerCase), sBaseFolder, "")
+                                ImgInfo.RelativeXMLFileName = Replace(FileName, sBaseFolder, "", Compare:=CompareMethod.Text)
 
-                                Dim IndexInfo = iList.Where(Function(c) c.RelativeXMLFileName = ImgInfo.RelativeXMLFileName).FirstOrDefault
+                                Dim IndexInfo = iList.Where(Function(c) String.Equals(c.RelativeXMLFileName, ImgInfo.RelativeXMLFileName, StringComparison.OrdinalIgnoreCase)).FirstOrDefault
                                 If Not IndexInfo Is Nothing Then
                                     'すでにインデックス登録されている場合
                                     'インデックス情報を差し替える

@@ -50,7 +50,7 @@ Public Class KokuImportController
                 Select Case M.Main(nn).Mode
                     Case KokuItem.BlockModeEnum.Naifuku
                         If (M.Main(nn).C > 0) Then
-                            Dim X As Items = KM.Items.Where(Function(c) c.ID = M.Main(nn).C).FirstOrDefault
+                            Dim X As KokuMasterItem = KM.Items.Where(Function(c) c.ID = M.Main(nn).C).FirstOrDefault
                             If (X Is Nothing) Then
                                 I = 1
                             ElseIf (X.ByokiKbn = 2) Then
@@ -63,7 +63,7 @@ Public Class KokuImportController
                         End If
                     Case KokuItem.BlockModeEnum.Gaiyo
                         If (M.Main(nn).C > 0) Then
-                            Dim X As Items = KM.Items.Where(Function(c) c.ID = M.Main(nn).C).FirstOrDefault
+                            Dim X As KokuMasterItem = KM.Items.Where(Function(c) c.ID = M.Main(nn).C).FirstOrDefault
                             If (X Is Nothing) Then
                                 I = 2
                             ElseIf (X.ByokiKbn = 2) Then
@@ -76,7 +76,7 @@ Public Class KokuImportController
                         End If
                     Case KokuItem.BlockModeEnum.Tonpuku
                         If (M.Main(nn).Imp > 0) Then
-                            Dim X As Items = KM.Items.Where(Function(c) c.ID = M.Main(nn).Imp).FirstOrDefault
+                            Dim X As KokuMasterItem = KM.Items.Where(Function(c) c.ID = M.Main(nn).Imp).FirstOrDefault
                             If (X Is Nothing) Then
                                 I = 4
                             ElseIf (X.ByokiKbn = 2) Then

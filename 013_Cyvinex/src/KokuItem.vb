@@ -48,6 +48,29 @@ Public Class KokuItem
     ''' <summary>静止画（PictureBox毎）</summary>
     <System.Xml.Serialization.XmlElement()> _
     Public Pictures As List(Of JobPicture) = New List(Of JobPicture)()
+
+    ''' <summary>カルテ番号 of files written under the element name KNo: read, never written.</summary>
+    <System.Xml.Serialization.XmlElement("KNo")> _
+    Public Property KNoElement As String
+        Get
+            Return Nothing
+        End Get
+        Set(value As String)
+            If Not String.IsNullOrEmpty(value) Then Kno = value
+        End Set
+    End Property
+
+    ''' <summary>KokuSubItem.Mode of a tooth's block: 1 to 8, 0 when none is set.</summary>
+    Public Enum BlockModeEnum
+        Naifuku = 1
+        Gaiyo
+        Tonpuku
+        Hanmaifuku
+        Comment
+        Shujyutsu
+        Syukan
+        Summary
+    End Enum
 End Class
 
 ''' <summary>

@@ -149,7 +149,7 @@ Public Class PicListController
         fn = Path.GetFileName(fname)
 
         Dim TF As String
-        TF = Path.Combine(P, "Thumbnail\" & fn)
+        TF = Path.Combine(P, "Thumbnail", fn)
         Return TF
     End Function
 

@@ -38,7 +38,7 @@ Public Class VideoFileController
                     .ImageType = ImageTypeEnum.Video
                     .KNo = KaruteNo
                 End With
-                GlobalRegistry.NXmlClass.SaveXmlClass(IO.Path.Combine(g.GetPatientFolder(KaruteNo), "Video" & Token & ".xml"), videoImageInfo, GetType(ImageInfomation))
+                GlobalRegistry.NXmlClass.SaveXmlClass(IO.Path.Combine(g.GetPatientFolder(KaruteNo), "Video\" & Token & ".xml"), videoImageInfo, GetType(ImageInfomation))
 
             End If
             Return True

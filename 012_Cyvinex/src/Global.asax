@@ -1,0 +1,1 @@
+<%@ Application Inherits="Cyvinex.WebApiApplication" %>

@@ -22,11 +22,9 @@ Public Class MergeTests
                 f.tDCFOld.Text = OldDCF
                 f.tKOld.Text = "12"
                 f.tK.Text = "34"
-                ' The closing message box is answered as soon as it opens.
-                Using t As New Timer With {.Interval = 100}
-                    AddHandler t.Tick, Sub() Application.OpenForms.Cast(Of Form).Where(Function(o) o IsNot f).ToList.ForEach(Sub(o) o.Close())
-                    t.Start()
+                Using d As New Dialogs(f)
                     f.CmdOK.PerformClick()
+                    Assert.StartsWith("完了しました。", Assert.Single(d.Seen))
                 End Using
             End Using
 

@@ -357,7 +357,7 @@ Public Class Functions
             End With
         End Using
     End Sub
-    Public Shared Function ReadImageFromStream(ByVal tfn As String) As Drawing.Image
+    Public Shared Function ReadImageFromStream(ByVal tfn As String) As System.Drawing.Image
         Dim tnImage As System.Drawing.Image = Nothing
 
         ' Returns Nothing when the file does not exist.
@@ -365,7 +365,7 @@ Public Class Functions
 
             Using fs As New IO.FileStream( _
                         tfn, IO.FileMode.Open, IO.FileAccess.Read)
-                tnImage = Drawing.Image.FromStream(fs)
+                tnImage = System.Drawing.Image.FromStream(fs)
             End Using
         End If
         Return tnImage

@@ -122,7 +122,7 @@ Public Class Kana
                 End If
             End If
         Next
-        Threading.Tasks.Parallel.ForEach(flgNo, Sub(ss)
+        Parallel.ForEach(flgNo, Sub(ss)
                                                     ' A folder is indexed only when GetPatientNo returns
                                                     ' its name unchanged.
                                                     If ss = gr.GetPatientNo(ss) Then

@@ -49,7 +49,7 @@ Public Class Picture
         Else
             ' インデックスファイルを読み込む
             Dim ItemList As List(Of ImageInfomation) = _
-                CType(Global.BaseSetting.GlobalRegistry.NXmlClass.LoadXmlClass(Path.Combine(fol1, "PL.xml"), GetType(List(Of ImageInfomation))), List(Of ImageInfomation))
+                CType(GlobalRegistry.NXmlClass.LoadXmlClass(Path.Combine(fol1, "PL.xml"), GetType(List(Of ImageInfomation))), List(Of ImageInfomation))
             If ItemList IsNot Nothing Then
                 For Each item As ImageInfomation In ItemList
                     Dim fileName As String = Path.Combine(gr.GetBaseFolder(), item.RelativeXMLFileName)
@@ -165,7 +165,7 @@ Public Class Picture
         ' Metadata comes from an xml file with the same base name beside the jpg.
         If NFil.FileExt(xmlfile) = True Then
             ImageInfo = _
-                CType(Global.BaseSetting.GlobalRegistry.NXmlClass.LoadXmlClass(xmlfile, GetType(ImageInfomation)), ImageInfomation)
+                CType(GlobalRegistry.NXmlClass.LoadXmlClass(xmlfile, GetType(ImageInfomation)), ImageInfomation)
             ImageInfo.XmlFile = xmlfile
         End If
 
@@ -234,7 +234,7 @@ Public Class Picture
 
         tDate.Text = Today.ToString("yyyy/MM/dd")
         ml = _
-            CType(Global.BaseSetting.GlobalRegistry.NXmlClass.LoadXmlClass(NFil.GetFullPath(gr.BaseFolder, "Master\Syorei.xml"), GetType(Syorei)), Syorei)
+            CType(GlobalRegistry.NXmlClass.LoadXmlClass(NFil.GetFullPath(gr.BaseFolder, "Master\Syorei.xml"), GetType(Syorei)), Syorei)
 
         If ml Is Nothing Then
             ml = New Syorei
@@ -243,7 +243,7 @@ Public Class Picture
 
         ' コンボボックスの設定
         Dim kbnml As List(Of BikoMasterItem) = _
-            CType(Global.BaseSetting.GlobalRegistry.NXmlClass.LoadXmlClass(NFil.GetFullPath(gr.BaseFolder, "Master\SyoreiKbn.xml"), GetType(List(Of BikoMasterItem))), List(Of BikoMasterItem))
+            CType(GlobalRegistry.NXmlClass.LoadXmlClass(NFil.GetFullPath(gr.BaseFolder, "Master\SyoreiKbn.xml"), GetType(List(Of BikoMasterItem))), List(Of BikoMasterItem))
         Dim hantei As Boolean = False
         If kbnml IsNot Nothing Then
             For Each item As BikoMasterItem In kbnml
@@ -345,9 +345,9 @@ Public Class Picture
 
             ' The kind comes from the current category and applies to every selected item.
             If CmbKbn.SelectedItem = "患者写真" Then
-                s.PictureKbn = PictureKbnEnum.写真
+                s.PictureKbn = PictureKbnEnum.Patient
             Else
-                s.PictureKbn = PictureKbnEnum.照会器具
+                s.PictureKbn = PictureKbnEnum.Master
             End If
             s.source = item.FileName
             SelectedItems.Add(s)

@@ -83,11 +83,6 @@ Public Class WinAutoLayout
         End Set
     End Property
 
-    Friend WithEvents MainPanel As System.Windows.Controls.Grid
-    Friend WithEvents ClickOrderArea As System.Windows.Controls.Canvas
-    Friend WithEvents CmdClear As System.Windows.Controls.Button
-    Friend WithEvents CmdOK As System.Windows.Controls.Button
-    Friend WithEvents CmdCancel As System.Windows.Controls.Button
 
     ''' <summary>
     ''' Blanks every frame and resets the counter, so the next click starts again at 1. The slots

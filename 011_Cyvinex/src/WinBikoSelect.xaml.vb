@@ -44,11 +44,6 @@ Public Class WinBikoSelect
         End Set
     End Property
 
-    Friend WithEvents CmdOK As System.Windows.Controls.Button
-    Friend WithEvents CmdCancel As System.Windows.Controls.Button
-    Friend WithEvents CmdRenzoku As System.Windows.Controls.RadioButton
-    Friend WithEvents Lst As System.Windows.Controls.StackPanel
-    Friend WithEvents tBiko As System.Windows.Controls.TextBox
 
 #End Region
 

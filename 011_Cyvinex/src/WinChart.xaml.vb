@@ -517,11 +517,11 @@ Public Class WinChart
 
         Dim II As New ImageInfomation
         II.KNo = KI.KaruteNo
-        II.ImageType = ImageTypeEnum.グラフ
+        II.ImageType = ImageTypeEnum.Clinical
         II.ImageDate = Today
         II.ID = Outfn
         II.Biko = "チャート図"
-        II.ExeID = ExeIDEnum.DICOM
+        II.ExeID = ExeIDEnum.Other
 
         ' The JPEG is written only after its XML description has been saved.
         If GlobalRegistry.NXmlClass.SaveXmlClass(DEDefn, II, GetType(ImageInfomation), False, Nothing) Then

@@ -95,8 +95,8 @@ Partial Public Class WinChartPrint
         End If
 
         Dim Info As New ImageInfomation
-        Info.ExeID = ExeIDEnum.グラフ
-        Info.PDFType = PDFTypeEnum.グラフ印刷
+        Info.ExeID = ExeIDEnum.Other
+        Info.PDFType = PDFTypeEnum.Other
         Info.ID = pdffile
         ' The "/" in this format is replaced by the current culture's date separator.
         Info.ImageDate = Today.ToString("yyyy/MM/dd")

@@ -68,18 +68,10 @@ Public Class WinKanjya
         BS = gr.BS
         UI = New UIHelper(gr, BS)
         Call LoadSetting()
-        ' Only this constructor reads DP_USE. The constructor taking gr and BS leaves the
-        ' DentalPass controls visible.
-        If gr.regkey.GetValue("DP_USE", 0) = 0 Then
-            LinDP.Visibility = Windows.Visibility.Collapsed
-            LinDP2.Visibility = Windows.Visibility.Collapsed
-            CmdDentalPass.Visibility = Windows.Visibility.Collapsed
-            CmdDentalPassPrint.Visibility = Visibility.Collapsed
-        End If
     End Sub
     ''' <summary>
-    ''' Sets the EUDC fallback font and fills the staff combos. Any error in the font part is
-    ''' ignored and the default font stays.
+    ''' Sets the EUDC fallback font, fills the staff combos and hides the DentalPass controls
+    ''' unless DP_USE is set. Any error in the font part is ignored and the default font stays.
     ''' </summary>
     Private Sub LoadSetting()
         Try
@@ -114,13 +106,19 @@ Public Class WinKanjya
         If BS IsNot Nothing AndAlso Not BS.Tantosya Is Nothing Then
             For Each Tan As TantosyaItem In BS.Tantosya
                 If Tan.Muko = False Then
-                    If Tan.Kbn = TantosyaEnum.医師 Then
+                    If Tan.Kbn = TantosyaEnum.Dr Then
                         CmbIshi.Items.Add(Tan.Meisyo)
-                    ElseIf Tan.Kbn = TantosyaEnum.歯科衛生士 Then
+                    ElseIf Tan.Kbn = TantosyaEnum.Dh Then
                         CmbEiseishi.Items.Add(Tan.Meisyo)
                     End If
                 End If
             Next
+        End If
+        If gr.regkey.GetValue("DP_USE", 0) = 0 Then
+            LinDP.Visibility = Windows.Visibility.Collapsed
+            LinDP2.Visibility = Windows.Visibility.Collapsed
+            CmdDentalPass.Visibility = Windows.Visibility.Collapsed
+            CmdDentalPassPrint.Visibility = Visibility.Collapsed
         End If
     End Sub
     ''' <summary>
@@ -679,7 +677,7 @@ Public Class WinKanjya
         If ChangeMonshinFlg Then
             KI.Monshin = MI
         End If
-        ' SetKanjya's result only gates the steps below. The function still returns True.
+        ' A failed SetKanjya returns False, so the window stays open with the edit.
         If gr.SetKanjya(KI) Then
             gr.SetLog("KANJYA", KI.KaruteNo, KI.KanjyaMei, "", 0, Nothing, "")
             ' The folder moves only after the record has been written under the new number.
@@ -692,8 +690,9 @@ Public Class WinKanjya
             TempKI = KI.Clone
             BaseKI = KI.Clone
             SaveFlg = True
+            Return True
         End If
-        Return True
+        Return False
     End Function
 
     Private Sub CmdCal_Click(sender As Object, e As RoutedEventArgs) Handles CmdCal.Click

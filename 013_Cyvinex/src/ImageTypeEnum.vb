@@ -18,4 +18,6 @@ Public Enum ImageTypeEnum
     OCT
     STL
     Sound
+    Karte
+    PDF
 End Enum

@@ -11,4 +11,5 @@ Public Enum LayoutPosition
     BottomLeft
     BottomCenter
     BottomRight
+    All
 End Enum

@@ -221,7 +221,7 @@ Public Class WinPrint
         ' this folder. Closing the window deletes them.
         Dim newfile As String = Path.Combine(bpath, ReportDir, Now.ToString("yyyyMMddHHmmss") & ".pdf")
         Dim newdir As String = Path.GetDirectoryName(newfile)
-        If Not FolderUtil.FolderExt(newdir) Then
+        If Not NFol.FolderExt(newdir) Then
             Try
                 Directory.CreateDirectory(newdir)
             Catch ex As Exception
@@ -258,15 +258,15 @@ Public Class WinPrint
         Dim NewPage As Boolean = True
         ' The chart image is read from the patient's CP folder by examination date, and drawn only
         ' if it exists and the chart box has width.
-        Dim karuteno As String = FileUtil.GetFullPath(Registry.GetPatientFolder(Patient.KaruteNo), "CP\RC" & CurrentRecord.Kensabi.ToString("yyyyMMdd") & ".jpg")
-        If FileUtil.FileExt(karuteno) And PrintProfile.Chart.W > 0 Then
+        Dim karuteno As String = NFil.GetFullPath(Registry.GetPatientFolder(Patient.KaruteNo), "CP\RC" & CurrentRecord.Kensabi.ToString("yyyyMMdd") & ".jpg")
+        If NFil.FileExt(karuteno) And PrintProfile.Chart.W > 0 Then
             Dim ch As New PDF4NET.Graphics.Shapes.PDFImage(karuteno)
             Dim size As Drawing.Rectangle = GetPosition(LayoutPosition.CT, ch.Width, ch.Height, PrintProfile.Chart)
             g.DrawImage(ch, size.X, size.Y, size.Width, size.Height, 0, PDF4NET.Graphics.Shapes.PDFKeepAspectRatio.Expand)
         End If
         If CurrentRecord.HanteiImage <> "" AndAlso PrintProfile.Hantei IsNot Nothing Then
-            Dim Hantei As String = FileUtil.GetFullPath(Registry.GetBaseFolder, "Master\RCHantei\" & CurrentRecord.HanteiImage)
-            If FileUtil.FileExt(Hantei) And PrintProfile.Hantei.W > 0 Then
+            Dim Hantei As String = NFil.GetFullPath(Registry.GetBaseFolder, "Master\RCHantei\" & CurrentRecord.HanteiImage)
+            If NFil.FileExt(Hantei) And PrintProfile.Hantei.W > 0 Then
                 Dim ch As New PDF4NET.Graphics.Shapes.PDFImage(Hantei)
                 Dim size As Drawing.Rectangle = GetPosition(LayoutPosition.CT, ch.Width, ch.Height, PrintProfile.Hantei)
                 g.DrawImage(ch, size.X, size.Y, size.Width, size.Height, 0, PDF4NET.Graphics.Shapes.PDFKeepAspectRatio.Expand)
@@ -429,7 +429,7 @@ Public Class WinPrint
     End Sub
 
     Public Sub Prepare()
-        Dim bs As List(Of BikoMasterItem) = CType(GlobalRegistry.NXmlClass.LoadXmlClass(FileUtil.GetFullPath(Registry.GetBaseFolder, "Master\RCTitle.xml"), GetType(List(Of BikoMasterItem))), List(Of BikoMasterItem))
+        Dim bs As List(Of BikoMasterItem) = CType(GlobalRegistry.NXmlClass.LoadXmlClass(NFil.GetFullPath(Registry.GetBaseFolder, "Master\RCTitle.xml"), GetType(List(Of BikoMasterItem))), List(Of BikoMasterItem))
         If Not bs Is Nothing Then
             For Each b In bs
                 CmbTitle.Items.Add(b.Meisyo)
@@ -478,10 +478,10 @@ Public Class WinPrint
             Dim fname As String = Path.GetFileName(PdfV.FileName)
             ' The PDF, its XML info and its JPEG share the preview's timestamp base name in the
             ' patient's PDF folder.
-            Dim Dest As String = FileUtil.GetFullPath(Registry.GetPatientFolder(Patient.KaruteNo), "PDF\" & fname)
-            Dim Destjkl As String = FileUtil.GetFullPath(Registry.GetPatientFolder(Patient.KaruteNo), "PDF\" & Path.GetFileNameWithoutExtension(fname) & ".xml")
-            Dim DestJpg As String = FileUtil.GetFullPath(Registry.GetPatientFolder(Patient.KaruteNo), "PDF\" & Path.GetFileNameWithoutExtension(fname) & ".jpg")
-            If Not FileUtil.FileExt(Path.GetDirectoryName(Dest)) Then
+            Dim Dest As String = NFil.GetFullPath(Registry.GetPatientFolder(Patient.KaruteNo), "PDF\" & fname)
+            Dim Destjkl As String = NFil.GetFullPath(Registry.GetPatientFolder(Patient.KaruteNo), "PDF\" & Path.GetFileNameWithoutExtension(fname) & ".xml")
+            Dim DestJpg As String = NFil.GetFullPath(Registry.GetPatientFolder(Patient.KaruteNo), "PDF\" & Path.GetFileNameWithoutExtension(fname) & ".jpg")
+            If Not NFil.FileExt(Path.GetDirectoryName(Dest)) Then
                 Try
                     Directory.CreateDirectory(Path.GetDirectoryName(Dest))
                 Catch ex As Exception
@@ -514,12 +514,12 @@ Public Class WinPrint
                     If Not Registry.GetIinInfo.LightFlg Then
                         Dim agfolder As String = Functions.GetAGDataFolder(Registry, Patient.KaruteNo)
                         If agfolder <> "" Then
-                            FileUtil.FileCopy(Destjkl, FileUtil.GetFullPath(agfolder, Path.GetFileName(Destjkl)), True)
-                            FileUtil.FileCopy(Dest, FileUtil.GetFullPath(agfolder, Path.GetFileName(Dest)), False)
+                            NFil.FileCopy(Destjkl, NFil.GetFullPath(agfolder, Path.GetFileName(Destjkl)), True)
+                            NFil.FileCopy(Dest, NFil.GetFullPath(agfolder, Path.GetFileName(Dest)), False)
                             Try
                                 Dim renderer As RasterRenderer = New RasterRenderer("YOUR_REGISTRATION_NAME", "YOUR_REGISTRATION_KEY")
                                 renderer.LoadDocumentFromFile(Dest)
-                                renderer.Save(FileUtil.GetFullPath(agfolder, Path.GetFileName(DestJpg)), Bytescout.PDFRenderer.RasterImageFormat.Jpeg, 0, -1, 750)
+                                renderer.Save(NFil.GetFullPath(agfolder, Path.GetFileName(DestJpg)), Bytescout.PDFRenderer.RasterImageFormat.Jpeg, 0, -1, 750)
                             Catch ex As Exception
                             End Try
                         End If

@@ -210,7 +210,7 @@ Partial Public Class MainWindow
     ''' </summary>
     Private Sub LoadFile(ByVal f As System.IO.FileInfo)
 
-        If Not Functions.CheckLoadFileName(f) Then Return
+        If Not CheckLoadFile.CheckLoadFileName(f) Then Return
 
         Dim ThumFileName As String = Path.Combine(f.DirectoryName, "Thumbnail")
         Dim xmlFile As String = Path.Combine(f.DirectoryName, IO.Path.GetFileNameWithoutExtension(f.Name) & ".xml")
@@ -357,7 +357,7 @@ Partial Public Class MainWindow
 
         Dim fis As New List(Of System.IO.FileInfo)
         For Each f As System.IO.FileInfo In di.GetFiles("*.jpg", IO.SearchOption.AllDirectories)
-            If Functions.CheckLoadFileName(f) Then
+            If CheckLoadFile.CheckLoadFileName(f) Then
                 fis.Add(f)
             End If
         Next

@@ -604,7 +604,7 @@ Public Class WinSearch
         Dim DI As New DirectoryInfo(gr.GetPatientFolder(k.KaruteNo))
         For Each FI As FileInfo In DI.GetFiles("*.jpg", SearchOption.AllDirectories)
             Try
-                If Functions.CheckLoadFileName(FI) Then
+                If CheckLoadFile.CheckLoadFileName(FI) Then
                     ' An image is considered only when an .xml file with the same base name sits
                     ' beside it.
                     Dim XmlFName As String = Path.Combine(FI.DirectoryName, Path.GetFileNameWithoutExtension(FI.Name) & ".xml")

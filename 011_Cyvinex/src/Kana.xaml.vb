@@ -303,6 +303,11 @@ Public Class Kana
     End Sub
 
 
+    ''' <summary>The sort order buttons list the same search again in the new order.</summary>
+    Private Sub RbKana_Checked(sender As Object, e As RoutedEventArgs) Handles RbKana.Checked, RbNo.Checked
+        If IsLoaded Then MakeList()
+    End Sub
+
     ''' <summary>
     ''' Every rebuild drops the current selection. With empty search text and AllFlg False, the list
     ''' stays empty.

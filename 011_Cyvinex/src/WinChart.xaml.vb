@@ -209,13 +209,14 @@ Public Class WinChart
             Next
 
         End If
-        ' The same leading fill for pocket and bleeding values; a first exam at index 0 needs
-        ' none, and -1 means no pocket exam at all.
+        ' The same leading fill for pocket, bleeding and PISA values; a first exam at index 0
+        ' needs none, and -1 means no pocket exam at all.
         If Flg1 > 0 Then
             For j = 0 To Flg1 - 1
                 nSC(j) = nSC(Flg1)
                 SC(j) = SC(Flg1)
                 bob(j) = bob(Flg1)
+                Pisa(j) = Pisa(Flg1)
             Next
         End If
 
@@ -304,6 +305,7 @@ Public Class WinChart
         End If
         Functions.SetRegData("CHART_MAX", CmbMax.SelectedIndex, Microsoft.Win32.RegistryValueKind.DWord)
         Functions.SetRegData("CHART_LANG", CmbLang.SelectedIndex, Microsoft.Win32.RegistryValueKind.DWord)
+        Functions.SetRegData("CHART_PISA_MAX", CmbPISA.SelectedIndex, Microsoft.Win32.RegistryValueKind.DWord)
     End Sub
 
     Public Sub New()

@@ -382,7 +382,7 @@ Public Class WinKensaList
                     Grid.SetColumn(t, i)
                     Select Case i
                         Case 0
-                            t.Text = gr.GetPatientNo(L.Kensabi.ToString("yyyy/MM/dd"))
+                            t.Text = L.Kensabi.ToString("yyyy/MM/dd")
                             t.HorizontalAlignment = HorizontalAlignment.Center
                         Case 1
                             Select Case L.Mode

@@ -487,9 +487,10 @@ Public Class WinMonshin
             Call RbKitsuen2EnabledChange()
             Call RbSyukantekiInryoEnabledChange()
 
-            ' Must come after RbSyukantekiInryoEnabledChange, which empties this combo when "Yes"
-            ' is checked; in the other order the stored text would be lost.
+            ' Must come after the EnabledChange calls, which empty the combo and the text box when
+            ' "Yes" is checked; in the other order the stored text would be lost.
             Me.CmbSyukantekiInryo.Text = .SyukantekiInryoString
+            Me.tKitsuen.Text = .KitsuenString
 
             If .SuiminJikan = 0 Then
                 Me.CmbSuiminJikan.Text = ""

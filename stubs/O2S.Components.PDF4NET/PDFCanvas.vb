@@ -102,6 +102,8 @@ Namespace Graphics
 
         ''' <summary>Text wrapped to the box width and placed in the box as options.Align says.</summary>
         Public Sub DrawTextBox(text As String, font As Fonts.TrueTypeFont, brush As PDFBrush, x As Double, y As Double, w As Double, h As Double, options As Shapes.PDFTextFormatOptions)
+            ' The options as they are now: the caller may change the same object for the next box.
+            options = CType(options.MemberwiseCloneOf(), Shapes.PDFTextFormatOptions)
             Drawing.Add(Sub(g)
                             Dim f = font.ToXFont()
                             Dim lines = options.Layout(If(text, ""), w, Function(s) g.MeasureString(s, f).Width)
@@ -239,6 +241,10 @@ Namespace Graphics.Shapes
         Public Property LineSpacing As Double = 0
 
         ''' <summary>The text broken into lines no wider than width, as measure measures them.</summary>
+        Friend Function MemberwiseCloneOf() As Object
+            Return MemberwiseClone()
+        End Function
+
         Friend Function Layout(text As String, width As Double, measure As Func(Of String, Double)) As List(Of String)
             Dim lines As New List(Of String)
             For Each para In Split(text.Replace(vbCrLf, vbLf), vbLf)

@@ -1,0 +1,158 @@
+Imports System.Drawing
+Imports System.IO
+Imports Microsoft.Win32
+Imports Xunit
+
+''' <summary>The UI kit's logic that runs without WPF: chart figures, paths, indexes and pictures.</summary>
+Public Class UIHelperTests
+
+    ' A pocket exam of teeth 11 and 12 (six sites each) in the saved string form.
+    Private Shared Function Exam(BMode As PocketBloodModeEnum) As PocketItem
+        Dim pj As New PocketItem With {.PMode = PocketModeEnum.Mode6, .BMode = BMode}
+        Dim teeth = New String("0"c, 50).ToCharArray
+        teeth(10) = "1"c : teeth(11) = "1"c
+        pj.KensashiSave = New String(teeth)
+        pj.DoyoSave = New String("0"c, 50)
+        pj.TaisyukuSave = New String("0"c, 100)
+        pj.FuchakuSave = New String("0"c, 100)
+        Dim depth11 = {0, 3, 4, 5, 6, 2, 2}
+        For j = 1 To 6
+            Dim d = New String("0"c, 100).ToCharArray
+            d(20) = "0"c : d(21) = CChar(CStr(depth11(j)))
+            d(23) = "2"c
+            pj.PocketSave(j) = New String(d)
+            pj.AlSave(j) = New String("0"c, 100)
+            Dim b = New String("0"c, 50).ToCharArray
+            If j = 1 Then b(10) = "1"c
+            If j = 2 Then b(11) = "1"c
+            pj.SyuketsuSave(j) = New String(b)
+            pj.GBISave(j) = New String("0"c, 50)
+            pj.HainoSave(j) = New String("0"c, 50)
+            pj.FurcationSave(j) = New String("0"c, 50)
+        Next
+        Return pj
+    End Function
+
+    <Fact>
+    Public Sub PocketExamFiguresAreComputedFromTheSavedSites()
+        Dim KI As New KanjyaItem
+        Dim pj = Exam(PocketBloodModeEnum.PocketBloodBui)
+        PPFunction.CalcPocket(pj, KI, New BaseSettingInfo)
+        Assert.Equal(2, pj.ToothCount)
+        Assert.Equal(12, pj.AllCount)
+        Assert.Equal(2, pj.Count4)
+        Assert.Equal(1, pj.Count6)
+        Assert.Equal(17, pj.PI4)
+        Assert.Equal(8, pj.PI6)
+        Assert.Equal(0, pj.Count4ha)
+        Assert.Equal(50, pj.PI6ha)
+        Assert.Equal(2, pj.Countb)
+        Assert.Equal(17, pj.BOP)
+        Assert.Equal(2.8F, pj.PDAve)
+        Assert.Equal(17.9, pj.PISA)
+
+        ' Bleeding marked by tooth: site 1 stands for all six sites of tooth 11.
+        pj = Exam(PocketBloodModeEnum.PocketBloodHa)
+        PPFunction.CalcPocket(pj, KI, New BaseSettingInfo)
+        Assert.Equal(6, pj.Countb)
+        Assert.Equal(50, pj.BOP)
+    End Sub
+
+    <Fact>
+    Public Sub NameRuleTurnsPatientAndPictureIntoAPath()
+        Dim K As New KanjyaItem With {.KaruteNo = "201", .KanjyaMei = "山田", .Furigana = "やまだ"}
+        Dim ii As New ImageInfomation With {.ImageType = ImageTypeEnum.Dental}
+        Dim p = Functions.ChangePathFromNameRule("#KNO6#-#KMEI#\#KNOM2#\#F1#\#DATE#_#ID#_#ITYPE#", "C:\x\pic01.jpg", #1/2/2024#, "", K, ii)
+        Assert.Equal("000201-山田\2\や\20240102_pic01_Dental", p)
+        ' Characters a file name cannot hold are dropped; without a patient the tokens stay.
+        Assert.Equal("#KNO#a-b", Functions.ChangePathFromNameRule("#KNO#<a>-b?", "", Nothing, "x"))
+    End Sub
+
+    <Fact>
+    Public Sub PictureIndexListsPatientPicturesAndForgetsRemovedOnes()
+        Using base As New TestBase()
+            Dim gr As New GlobalRegistry(False, True)
+            Dim pat = gr.GetPatientFolder("123")
+            For Each d In {"DE", "Clinical", "TrashBox"}
+                Directory.CreateDirectory(Path.Combine(pat, d))
+                GlobalRegistry.NXmlClass.SaveXmlClass(Path.Combine(pat, d, "a.xml"), New ImageInfomation With {.ID = d}, GetType(ImageInfomation))
+            Next
+            Assert.True(Functions.CreateCacheList("123", gr))
+            Dim PL As List(Of ImageInfomation) = GlobalRegistry.NXmlClass.LoadXmlClass(Path.Combine(pat, "PL.xml"), GetType(List(Of ImageInfomation)))
+            Assert.Equal({"DE"}, PL.Select(Function(c) c.ID).ToArray)
+
+            Assert.True(Functions.DeleteChacheList("123", Path.Combine(pat, "DE", "a.xml"), gr))
+            PL = GlobalRegistry.NXmlClass.LoadXmlClass(Path.Combine(pat, "PL.xml"), GetType(List(Of ImageInfomation)))
+            Assert.Empty(PL)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub BackupCheckWantsABackupOfTheLastSixDays()
+        Using base As New TestBase()
+            Dim gr As New GlobalRegistry(False, True)
+            Dim BS As New BaseSettingInfo
+            Assert.False(Functions.CheckBackupStatus(gr, BS))
+            Directory.CreateDirectory(Path.Combine(base.Folder, "LOG"))
+            Dim f = Path.Combine(base.Folder, "LOG", "LastBackup.txt")
+            File.WriteAllText(f, Today.AddDays(-6).ToString("yyyy/MM/dd"))
+            Assert.True(Functions.CheckBackupStatus(gr, BS))
+            File.WriteAllText(f, Today.AddDays(-7).ToString("yyyy/MM/dd"))
+            Assert.False(Functions.CheckBackupStatus(gr, BS))
+            BS.NotCheckBackup = True
+            Assert.True(Functions.CheckBackupStatus(gr, BS))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MyPageFolderFollowsTheViewersNumberingRule()
+        Using base As New TestBase()
+            File.WriteAllText(Path.Combine(base.Folder, "Common.xml"), "<CommonSettingItem><Patientrool>9</Patientrool></CommonSettingItem>")
+            Using key = Registry.LocalMachine.CreateSubKey("SOFTWARE\WOW6432Node\Cyvinex\YView")
+                key.SetValue("BaseFolder", base.Folder)
+            End Using
+            Try
+                Assert.Equal(Path.Combine(base.Folder, "000000123", "PDF"), Functions.GetAGDataFolder(Nothing, "123"))
+            Finally
+                Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\WOW6432Node\Cyvinex\YView")
+            End Try
+            Assert.Equal("", Functions.GetAGDataFolder(Nothing, "123"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PicturePickersSkipThumbnailsTrashAndUnrecordedCharts()
+        Using base As New TestBase()
+            Dim Pic = Function(rel As String)
+                          Dim f = Path.Combine(base.Folder, rel)
+                          Directory.CreateDirectory(Path.GetDirectoryName(f))
+                          File.WriteAllText(f, "")
+                          Return New FileInfo(f)
+                      End Function
+            Assert.True(CheckLoadFile.CheckLoadFileName(Pic("1/DE/a.jpg")))
+            Assert.False(CheckLoadFile.CheckLoadFileName(Pic("1/DE/Thumbnail/a.jpg")))
+            Assert.False(CheckLoadFile.CheckLoadFileName(Pic("1/TrashBox/old/a.jpg")))
+            Assert.False(CheckLoadFile.CheckLoadFileName(Pic("1/CP/PLAQUE20240101.jpg")))
+            Pic("1/CP/PLAQUE20240101.xml")
+            Assert.True(CheckLoadFile.CheckLoadFileName(New FileInfo(Path.Combine(base.Folder, "1/CP/PLAQUE20240101.jpg"))))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub BrightnessContrastAndResizeWorkOnTheImage()
+        Using bmp As New Bitmap(10, 10)
+            Using g = Graphics.FromImage(bmp)
+                g.Clear(Color.FromArgb(100, 100, 100))
+            End Using
+            Using b As Bitmap = ImageOperation.Brightness(bmp, 51), flat As Bitmap = ImageOperation.Contrast(bmp, -100),
+                  strong As Bitmap = ImageOperation.Contrast(bmp, 100), small As Bitmap = ImageOperation.Resize(bmp, 5, 0)
+                Assert.InRange(CInt(b.GetPixel(3, 3).R), 150, 152)
+                Assert.InRange(CInt(flat.GetPixel(3, 3).R), 127, 128)
+                Assert.InRange(CInt(strong.GetPixel(3, 3).R), 72, 73)
+                Assert.Equal(New Size(5, 5), small.Size)
+            End Using
+            Assert.Equal(100, bmp.GetPixel(3, 3).R)
+            Assert.Null(ImageOperation.Resize(bmp, 10, 0))
+        End Using
+    End Sub
+End Class

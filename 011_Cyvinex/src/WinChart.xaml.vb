@@ -477,6 +477,7 @@ Public Class WinChart
                 WD.gr = gr
                 WD.BS = BS
                 WD.UI = UI
+                WD.IInfo = gr.GetIinInfo()
 
                 WD.PdfV.LoadFile(pdffn)
                 WD.ShowDialog()

@@ -155,4 +155,28 @@ Public Class UIHelperTests
             Assert.Null(ImageOperation.Resize(bmp, 10, 0))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub ChartLayoutIsFilledIntoAPdf()
+        Using base As New TestBase()
+            Dim gr As New GlobalRegistry(False, True)
+            Dim KI As New KanjyaItem With {.KaruteNo = "5", .KanjyaMei = "山田"}
+            Dim cp = Path.Combine(gr.GetPatientFolder("5"), "CP")
+            Directory.CreateDirectory(cp)
+            Using bmp As New Bitmap(40, 20)
+                bmp.Save(Path.Combine(cp, "DIAG20240301.jpg"), Imaging.ImageFormat.Jpeg)
+            End Using
+            Dim MP As New MakePDF(gr, New BaseSettingInfo) With {.KI = KI, .Title = "報告", .Date1 = #3/1/2024#,
+                .Diag1 = New DiagItem With {.Kensabi = #3/1/2024#, .TantoIshi = "佐藤"}}
+            MP.Filename = Path.Combine(base.Folder, "out", "a.pdf")
+            Assert.False(MP.MakePDF(""))
+            Assert.NotEqual("", MP.LastError)
+
+            MP.PP = New PPPrint With {.Diag1 = New PictureRectange(10, 10, 200, 100),
+                .Others = New List(Of BikoPositionItem) From {New BikoPositionItem With {.StringFormat = "#KNO# #KMEI# #TITLE# #DATE#", .FontSize = 12, .Color = "#000000", .Print = New PictureRectange(10, 120, 300, 40)}}}
+            Assert.True(MP.MakePDF(""), MP.LastError)
+            Assert.StartsWith("%PDF", File.ReadAllText(MP.Filename).Substring(0, 4))
+            Assert.Equal("5 山田 報告 2024/03/01 佐藤", MP.FillText("#KNO# #KMEI# #TITLE# #DATE1# #TANTO1#"))
+        End Using
+    End Sub
 End Class

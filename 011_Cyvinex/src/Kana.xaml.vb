@@ -122,7 +122,7 @@ Public Class Kana
                 End If
             End If
         Next
-        Threading.Tasks.Parallel.ForEach(flgNo, Sub(ss)
+        Parallel.ForEach(flgNo, Sub(ss)
                                                     ' A folder is indexed only when GetPatientNo returns
                                                     ' its name unchanged.
                                                     If ss = gr.GetPatientNo(ss) Then
@@ -302,6 +302,11 @@ Public Class Kana
         MakeList()
     End Sub
 
+
+    ''' <summary>The sort order buttons list the same search again in the new order.</summary>
+    Private Sub RbKana_Checked(sender As Object, e As RoutedEventArgs) Handles RbKana.Checked, RbNo.Checked
+        If IsLoaded Then MakeList()
+    End Sub
 
     ''' <summary>
     ''' Every rebuild drops the current selection. With empty search text and AllFlg False, the list

@@ -57,6 +57,10 @@ Module Module1
 
                 ' v.xml lists the upgrade steps as OldVersion/NewVersion pairs.
                 Dim VersionList As List(Of VersionItem) = CType(NXmlClass.LoadXmlClass(NFil.GetFullPath(DCFFolder, "master\v.xml"), GetType(List(Of VersionItem))), List(Of VersionItem))
+                If VersionList Is Nothing Then
+                    Call DCFError()
+                    Exit Sub
+                End If
 
 
                 ' Each pass applies one step from v.xml: the entry whose OldVersion equals the
@@ -95,7 +99,7 @@ Module Module1
                         Exit Sub
                     End If
                     Dim Src As String = NFil.GetFullPath(DCFFolder, "Master\dSys\" & newver.ToString("0.00") & "\Sys")
-                    Des = Environment.GetFolderPath(Environment.SpecialFolder.System)
+                    Des = CType(RegDE.GetValue("SystemFolder", Environment.GetFolderPath(Environment.SpecialFolder.System)), String)
                     If Not CheckFolder(Src, Des) Then
                         Exit Sub
                     End If
@@ -109,6 +113,10 @@ Module Module1
                     ' This is written only after all three folders succeed. A step that fails
                     ' exits above without it, so the next run retries the same step.
                     RegDE.SetValue("Version", newver.ToString("0.00"), RegistryValueKind.String)
+                    ' A step to its own version is applied once.
+                    If newver = appver Then
+                        Exit Do
+                    End If
                 Loop
 
                 If RegDE.GetValue("PRINT_ENGINE", 1) = 0 Then
@@ -119,14 +127,17 @@ Module Module1
                 Call CallRegeDll()
 
                 RegDE.Close()
-                ' If no step matched on the first pass, newver is still 0 and the screen shows
-                ' "0.00".
-                Call Complete(newver)
+                ' appver holds the version stored by the last step, or the current one when no
+                ' step matched.
+                Call Complete(appver)
 
 
                 Process.Start(System.IO.Path.Combine(appPath, "DSet.exe"))
             End Using
 
+        Catch ex As Exception When TypeOf ex Is UnauthorizedAccessException OrElse TypeOf ex Is Security.SecurityException
+            ' The machine-wide settings can be written only by an administrator.
+            Call NoAdminError()
         Catch ex As Exception
             ' Any exception ends the run here without launching DSet.exe.
             Call ExceptionError(ex.Message.ToString)
@@ -152,9 +163,9 @@ Module Module1
         End If
 
         Dim di As System.IO.DirectoryInfo = New System.IO.DirectoryInfo(Src)
-        ' The relative path is taken by stripping Src & "\". For example, Src "X\Sys" and file
-        ' "X\Sys\a\b.dll" give Des\a\b.dll.
-        Dim fp As String = Src & "\"
+        ' The relative path is taken by stripping the folder's full name and a separator, written
+        ' as the file names are. For example, Src "X\Sys" and file "X\Sys\a\b.dll" give Des\a\b.dll.
+        Dim fp As String = di.FullName & IO.Path.DirectorySeparatorChar
         For Each fileInfo As System.IO.FileInfo In di.GetFiles("*.*", System.IO.SearchOption.AllDirectories)
             Dim fn As String = Replace(fileInfo.FullName, fp, "")
             Dim dfn As String = NFil.GetFullPath(Des, fn)
@@ -350,20 +361,3 @@ Module Module1
     End Sub
 
 End Module
-''' <summary>
-''' One upgrade step read from v.xml. The parameterless constructor is needed for XML
-''' deserialization.
-''' </summary>
-Public Class VersionItem
-    Public Sub New()
-
-    End Sub
-    Public Sub New(ByVal O As Single, ByVal N As Single)
-        OldVersion = O
-        NewVersion = N
-    End Sub
-    <System.Xml.Serialization.XmlAttribute> _
-    Public OldVersion As Single
-    <System.Xml.Serialization.XmlAttribute> _
-    Public NewVersion As Single
-End Class

@@ -47,10 +47,14 @@ Module ModMain
         regsvr32 = Path.Combine(system, "regsvr32.exe")
 
         For Each file As String In fileList
-            ' Shell does not wait here, so every regsvr32 runs at once and Main can return before
-            ' any finishes. /u unregisters and /s hides its dialogs; the return value is ignored,
-            ' so a missing or failing library is never reported.
-            Shell(regsvr32 & " /u /s """ & Path.Combine(system, file) & """", AppWinStyle.MinimizedFocus)
+            ' Each regsvr32 is waited for, one after another, and a library that it could not
+            ' unregister is reported. /u unregisters and /s hides its dialogs.
+            Using p As Process = Process.Start(New ProcessStartInfo(regsvr32, "/u /s """ & Path.Combine(system, file) & """") With {.UseShellExecute = False})
+                p.WaitForExit()
+                If p.ExitCode <> 0 Then
+                    Console.WriteLine(file & " の登録を解除できませんでした (regsvr32 " & p.ExitCode & ")")
+                End If
+            End Using
         Next
     End Sub
 End Module

@@ -298,6 +298,12 @@ namespace Cyvinex
 					}
 				}
 			}
+			else
+			{
+				// A path that does not exist or holds no Iin.xml is refused with the same message
+				// as in CmdFolder_Click.
+				System.Windows.Forms.MessageBox.Show("達人プラスデータフォルダではありません");
+			}
 		}
 		
 		private void CmdFolder_Click(object sender, EventArgs e)

@@ -9,5 +9,12 @@ namespace Cyvinex.My {
     
     [GeneratedCode("MyTemplate", "10.0.0.0")]
     internal class MyApplication : global::Microsoft.VisualBasic.ApplicationServices.WindowsFormsApplicationBase {
+        /// <summary>
+        /// Starts the program on its one form, the default instance of FrmMain.
+        /// </summary>
+        [global::System.STAThread]
+        internal static void Main() {
+            Application.Run(MyProject.Forms.FrmMain);
+        }
     }
 }

@@ -36,6 +36,17 @@ Module ModMain
             Environment.Exit(0)
         End If
 
+        basefolder = gr.BaseFolder
+        If basefolder = "" Then
+            SetLog(1)
+            Environment.Exit(1)
+        End If
+
+        If NFol.FolderExt(basefolder) = False Then
+            SetLog(2)
+            Environment.Exit(2)
+        End If
+
         'アカウントをレジストリから取得
         password = gr.regkey.GetValue("CLOUD_BACKUP_CHK_NO", "")
         account = gr.regkey.GetValue("CLOUD_BACKUP_SUPPORT_NO", "")
@@ -70,7 +81,7 @@ Module ModMain
 
         'URL取得
         WebUrl = GlobalRegistry.NXmlClass.LoadXmlClass(NFil.GetFullPath(
-               IO.Path.GetDirectoryName((Process.GetCurrentProcess().MainModule.FileName)),
+               My.Application.Info.DirectoryPath,
                "Url.xml"), GetType(UrlItem))
         If WebUrl Is Nothing Then
             SetLog(10)
@@ -104,17 +115,6 @@ Module ModMain
                     End If
                 Next
             End If
-        End If
-
-        basefolder = gr.BaseFolder
-        If basefolder = "" Then
-            SetLog(1)
-            Environment.Exit(1)
-        End If
-
-        If NFol.FolderExt(basefolder) = False Then
-            SetLog(2)
-            Environment.Exit(2)
         End If
 
         ' An explicit list skips both the folder scan and the log scan. If every token was
@@ -168,9 +168,9 @@ Module ModMain
         Try
             '帰ってくるデータはアップするデータストレージ
 
-            Dim _bin As New System.ServiceModel.Channels.CustomBinding()
-            _bin.Elements.Add(New System.ServiceModel.Channels.BinaryMessageEncodingBindingElement())
-            _bin.Elements.Add(New System.ServiceModel.Channels.HttpsTransportBindingElement())
+            ' Plain SOAP over HTTP(S), which Mono's WCF client speaks; the scheme of the Url.xml address
+            ' decides whether the transport is secured.
+            Dim _bin As New BasicHttpBinding(If(WebUrl.ServerHttpsUrl.StartsWith("https:"), BasicHttpSecurityMode.Transport, BasicHttpSecurityMode.None))
 
             Dim NCl As New Ref.It6wappClient(_bin, New EndpointAddress(WebUrl.ServerHttpsUrl))
             ' The service returns the storage account name and key for this account. A null result
@@ -254,14 +254,14 @@ Module ModMain
                 permissions.PublicAccess = BlobContainerPublicAccessType.Off
                 freportContainer.SetPermissions(permissions)
 
-                Dim CUDir As New System.IO.DirectoryInfo(NFil.GetFullPath(basefolder, tableName))
+                Dim CUDir As New System.IO.DirectoryInfo(NFil.GetFullPath(basefolder, "Master"))
 
                 ' Row keys are made by removing this prefix from each file path, so it must match
-                ' the folder enumerated above; the trailing "\" keeps the key free of a leading
+                ' the folder enumerated above; the trailing separator keeps the key free of a leading
                 ' separator.
-                Dim subString = NFil.GetFullPath(gr.GetBaseFolder, tableName)
-                If Right(subString, 1) <> "\" Then
-                    subString = subString & "\"
+                Dim subString = NFil.GetFullPath(gr.GetBaseFolder, "Master")
+                If Right(subString, 1) <> IO.Path.DirectorySeparatorChar Then
+                    subString = subString & IO.Path.DirectorySeparatorChar
                 End If
 
                 If CloudTable.Exists Then
@@ -284,7 +284,7 @@ Module ModMain
                             ' Table row keys may not contain "\", so separators become ":". For
                             ' example, "sub\a.xml" is stored as "sub:a.xml", and the blob uses the
                             ' same name.
-                            Dim subName = Replace((Replace(fi.FullName, subString, "")), "\", ":")
+                            Dim subName = Replace((Replace(fi.FullName, subString, "")), IO.Path.DirectorySeparatorChar, ":")
                             Dim r1 As TableResult = Nothing
                             r1 = CloudTable.Execute(TableOperation.Retrieve(Of FileEntity)(tableName, subName))
                             Dim fillValue As FileEntity = Nothing
@@ -301,7 +301,7 @@ Module ModMain
                                 fillValue.LastUpDate = Today.ToUniversalTime
                                 isUpload = True
                                 insertFlg = True
-                            ElseIf fillValue.MD5 = md5result Then
+                            ElseIf fillValue.Purge = True Or fillValue.MD5 = md5result Then
                                 'MD5が一致するチェック
                                 isUpload = False
                             Else
@@ -402,7 +402,7 @@ Module ModMain
                             ' Reverses the row key encoding to rebuild the local path. Only
                             ' entries whose local file is gone lose their blob and entity.
                             Dim subString = Replace(x.RowKey, ":", "\")
-                            filename = NFil.GetFullPath(gr.GetBaseFolder, "master\" & subString)
+                            filename = NFil.GetFullPath(gr.GetBaseFolder, "Master\" & subString)
                             If NFil.FileExt(filename) = False Then
                                 Dim blockBlob1 As CloudBlockBlob = fblobContainer.GetBlockBlobReference(x.RowKey)
                                 blockBlob1.DeleteIfExists()
@@ -454,8 +454,8 @@ Module ModMain
                     Dim patientnum As Long = CType(x, Long)
                     Dim tableName = CType(patientnum, String)
                     Dim basename = gr.GetPatientFolder(x)
-                    If Right(basename, 1) <> "\" Then
-                        basename = basename & "\"
+                    If Right(basename, 1) <> IO.Path.DirectorySeparatorChar Then
+                        basename = basename & IO.Path.DirectorySeparatorChar
                     End If
 
                     'カルテごとのテーブルを取っておく
@@ -532,7 +532,7 @@ Module ModMain
                                     End Using
 
 
-                                    Dim subName = Replace((Replace(fi.FullName, basename, "")), "\", ":")
+                                    Dim subName = Replace((Replace(fi.FullName, basename, "")), IO.Path.DirectorySeparatorChar, ":")
                                     isUpload = True
                                     Dim insertFlg = True
                                     Dim r1 As TableResult = Nothing
@@ -609,12 +609,15 @@ Module ModMain
             Next
 
 
-            ' This waits only until each task has finished, whether it succeeded or faulted; task
-            ' results are not inspected.
+            ' Waits until each task has finished; a failed table write counts as an upload error.
             For Each t As Task In tasklist
                 While t.IsCompleted = False
                     Threading.Thread.Sleep(100)
                 End While
+                If t.IsFaulted Then
+                    ErrorFlg = True
+                    SW.WriteLine(Now.ToString("yyyy/MM/dd HH:mm:ss") & "  " & Replace(t.Exception.InnerException.Message, vbCrLf, ""))
+                End If
             Next
             SW.Flush()
             SW.Close()
@@ -638,6 +641,9 @@ Module ModMain
                 sw.Flush()
                 sw.Close()
             End Using
+            ' Ends like the other outcomes: Mono aborts the storage client's timer thread when Main
+            ' just returns, which can turn exit code 0 into 1.
+            Environment.Exit(0)
         End If
     End Sub
 

@@ -103,19 +103,16 @@ Public Class Ncrypt
         ' A wrong key or IV usually fails on the padding at the last read and returns False. The
         ' output file has already been created by then.
         Try
-            Using des As New TripleDESCryptoServiceProvider()
+            ' The files are closed on every way out, a wrong key too, so the crypto file can be replaced.
+            Using des As New TripleDESCryptoServiceProvider(), inFs As New FileStream(CryptoFileName, FileMode.Open, FileAccess.Read), outFs As New FileStream(OutputFileName, FileMode.Create, FileAccess.Write)
                 '共有キーと初期化ベクタを設定
                 des.Key = Key
                 des.IV = IV
 
-                '暗号化されたファイルを読み込むFileStreamを作成
-                Dim inFs As New FileStream(CryptoFileName, FileMode.Open, FileAccess.Read)
                 '対称暗号化オブジェクトの作成
                 Dim decStream As ICryptoTransform = des.CreateDecryptor
                 '読み込み用CryptoStreamの作成
                 Dim cs As New CryptoStream(inFs, decStream, CryptoStreamMode.Read)
-                '書き込むためのFileStreamオブジェクトの作成
-                Dim outFs As New FileStream(OutputFileName, FileMode.Create, FileAccess.Write)
                 Dim sr As New StreamReader(cs)
 
                 'データを読み込む

@@ -377,84 +377,86 @@ Public Class FrmMain
         End If
     End Sub
     Private Sub CheckLicense(File As String)
-        Dim z As New Ionic.Zip.ZipFile(File)
-        z.Password = "t6resultfile"
-        If NFil.FileCopy(NFil.GetFullPath(gr.GetBaseFolder(), "i.xml"), NFil.GetFullPath(gr.GetBaseFolder(), "i2.xml"), False) = False Then
-            MessageBox.Show("予期せぬエラーが発生しました（iエラー）")
-            Exit Sub
-        End If
-
-        If NFil.FileCopy(NFil.GetFullPath(gr.GetBaseFolder(), "k.xml"), NFil.GetFullPath(gr.GetBaseFolder(), "k2.xml"), False) = False Then
-            MessageBox.Show("予期せぬエラーが発生しました（iエラー）")
-            Exit Sub
-        End If
-
-        If NFil.FileCopy(NFil.GetFullPath(gr.GetBaseFolder(), "Iin.xml"), NFil.GetFullPath(gr.GetBaseFolder(), "Iin2.xml"), False) = False Then
-            MessageBox.Show("予期せぬエラーが発生しました（iiエラー）")
-            Exit Sub
-        End If
-
-
-        Dim cIInfo As IINInfo
-        cIInfo = gr.GetIinInfo
-
-        For Each e As Ionic.Zip.ZipEntry In z.Entries
-            If e.FileName = "i.xml" Then
-                NFil.FileDelete(NFil.GetFullPath(gr.GetBaseFolder(), "i.xml"))
-                e.Extract(gr.GetBaseFolder(), Ionic.Zip.ExtractExistingFileAction.OverwriteSilently)
+        Using z As New Ionic.Zip.ZipFile(File)
+            z.Password = "t6resultfile"
+            If NFil.FileCopy(NFil.GetFullPath(gr.GetBaseFolder(), "i.xml"), NFil.GetFullPath(gr.GetBaseFolder(), "i2.xml"), False) = False Then
+                MessageBox.Show("予期せぬエラーが発生しました（iエラー）")
+                Exit Sub
             End If
-            If e.FileName = "k.xml" Then
-                NFil.FileDelete(NFil.GetFullPath(gr.GetBaseFolder(), "k.xml"))
-                e.Extract(gr.GetBaseFolder(), Ionic.Zip.ExtractExistingFileAction.OverwriteSilently)
-            End If
-        Next
 
-        For Each e As Ionic.Zip.ZipEntry In z.Entries
-            If e.FileName = "Iin.xml" Then
-                If NFil.FileDelete(NFil.GetFullPath(gr.GetBaseFolder(), "Iin.xml")) Then
+            If NFil.FileCopy(NFil.GetFullPath(gr.GetBaseFolder(), "k.xml"), NFil.GetFullPath(gr.GetBaseFolder(), "k2.xml"), False) = False Then
+                MessageBox.Show("予期せぬエラーが発生しました（iエラー）")
+                Exit Sub
+            End If
+
+            If NFil.FileCopy(NFil.GetFullPath(gr.GetBaseFolder(), "Iin.xml"), NFil.GetFullPath(gr.GetBaseFolder(), "Iin2.xml"), False) = False Then
+                MessageBox.Show("予期せぬエラーが発生しました（iiエラー）")
+                Exit Sub
+            End If
+
+
+            Dim cIInfo As IINInfo
+            cIInfo = gr.GetIinInfo
+
+            For Each e As Ionic.Zip.ZipEntry In z.Entries
+                If e.FileName = "i.xml" Then
+                    NFil.FileDelete(NFil.GetFullPath(gr.GetBaseFolder(), "i.xml"))
                     e.Extract(gr.GetBaseFolder(), Ionic.Zip.ExtractExistingFileAction.OverwriteSilently)
-                    If NFil.FileExt(NFil.GetFullPath(gr.GetBaseFolder(), "Iin.xml")) = True Then
-                        Dim nIInfo As IINInfo
-                        nIInfo = gr.GetIinInfo
+                End If
+                If e.FileName = "k.xml" Then
+                    NFil.FileDelete(NFil.GetFullPath(gr.GetBaseFolder(), "k.xml"))
+                    e.Extract(gr.GetBaseFolder(), Ionic.Zip.ExtractExistingFileAction.OverwriteSilently)
+                End If
+            Next
 
-                        If cIInfo.TEL = nIInfo.TEL And cIInfo.PID = nIInfo.PID And cIInfo.Name = nIInfo.Name Then
-                            nIInfo.Other1 = cIInfo.Other1
-                            nIInfo.Other2 = cIInfo.Other2
-                            nIInfo.J1 = cIInfo.J1
-                            nIInfo.J2 = cIInfo.J2
-                            nIInfo.Mail = cIInfo.Mail
-                            nIInfo.FAX = cIInfo.FAX
-                            nIInfo.Trial = False
-                            nIInfo.URL = cIInfo.URL
-                            nIInfo.ZIP = cIInfo.ZIP
-                            If gr.SetIinInfo(nIInfo) Then
-                                MessageBox.Show("ライセンスファイルの登録が完了しました。")
-                                If IO.File.Exists(IO.Path.Combine(gr.GetBaseFolder, "BS.xml")) = False Then
-                                    MessageBox.Show("引き続き各種設定を行ってください")
-                                    Shell(IO.Path.Combine(gr.GetApplicationFolder, "DSet.exe"), AppWinStyle.NormalFocus)
+            For Each e As Ionic.Zip.ZipEntry In z.Entries
+                If e.FileName = "Iin.xml" Then
+                    If NFil.FileDelete(NFil.GetFullPath(gr.GetBaseFolder(), "Iin.xml")) Then
+                        e.Extract(gr.GetBaseFolder(), Ionic.Zip.ExtractExistingFileAction.OverwriteSilently)
+                        If NFil.FileExt(NFil.GetFullPath(gr.GetBaseFolder(), "Iin.xml")) = True Then
+                            Dim nIInfo As IINInfo
+                            nIInfo = gr.GetIinInfo
+
+                            If nIInfo IsNot Nothing AndAlso (cIInfo.TEL = nIInfo.TEL And cIInfo.PID = nIInfo.PID And cIInfo.Name = nIInfo.Name) Then
+                                nIInfo.Other1 = cIInfo.Other1
+                                nIInfo.Other2 = cIInfo.Other2
+                                nIInfo.J1 = cIInfo.J1
+                                nIInfo.J2 = cIInfo.J2
+                                nIInfo.Mail = cIInfo.Mail
+                                nIInfo.FAX = cIInfo.FAX
+                                nIInfo.Trial = False
+                                nIInfo.URL = cIInfo.URL
+                                nIInfo.ZIP = cIInfo.ZIP
+                                If gr.SetIinInfo(nIInfo) Then
+                                    MessageBox.Show("ライセンスファイルの登録が完了しました。")
+                                    If IO.File.Exists(IO.Path.Combine(gr.GetBaseFolder, "BS.xml")) = False Then
+                                        MessageBox.Show("引き続き各種設定を行ってください")
+                                        Shell(IO.Path.Combine(gr.GetApplicationFolder, "DSet.exe"), AppWinStyle.NormalFocus)
+                                    End If
+                                    EndFlg = True
+                                    Me.Close()
+                                    Exit Sub
+                                Else
+                                    MessageBox.Show("予期せぬエラーが発生しました（医院情報保存エラー）")
+                                    Call LicenseRecovery()
                                 End If
-                                EndFlg = True
-                                Me.Close()
-                                Exit Sub
                             Else
-                                MessageBox.Show("予期せぬエラーが発生しました（医院情報保存エラー）")
+                                MessageBox.Show("ライセンスファイルが正しくありません")
                                 Call LicenseRecovery()
                             End If
                         Else
-                            MessageBox.Show("ライセンスファイルが正しくありません")
+                            MessageBox.Show("予期せぬエラーが発生しました（解凍エラー）")
                             Call LicenseRecovery()
                         End If
                     Else
-                        MessageBox.Show("予期せぬエラーが発生しました（解凍エラー）")
+                        MessageBox.Show("予期せぬエラーが発生しました（削除エラー）")
                         Call LicenseRecovery()
                     End If
-                Else
-                    MessageBox.Show("予期せぬエラーが発生しました（削除エラー）")
-                    Call LicenseRecovery()
+                    Exit For
                 End If
-                Exit For
-            End If
-        Next
+            Next
+            If z("Iin.xml") Is Nothing Then Call LicenseRecovery()
+        End Using
         MessageBox.Show("ライセンスファイルの登録に失敗しました")
     End Sub
     Private Sub LicenseRecovery()
@@ -506,8 +508,8 @@ Public Class FrmMain
         sI = System.Convert.ToBase64String(i)
 
         Str = Str & "https://plus.cyvinex.example/regist/?"
-        Str = Str & "k=" & System.Web.HttpUtility.UrlEncode(k) & "&"
-        Str = Str & "i=" & System.Web.HttpUtility.UrlEncode(i) & "&"
+        Str = Str & "k=" & System.Web.HttpUtility.UrlEncode(ssk) & "&"
+        Str = Str & "i=" & System.Web.HttpUtility.UrlEncode(sI) & "&"
         Str = Str & "p=" & System.Web.HttpUtility.UrlEncode(System.Text.Encoding.Convert(System.Text.Encoding.Unicode, System.Text.Encoding.UTF8, System.Text.Encoding.Unicode.GetBytes(IInfo.PID))) & "&"
         Str = Str & "t=" & System.Web.HttpUtility.UrlEncode(System.Text.Encoding.Convert(System.Text.Encoding.Unicode, System.Text.Encoding.UTF8, System.Text.Encoding.Unicode.GetBytes(IInfo.TEL))) & "&"
         Str = Str & "n=" & System.Web.HttpUtility.UrlEncode(System.Text.Encoding.Convert(System.Text.Encoding.Unicode, System.Text.Encoding.UTF8, System.Text.Encoding.Unicode.GetBytes(IInfo.Name)))
@@ -533,9 +535,9 @@ Public Class FrmMain
     End Sub
 
     Private Sub CmdCode_Click(sender As System.Object, e As System.EventArgs) Handles CmdCode.Click
-        Dim codea As String = t1.Text & t2.Text & t3.Text & t4.Text
+        Dim codea As String = Replace(Replace(t1.Text & t2.Text & t3.Text & t4.Text, "-", ""), " ", "")
 
-        If codea.Length <> 16 Then
+        If codea.Length <> 16 OrElse Not codea.All(AddressOf Uri.IsHexDigit) Then
             MessageBox.Show("コードが正しくありません", "", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Exit Sub
         End If

@@ -74,8 +74,8 @@ Public Class Form1
         Dim BaseDate As DateTime
 
         '数字の列を取り込む
-        Dim workstr1 As String = t1.Text + t2.Text + t3.Text + t4.Text
-        If workstr1.Length <> 16 Then
+        Dim workstr1 As String = Replace(Replace(t1.Text + t2.Text + t3.Text + t4.Text, "-", ""), " ", "")
+        If workstr1.Length <> 16 OrElse Not workstr1.All(AddressOf Uri.IsHexDigit) Then
             System.Windows.Forms.MessageBox.Show("コードが正しくありません", "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
             Return
         End If

@@ -3,8 +3,9 @@ Imports System.Windows.Forms
 
 ''' <summary>
 ''' Answers, while a click runs, the dialogs that it opens: a message box with its OK or Yes button,
-''' an input box with the next of Inputs, a FrmLog by closing it (one shown without waiting is read
-''' when the dialogs end). Seen keeps each message, input prompt and log text in the order they came.
+''' an input box with the next of Inputs, a file dialog with its accept button (taking the file name
+''' set on it before it opened), a FrmLog by closing it (one shown without waiting is read when the
+''' dialogs end). Seen keeps each message, input prompt and log text in the order they came.
 ''' </summary>
 Public Class Dialogs
     Implements IDisposable
@@ -29,9 +30,12 @@ Public Class Dialogs
                 Continue For
             ElseIf Message IsNot Nothing Then
                 Seen.Add(CStr(Message.GetValue(f)))
-            Else
+            ElseIf Inputs.Count > 0 Then
                 Seen.Add(f.Controls.OfType(Of Label).First.Text)
                 f.Controls.OfType(Of TextBox).First.Text = Inputs.Dequeue
+            Else
+                f.AcceptButton.PerformClick()
+                Continue For
             End If
             f.Controls.OfType(Of Button).First(Function(b) b.Text = "OK" OrElse b.Text = "Yes").PerformClick()
         Next

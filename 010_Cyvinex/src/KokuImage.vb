@@ -1167,7 +1167,7 @@ Public Class KokuImage
                     If PocketTaisyukuMode = True Then
                         ' Whole-tooth marking uses the largest of the three site values. For
                         ' example, sites (1, 2, 0) draw with pen 2.
-                        If PocketMode = 1 Or PocketBMode = PocketBloodModeEnum.All Then
+                        If PocketMode = 1 Or PocketBMode = PocketBloodModeEnum.PocketBloodHa Then
                             If Syuketsu(sNo, 1) > 0 Or Syuketsu(sNo, 2) > 0 Or Syuketsu(sNo, 3) > 0 Then
                                 Dim sp As Integer = Syuketsu(sNo, 1)
                                 If Syuketsu(sNo, 2) > sp Then
@@ -1229,7 +1229,7 @@ Public Class KokuImage
                             Next
                         End If
                     Else
-                        If PocketMode = 1 Or PocketBMode = PocketBloodModeEnum.All Then
+                        If PocketMode = 1 Or PocketBMode = PocketBloodModeEnum.PocketBloodHa Then
                             If Syuketsu(sNo, 1) > 0 Or Syuketsu(sNo, 2) > 0 Or Syuketsu(sNo, 3) > 0 Then
                                 Dim sp As Integer = Syuketsu(sNo, 1)
                                 If Syuketsu(sNo, 2) > sp Then

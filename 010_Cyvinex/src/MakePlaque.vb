@@ -89,7 +89,7 @@ Public Class MakePlaque
         Using G As New RasterImageGdiPlusGraphicsContainer(RI)
             Const MaxGridStr As Integer = 4
             ' The label size scales with the unit, so a unit of 200 gives about 33 points.
-            Dim gFont As New Drawing.Font("Meiryo", CSng(UnitSize / 6))
+            Dim gFont As New System.Drawing.Font("Meiryo", CSng(UnitSize / 6))
             With G.Graphics
                 Dim P As New System.Drawing.Pen(Brushes.Black, 1)
                 Dim BP As New System.Drawing.Pen(Brushes.Gray, 1)

@@ -37,7 +37,7 @@ Public Class MakePocket
     Public Property BColor As New System.Drawing.SolidBrush(ColorTranslator.FromHtml("#87DEDE"))
     Public Property RColor As New System.Drawing.SolidBrush(ColorTranslator.FromHtml("#FF6666"))
     Public Property BlackColor As System.Drawing.SolidBrush = Brushes.Black
-    Public Property RedColor As System.Drawing.SolidBrush = Brushes.Black
+    Public Property RedColor As System.Drawing.SolidBrush = Brushes.Red
 
     Public Property ZeroPrintFlg As Boolean = True
     Public Property PocketHikakuKbn As Integer = 0
@@ -58,6 +58,9 @@ Public Class MakePocket
         Furcation
         Doyo
         Al
+        SC
+        MainX
+        Bunkatsu
     End Enum
 
     Dim _SyosaiText As String
@@ -105,11 +108,11 @@ Public Class MakePocket
 
         ' Picks the widest even cell width, from 60 down to 20, whose chart fits inside TW. The
         ' chart is 49 cells wide: two halves of 8 teeth x 3 cells, plus a one-cell gap. From that
-        ' are taken the pixels saved where tooth borders overlap: 7 in general, and 16 for the C
-        ' layout. Example: TW = 1200, not C: 26 needs 1267 and is too wide, 24 needs 1169, so Bw =
+        ' are taken the pixels saved where tooth borders overlap: 7 in general, and 16 for the Mode6
+        ' layout. Example: TW = 1200, not Mode6: 26 needs 1267 and is too wide, 24 needs 1169, so Bw =
         ' 24. If even 20 does not fit, Bw keeps whatever value it already had.
         For w As Integer = 60 To 20 Step -2
-            If PJ.PMode = PocketModeEnum.C Then
+            If PJ.PMode = PocketModeEnum.Mode6 Then
                 If TW > w * 49 - 16 Then
                     Bw = w
                     Exit For
@@ -133,8 +136,8 @@ Public Class MakePocket
         Next
 
         Dim tmpX As Integer = 0
-        If PJ.PMode = PocketModeEnum.C Then
-            ' Centres the chart horizontally. Example: TW = 1200, Bw = 24, not C gives (1200 -
+        If PJ.PMode = PocketModeEnum.Mode6 Then
+            ' Centres the chart horizontally. Example: TW = 1200, Bw = 24, not Mode6 gives (1200 -
             ' 1169) / 2 = 15.5. The Integer assignment rounds halves to even, so this becomes 16.
             tmpX = (TW - (Bw * 49 - 16)) / 2
         Else
@@ -205,7 +208,7 @@ Public Class MakePocket
             ' the layout's overlapping borders.
             P_1.X = BX(1)
             P_1.Y = BY(1) + Bh * 2.75
-            If PJ.PMode = PocketModeEnum.R Or PJ.PMode = PocketModeEnum.L Then
+            If PJ.PMode = PocketModeEnum.Mode1 Or PJ.PMode = PocketModeEnum.Mode4 Then
                 P_2.X = BX(2) + Bw * 24 - 7
             Else
                 P_2.X = BX(2) + Bw * 24 - 15
@@ -215,7 +218,7 @@ Public Class MakePocket
 
             ' Vertical midline in the gap between the halves, from the top of the upper row to the
             ' bottom of the lower row.
-            If PJ.PMode = PocketModeEnum.R Or PJ.PMode = PocketModeEnum.L Then
+            If PJ.PMode = PocketModeEnum.Mode1 Or PJ.PMode = PocketModeEnum.Mode4 Then
                 P_1.X = BX(2) - Bw / 2 - 3
                 P_2.X = BX(2) - Bw / 2 - 3
             Else
@@ -236,9 +239,9 @@ Public Class MakePocket
             ' the six-cell layout and the smallest font.
             Dim PosMode As Integer
             If Mode = ModeEnum.Pocket Then
-                If PJ.PMode = PocketModeEnum.R Then
+                If PJ.PMode = PocketModeEnum.Mode1 Then
                     PosMode = HouseiMode
-                ElseIf PJ.PMode = PocketModeEnum.L Then
+                ElseIf PJ.PMode = PocketModeEnum.Mode4 Then
                     PosMode = BoreMode
                 Else
                     PosMode = HibuX2Mode
@@ -472,6 +475,8 @@ Public Class MakePocket
                                 ' drawn, zeros stay hidden for the rest of this call and for later
                                 ' calls until the caller sets ZeroPrintFlg again.
                                 ZeroPrintFlg = False
+                            Else
+                                tmpString = ""
                             End If
                             _Rect.Width = Bw
                             _Rect.Height = Bh
@@ -559,12 +564,12 @@ Public Class MakePocket
             End If
         End If
         ' Bleeding/pus test. F is 1 for the current exam and SF for the earlier one when either
-        ' bleeding or pus is flagged. In Kobetsu mode the site's own flags are read; otherwise
+        ' bleeding or pus is flagged. In per-site mode (PocketBloodBui) the site's own flags are read; otherwise
         ' site 1 stands for the whole tooth. Red means the flag appeared, blue means it went away.
         If PocketHikakuSFlg And PJ2.Kensashi(sNo) < 3 Then
             Dim F As Integer = 0
             Dim SF As Integer = 0
-            If PJ.BMode = PocketBloodModeEnum.Kobetsu Then
+            If PJ.BMode = PocketBloodModeEnum.PocketBloodBui Then
                 If PJ.Syuketsu(Pos, sNo) = 1 Then
                     F = 1
                 End If
@@ -579,7 +584,7 @@ Public Class MakePocket
                     F = 1
                 End If
             End If
-            If PJ2.BMode = PocketBloodModeEnum.Kobetsu Then
+            If PJ2.BMode = PocketBloodModeEnum.PocketBloodBui Then
                 If PJ2.Syuketsu(Pos, sNo) = 1 Then
                     SF = 1
                 End If
@@ -634,7 +639,7 @@ Public Class MakePocket
         Dim No As Integer
 
         For w As Integer = 60 To 20 Step -2
-            If PJ.PMode = PocketModeEnum.C Then
+            If PJ.PMode = PocketModeEnum.Mode6 Then
                 If TW > w * 49 - 16 Then
                     Bw = w
                     Exit For
@@ -657,7 +662,7 @@ Public Class MakePocket
         Next
 
         Dim tmpX As Integer = 0
-        If PJ.PMode = PocketModeEnum.C Then
+        If PJ.PMode = PocketModeEnum.Mode6 Then
             tmpX = (TW - (Bw * 49 - 16)) / 2
         Else
             tmpX = (TW - (Bw * 49 - 7)) / 2
@@ -723,7 +728,7 @@ Public Class MakePocket
 
             P_1.X = BX(1)
             P_1.Y = BY(1) + Bh * 2.75
-            If PJ.PMode = PocketModeEnum.R Or PJ.PMode = PocketModeEnum.L Then
+            If PJ.PMode = PocketModeEnum.Mode1 Or PJ.PMode = PocketModeEnum.Mode4 Then
                 P_2.X = BX(2) + Bw * 24 - 7
             Else
                 P_2.X = BX(2) + Bw * 24 - 15
@@ -731,7 +736,7 @@ Public Class MakePocket
             P_2.Y = BY(1) + Bh * 2.75
             graphics.DrawLine(myPen, P_1, P_2)
 
-            If PJ.PMode = PocketModeEnum.R Or PJ.PMode = PocketModeEnum.L Then
+            If PJ.PMode = PocketModeEnum.Mode1 Or PJ.PMode = PocketModeEnum.Mode4 Then
                 P_1.X = BX(2) - Bw / 2 - 3
                 P_2.X = BX(2) - Bw / 2 - 3
             Else
@@ -750,9 +755,9 @@ Public Class MakePocket
             Const HibuX2Mode As Integer = 6
             Dim PosMode As Integer
             If Mode = ModeEnum.Pocket Then
-                If PJ.PMode = PocketModeEnum.R Then
+                If PJ.PMode = PocketModeEnum.Mode1 Then
                     PosMode = HouseiMode
-                ElseIf PJ.PMode = PocketModeEnum.L Then
+                ElseIf PJ.PMode = PocketModeEnum.Mode4 Then
                     PosMode = BoreMode
                 Else
                     PosMode = HibuX2Mode
@@ -953,9 +958,9 @@ Public Class MakePocket
                                         End If
                                     Else
                                         Dim _i As Integer = i
-                                        ' In Renban mode, site 1's bleeding and pus flags colour
+                                        ' In per-tooth mode (PocketBloodHa), site 1's bleeding and pus flags colour
                                         ' every site of the tooth.
-                                        If PJ.BMode = PocketBloodModeEnum.Renban Then
+                                        If PJ.BMode = PocketBloodModeEnum.PocketBloodHa Then
                                             _i = 1
                                         End If
                                         If PJ.Syuketsu(_i, No) = 1 And PJ.Haino(_i, No) = 1 Then
@@ -1052,7 +1057,7 @@ Public Class MakePocket
                                         End If
                                     Else
                                         Dim _i As Integer = i
-                                        If PJ.BMode = PocketBloodModeEnum.Renban Then
+                                        If PJ.BMode = PocketBloodModeEnum.PocketBloodHa Then
                                             _i = 1
                                         End If
                                         If PJ.Syuketsu(_i, No) = 1 And PJ.Haino(_i, No) = 1 Then

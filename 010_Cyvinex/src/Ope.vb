@@ -135,13 +135,13 @@ Public Class Ope
 
     End Class
     ''' <summary>
-    ''' Saves the pocket chart to Filename. A record with PMode No, or the PocketMaxMode setting,
+    ''' Saves the pocket chart to Filename. A record with PMode Mode1, or the PocketMaxMode setting,
     ''' gives the single max-per-tooth chart. Otherwise two half charts are rendered into the
     ''' patient's CP folder and then joined by MakePocketSaveImage. This branch has no Try, so
     ''' exceptions from path building or rendering reach the caller.
     ''' </summary>
     Public Shared Function PocketSaveImage(gr As GlobalRegistry, bs As BaseSettingInfo, pj As PocketItem, KI As KanjyaItem, Filename As String) As Boolean
-        If pj.PMode = PocketModeEnum.No Then
+        If pj.PMode = PocketModeEnum.Mode1 Then
             Return PocketImage1(gr, bs, pj, KI, Filename)
         Else
             If bs.PocketMaxMode Then
@@ -279,7 +279,7 @@ Public Class Ope
                     img.PocketIndexFlg = True
                 End If
                 img.PocketMode = 1
-                img.PocketBMode = PocketBloodModeEnum.No
+                img.PocketBMode = PocketBloodModeEnum.PocketBloodHa
                 img.Doyo = pj.Doyo.Clone
                 img.PocketLineColor = ColorTranslator.FromHtml(bs.ColorInfo.PocketLine1)
                 img.PocketLineColor2 = ColorTranslator.FromHtml(bs.ColorInfo.PocketLine2)
@@ -428,7 +428,7 @@ Public Class Ope
                     img.PocketIndexFlg = True
                 End If
                 img.PocketMode = 1
-                img.PocketBMode = PocketBloodModeEnum.No
+                img.PocketBMode = PocketBloodModeEnum.PocketBloodHa
                 img.Doyo = pj.Doyo.Clone
                 img.PocketLineColor = ColorTranslator.FromHtml(bs.ColorInfo.PocketLine1)
                 img.PocketLineColor2 = ColorTranslator.FromHtml(bs.ColorInfo.PocketLine2)
@@ -555,7 +555,7 @@ Public Class Ope
                         ' for both. Later assignments overwrite earlier ones, which is why the
                         ' both-check runs last. Sites 1–3 go to Syuketsu and sites 4–6 to
                         ' Syuketsu2.
-                        If pj.BMode = PocketBloodModeEnum.Yes Then
+                        If pj.BMode = PocketBloodModeEnum.PocketBloodBui Then
                             If pj.Syuketsu(1, n) = 1 Then img.Syuketsu(n, 1) = 1
                             If pj.Syuketsu(2, n) = 1 Then img.Syuketsu(n, 2) = 1
                             If pj.Syuketsu(3, n) = 1 Then img.Syuketsu(n, 3) = 1
@@ -581,7 +581,7 @@ Public Class Ope
 
                             If pj.Syuketsu(1, n) = 1 Then img.Syuketsu2(n, 1) = 1
                             If pj.Haino(1, n) = 1 Then img.Syuketsu2(n, 1) = 2
-                            If pj.Syuketsu(1, n) = 1 And pj.Haino(4, n) = 1 Then img.Syuketsu2(n, 1) = 3
+                            If pj.Syuketsu(1, n) = 1 And pj.Haino(1, n) = 1 Then img.Syuketsu2(n, 1) = 3
                         End If
                     Next
                 Next
@@ -613,9 +613,9 @@ Public Class Ope
                     img.HantenFlg = True
                     img.Hanten(KokuImage.MakeMode.Pocket, False, True, True)
                     If img.SaveShiretsu(Filename) = False Then Return False
-                    ' First_N records switch to PocketMode 1 for the second half only; the first
+                    ' Mode4 records switch to PocketMode 1 for the second half only; the first
                     ' half always uses mode 3.
-                    If pj.PMode = PocketModeEnum.First_N Then img.PocketMode = 1
+                    If pj.PMode = PocketModeEnum.Mode4 Then img.PocketMode = 1
                     ' The swap replaces the array references on img, so the first file must
                     ' already be saved before this point.
                     img.Pocket = img.Pocket2
@@ -654,7 +654,7 @@ Public Class Ope
                         img.SetPocket()
                         If img.SaveShiretsu(Filename) = False Then Return False
                     End If
-                    If pj.PMode = PocketModeEnum.First_N Then img.PocketMode = 1
+                    If pj.PMode = PocketModeEnum.Mode4 Then img.PocketMode = 1
                     img.PocketLineMode1 = False
                     img.PocketTaisyukuMode = True
                     img.Pocket = img.Pocket2
@@ -739,7 +739,7 @@ Public Class Ope
                         Oldf(n, 5) = pj.Furcation(5, n)
                         Oldf(n, 6) = pj.Furcation(6, n)
 
-                        If pj.BMode = PocketBloodModeEnum.Yes Then
+                        If pj.BMode = PocketBloodModeEnum.PocketBloodBui Then
                             If pj.Syuketsu(1, n) = 1 Then img.Syuketsu(n, 1) = 1
                             If pj.Syuketsu(2, n) = 1 Then img.Syuketsu(n, 2) = 1
                             If pj.Syuketsu(3, n) = 1 Then img.Syuketsu(n, 3) = 1
@@ -765,7 +765,7 @@ Public Class Ope
 
                             If pj.Syuketsu(1, n) = 1 Then img.Syuketsu2(n, 1) = 1
                             If pj.Haino(1, n) = 1 Then img.Syuketsu2(n, 1) = 2
-                            If pj.Syuketsu(1, n) = 1 And pj.Haino(4, n) = 1 Then img.Syuketsu2(n, 1) = 3
+                            If pj.Syuketsu(1, n) = 1 And pj.Haino(1, n) = 1 Then img.Syuketsu2(n, 1) = 3
                         End If
                     Next
                 Next
@@ -801,7 +801,7 @@ Public Class Ope
                     img.HantenFlg = True
                     img.Hanten(KokuImage.MakeMode.Pocket, False, True, False)
                     If img.SaveShiretsu(Filename) = False Then Return False
-                    If pj.PMode = PocketModeEnum.First_N Then img.PocketMode = 1
+                    If pj.PMode = PocketModeEnum.Mode4 Then img.PocketMode = 1
                     img.Pocket = img.Pocket2
                     img.Syuketsu = img.Syuketsu2
                     If img.MakeShiretsuImages(KokuImage.MakeMode.Pocket) Then
@@ -883,7 +883,7 @@ Public Class Ope
                         syuketsu(n, 2) = pj.Pocket(5, n)
                         syuketsu(n, 3) = pj.Pocket(6, n)
 
-                        If pj.BMode = PocketBloodModeEnum.Yes Then
+                        If pj.BMode = PocketBloodModeEnum.PocketBloodBui Then
                             If pj.Syuketsu(1, n) = 1 Then img.Syuketsu(n, 1) = 1
                             If pj.Syuketsu(2, n) = 1 Then img.Syuketsu(n, 2) = 1
                             If pj.Syuketsu(3, n) = 1 Then img.Syuketsu(n, 3) = 1
@@ -909,7 +909,7 @@ Public Class Ope
 
                             If pj.Syuketsu(1, n) = 1 Then img.Syuketsu2(n, 1) = 1
                             If pj.Haino(1, n) = 1 Then img.Syuketsu2(n, 1) = 2
-                            If pj.Syuketsu(1, n) = 1 And pj.Haino(4, n) = 1 Then img.Syuketsu2(n, 1) = 3
+                            If pj.Syuketsu(1, n) = 1 And pj.Haino(1, n) = 1 Then img.Syuketsu2(n, 1) = 3
                         End If
                     Next
                 Next
@@ -946,7 +946,7 @@ Public Class Ope
                     img.HantenFlg = True
                     img.Hanten(KokuImage.MakeMode.Pocket, False, True, False)
                     If img.SaveShiretsu(Filename) = False Then Return False
-                    If pj.PMode = PocketModeEnum.First_N Then img.PocketMode = 1
+                    If pj.PMode = PocketModeEnum.Mode4 Then img.PocketMode = 1
                     img.Pocket = img.Pocket2
                     img.Syuketsu = img.Syuketsu2
                     If img.MakeShiretsuImages(KokuImage.MakeMode.Pocket) Then
@@ -961,7 +961,7 @@ Public Class Ope
                         img.SetPocket()
                         If img.SaveShiretsu(Filename) = False Then Return False
                     End If
-                    If pj.PMode = PocketModeEnum.First_N Then img.PocketMode = 1
+                    If pj.PMode = PocketModeEnum.Mode4 Then img.PocketMode = 1
                     img.Pocket = img.Pocket2
                     img.Syuketsu = img.Syuketsu2
                     If img.MakeShiretsuImages(KokuImage.MakeMode.Pocket) Then
@@ -1056,7 +1056,7 @@ Public Class Ope
                 ' These blocks write into pj2 itself, so the caller's record keeps the filled-in
                 ' sites after the call. When pj2 measured fewer sites than pj, its values are
                 ' spread: a single value per tooth fills all six sites.
-                If pj.PMode = PocketModeEnum.Hikaku_N2 And pj2.PMode = PocketModeEnum.No Then
+                If pj.PMode = PocketModeEnum.Mode6 And pj2.PMode = PocketModeEnum.Mode1 Then
                     For nD As Integer = 1 To 4
                         For nW As Integer = 1 To 8
                             Dim n As Integer = nD * 10 + nW
@@ -1071,7 +1071,7 @@ Public Class Ope
                 End If
 
                 ' A four-site pj2 gets sites 5 and 6 copied from site 4.
-                If pj.PMode = PocketModeEnum.Hikaku_N2 And pj2.PMode = PocketModeEnum.First_N Then
+                If pj.PMode = PocketModeEnum.Mode6 And pj2.PMode = PocketModeEnum.Mode4 Then
                     For nD As Integer = 1 To 4
                         For nW As Integer = 1 To 8
                             Dim n As Integer = nD * 10 + nW
@@ -1087,7 +1087,7 @@ Public Class Ope
 
                 ' Sites 1–4 take site 1 and sites 5–6 are left as they are. Example: site 1 = 4
                 ' gives 4, 4, 4, 4, then whatever pj2 already holds in 5 and 6.
-                If pj.PMode = PocketModeEnum.First_N And pj2.PMode = PocketModeEnum.No Then
+                If pj.PMode = PocketModeEnum.Mode4 And pj2.PMode = PocketModeEnum.Mode1 Then
                     For nD As Integer = 1 To 4
                         For nW As Integer = 1 To 8
                             Dim n As Integer = nD * 10 + nW
@@ -1196,8 +1196,8 @@ Public Class Ope
                     img.Pocket = img.Pocket3
                     img.Pocket2 = img.Pocket4
                     img.Syuketsu = img.Syuketsu2
-                    ' First_N switches to mode 1 for the second half only.
-                    If pj.PMode = PocketModeEnum.First_N Then img.PocketMode = 1
+                    ' Mode4 switches to mode 1 for the second half only.
+                    If pj.PMode = PocketModeEnum.Mode4 Then img.PocketMode = 1
                     If img.MakeShiretsuImages(KokuImage.MakeMode.Pocket) Then
                         img.SetSyuketsu()
                         img.SetPocket()
@@ -1211,7 +1211,7 @@ Public Class Ope
                         img.SetDoyoNumber()
                         rtn.Image1 = img.GetImage
                     End If
-                    If pj.PMode = PocketModeEnum.First_N Then img.PocketMode = 1
+                    If pj.PMode = PocketModeEnum.Mode4 Then img.PocketMode = 1
                     img.Pocket = syuketsu
                     img.Pocket2 = syuketsu2
                     img.Syuketsu = img.Syuketsu2
@@ -1327,7 +1327,7 @@ Public Class Ope
                 img.Pocket4mmColor = ColorTranslator.FromHtml(bs.ColorInfo.Pocket4mm)
                 img.PocketTaisyukuMode = False
                 img.PocketMode = 1
-                img.PocketBMode = PocketBloodModeEnum.No
+                img.PocketBMode = PocketBloodModeEnum.PocketBloodHa
                 img.Pocket = Pocket
                 img.Pocket2 = Pocket2
                 img.Doyo = pj.Doyo.Clone
@@ -1355,8 +1355,8 @@ Public Class Ope
         Return Nothing
     End Function
     ''' <summary>
-    ''' Tooth-condition chart from a KokuItem. Returns True whenever no exception occurs; the
-    ''' results of MakeShiretsuImages and SaveShiretsu are not checked.
+    ''' Tooth-condition chart from a KokuItem. False when the chart is not saved or an exception
+    ''' occurs.
     ''' </summary>
     Public Shared Function KokuShiretsuImage(gr As GlobalRegistry, bs As BaseSettingInfo, kj As KokuItem, ML As KokuMaster, KI As KanjyaItem, fn As String) As Boolean
         Try
@@ -1378,7 +1378,7 @@ Public Class Ope
 
                 End If
                 img.filename = fn
-                img.SaveShiretsu("")
+                If Not img.SaveShiretsu("") Then Return False
             End Using
             Return True
         Catch ex As Exception
@@ -1398,8 +1398,8 @@ Public Class Ope
         End Using
     End Function
     ''' <summary>
-    ''' Tooth-condition chart in Batei form. True unless an exception is thrown, whatever
-    ''' MakeBateiImages and SaveBatei return.
+    ''' Tooth-condition chart in Batei form. False when the chart is not saved or an exception is
+    ''' thrown.
     ''' </summary>
     Public Shared Function KokuBateiImage(gr As GlobalRegistry, bs As BaseSettingInfo, kj As KokuItem, ML As KokuMaster, KI As KanjyaItem, fn As String) As Boolean
         Try
@@ -1418,7 +1418,7 @@ Public Class Ope
                 End If
                 img.WriteLR()
                 img.filename = fn
-                img.SaveBatei("")
+                If Not img.SaveBatei("") Then Return False
 
             End Using
             Return True
@@ -1936,8 +1936,7 @@ Public Class Ope
         End Try
     End Sub
     ''' <summary>
-    ''' Quotation chart. True unless an exception occurs, whatever MakeBateiImages and SaveBatei
-    ''' return.
+    ''' Quotation chart. False when the chart is not saved or an exception occurs.
     ''' </summary>
     Public Shared Function QuotationBateiImage(gr As GlobalRegistry, bs As BaseSettingInfo, q As QuotationDataItem, KI As KanjyaItem, qq As List(Of QuotationMasterItem), FromLast As Boolean, AllColor As String, fn As String) As Boolean
         Try
@@ -1950,7 +1949,7 @@ Public Class Ope
                 End If
                 img.WriteLR()
                 img.filename = fn
-                img.SaveBatei("")
+                If Not img.SaveBatei("") Then Return False
 
             End Using
             Return True

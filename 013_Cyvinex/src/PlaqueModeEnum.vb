@@ -4,4 +4,5 @@
 Public Enum PlaqueModeEnum
     OLeary
     Tsuho
+    E1
 End Enum

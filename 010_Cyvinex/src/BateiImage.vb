@@ -6,11 +6,12 @@ Imports Leadtools.ImageProcessing
 ''' <summary>
 ''' Horseshoe chart: both arches seen from the biting side, the upper arch on top with its front
 ''' teeth at the top edge, the lower arch below with its front teeth at the bottom edge. Teeth are
-''' addressed as in KokuImage (quadrant * 10 + position). Each tooth is the bitmap "k" & n, or "k" &
-''' n + 40 for a milk tooth (Koku 2), centred on its point of the arch; magenta is the bitmaps'
-''' transparent colour. Its surfaces are the bitmaps "l" & n & s, s = 1 buccal, 2 distal, 3
-''' lingual, 4 mesial and 5 occlusal (teeth 4 to 8 only). In PlaqueMode those surfaces show the
-''' plaque; otherwise the tooth is tinted with ShikanColor and the C and I marks go on the surfaces.
+''' addressed as in KokuImage (quadrant * 10 + position). Each tooth is the bitmap named k and its
+''' number, or k and its number + 40 for a milk tooth (Koku 2), centred on its point of the arch;
+''' magenta is the bitmaps' transparent colour. Its surfaces are the bitmaps named l, the number and
+''' s: 1 buccal, 2 distal, 3 lingual, 4 mesial and 5 occlusal (teeth 4 to 8 only). In PlaqueMode
+''' those surfaces show the plaque; otherwise the tooth is tinted with ShikanColor and the C and I
+''' marks go on the surfaces.
 ''' </summary>
 Public Class BateiImage
     Implements IDisposable
@@ -31,7 +32,7 @@ Public Class BateiImage
     ''' Interdental brushes, two digits per space as the record's other per-tooth strings: space
     ''' 10 (between 11 and 21), 11 to 17 (between 11-12 ... 17-18), 21 to 27, 30, 31 to 37 and 41 to
     ''' 47, the digits of space n at n * 2 - 2. The value is the ID of an item of ShikanBurashiData,
-    ''' whose DesignKbn names the bitmap (DesignKbn &amp; n) and whose Color, if any, fills it.
+    ''' whose DesignKbn followed by n names the bitmap and whose Color, if any, fills it.
     ''' </summary>
     Public Property ShikanBurashiString As String = ""
     Public Property ShikanBurashiData As List(Of ShikanBurashiItem)

@@ -49,4 +49,6 @@ Public Enum ExeIDEnum
     RayScan
     Osada
     XOther
+    ''' <summary>お口を録画 (TVM): a patient's video fetched by TvmRelay</summary>
+    TVM
 End Enum

@@ -19,8 +19,7 @@ Public Class MainWindow
     ''</summary>
     Private Const TvmUrl As String = "https://tvm.example/api/"
 
-    Private Client As HttpClient = New HttpClient
-    Private Client2 As HttpClient = New HttpClient
+    Private Tvm As TvmClient = New TvmClient(gr)
 
     Private ClinicId As String
 
@@ -41,41 +40,6 @@ Public Class MainWindow
         End If
     End Sub
 
-    Public Class ReturnData
-        Public Property CID As Integer
-        Public Property DataList As List(Of DataItem)
-        Public Property HasError As Integer
-        Public Property LastError As String
-        Public Property URL As String
-        Public Property Int1 As Integer
-        Public Property Int2 As Integer
-        Public Property Str1 As String
-        Public Property Str2 As String
-
-    End Class
-
-    Public Class DataItem
-        Public Property KARUTE_NO As String
-        Public Property SESSION_ID As String
-        Public Property VIDEO_ID As String
-        Public Property VIDEO_URL As String
-        Public Property TOROKUBI As Date
-    End Class
-
-    Public Class RequesutData
-        Public Property PID As String
-        Public Property CID As Integer
-        Public Property Pass As String
-        Public Property KaruteNo As String
-        Public Property KanjyaMei As String
-        Public Property Tanjyobi As String
-        Public Property SyosaiText As String
-        Public Property DeleteFlg As Integer
-        Public Property VideoId As String
-        Public Property SeddionId As String
-        Public Property Torokubi As Date
-    End Class
-
     ''' <summary>
     ''' Posts ld as JSON to Url, resolved against Client.BaseAddress. It never returns Nothing. A
     ''' non-success status or an exception gives a fresh ReturnData, so CID is 0, HasError is 0,
@@ -85,12 +49,7 @@ Public Class MainWindow
         Dim rtn As ReturnData
         Try
             rtn = Nothing
-            Dim response As HttpResponseMessage = Await Client.PostAsJsonAsync(Url, ld)
-            If response.IsSuccessStatusCode Then
-                Dim data As ReturnData = Await response.Content.ReadAsAsync(Of ReturnData)()
-                rtn = data
-
-            End If
+            rtn = Await Tvm.GetItem(Url, ld)
         Catch ex As Exception
             MessageBox.Show(ex.Message.ToString)
         End Try
@@ -126,7 +85,8 @@ Public Class MainWindow
         ' ClinicId holds the CID from TPLogin as text, so CInt cannot fail after a successful
         ' login.
         ld.CID = CInt(ClinicId)
-        ld.KaruteNo = tKarute.Text
+        ' Sent as TPSend sends it, as a number: "00123" is "123".
+        ld.KaruteNo = Val(tKarute.Text)
 
         ' A Date compared with Nothing tests for the default Date, meaning no birthday. Every
         ' request to the service carries the birthday, so without one all actions are hidden and
@@ -177,13 +137,14 @@ Public Class MainWindow
         ' The registry value TvmUrl overrides the constant. Call names such as "TPLogin" are
         ' relative, so the base must end in "/"; otherwise Uri resolution replaces its last path
         ' segment.
-        Client.BaseAddress = New Uri(CStr(gr.regkey.GetValue("TvmUrl", TvmUrl)))
-        Client.DefaultRequestHeaders.Accept.Clear()
-        Client.DefaultRequestHeaders.Accept.Add(New Headers.MediaTypeWithQualityHeaderValue("application/json"))
+        Tvm.Client.BaseAddress = New Uri(CStr(gr.regkey.GetValue("TvmUrl", TvmUrl)))
+        Tvm.Client.DefaultRequestHeaders.Accept.Clear()
+        Tvm.Client.DefaultRequestHeaders.Accept.Add(New Headers.MediaTypeWithQualityHeaderValue("application/json"))
 
         IInfo = gr.GetIinInfo
 
-        If String.IsNullOrEmpty(IInfo.TvmCode) Then
+        ' Without the clinic's Iin.xml there is no TVM code either.
+        If IInfo Is Nothing OrElse String.IsNullOrEmpty(IInfo.TvmCode) Then
             MessageBox.Show("Tvmコード未登録", "確認", MessageBoxButton.OK, MessageBoxImage.Error)
             System.Environment.Exit(0)
         End If
@@ -382,31 +343,6 @@ Public Class MainWindow
         End If
 
     End Sub
-    ''' <summary>
-    ''' Appends one tab-separated line to LOG\yyyyMMdd\TVMyyyyMMdd.txt. All errors are swallowed, so
-    ''' logging never stops the download loop.
-    ''' </summary>
-    Public Sub SetLog(Karute As String, KanjyaName As String)
-        Try
-
-            Dim LogFolderName As String
-            LogFolderName = Path.Combine(gr.BaseFolder, "LOG\" & Today.ToString("yyyyMMdd"))
-            If Not Directory.Exists(LogFolderName) Then
-                Directory.CreateDirectory(LogFolderName)
-            End If
-
-
-            Dim FileName As String = Path.Combine(LogFolderName, "TVM" & Today.ToString("yyyyMMdd") & ".txt")
-            Using sw As StreamWriter = New StreamWriter(FileName, True)
-                sw.WriteLine(Now.ToString("yyyy/MM/dd HH:mm:ss") & vbTab & "TVM" & vbTab & Karute & vbTab & KanjyaName & vbTab & "保存")
-                sw.Flush()
-                sw.Close()
-            End Using
-
-        Catch ex As Exception
-
-        End Try
-    End Sub
 
     Private Sub MenuItem_Show_Click(sender As Object, e As RoutedEventArgs)
         Me.WindowState = WindowState.Normal
@@ -590,122 +526,11 @@ Public Class MainWindow
                 rq.VideoId = d.VIDEO_ID
                 rq.Torokubi = d.TOROKUBI
 
-                Dim ii As New ImageInfomation
-                Dim k As KanjyaItem = gr.GetKanjya(d.KARUTE_NO, False)
-
-                ' A video whose karte number has no local patient is skipped, and TPComplete is
-                ' not sent for it.
-                If k Is Nothing Then
-                    Continue For
-                End If
-
-                ii.KNo = gr.GetPatientNo(d.KARUTE_NO)
-
-                ii.ImageDate = d.TOROKUBI
-                ii.ID = d.VIDEO_ID
-                ii.ExeID = ExeIDEnum.TVM
-                ii.ImageType = ImageTypeEnum.TVM
-
                 Try
-
-                    Dim Dfull As String
-                    Dfull = gr.GetPatientFolder(ii.KNo)
-                    ' The file stem is "TVM" plus the registration time to the second (14 digits).
-                    ' The mp4, jpg and xml share it, and a second video with the same time
-                    ' overwrites the first.
-                    Dim stm As String = "TVM" & ii.ImageDate.ToString("yyyyMMddHHmmss")
-                    Dim PicName As String = System.IO.Path.Combine(Dfull, "Video", stm & ".jpg")
-
-                    Dim Mov As String = System.IO.Path.Combine(Dfull, "Video", stm & ".mp4")
-                    Dim XmlName As String = System.IO.Path.Combine(Dfull, "Video", stm & ".xml")
-                    ' Only the file name is stored, so the record stays valid if the patient
-                    ' folder moves.
-                    ii.SourceFile = stm & ".mp4"
-                    If Directory.Exists(System.IO.Path.Combine(Dfull, "Video")) = False Then
-                        Try
-                            Directory.CreateDirectory(System.IO.Path.Combine(Dfull, "Video"))
-                        Catch ex As Exception
-
-                        End Try
-
-
+                    Dim k As KanjyaItem = Await Tvm.SaveVideo(d)
+                    If k Is Nothing Then
+                        Continue For
                     End If
-
-                    Dim httpRequest As HttpRequestMessage = New HttpRequestMessage(HttpMethod.Get, New Uri(d.VIDEO_URL))
-                    Dim httpResponse As HttpResponseMessage
-                    Dim httpContent As HttpContent
-
-                    Using httpRequest
-                        ' ResponseHeadersRead streams the body to disk instead of buffering the
-                        ' whole video in memory.
-                        httpResponse = Await Client2.SendAsync(httpRequest, HttpCompletionOption.ResponseHeadersRead)
-
-                        Using httpResponse
-                            ' With any status other than OK, no video file is written for this
-                            ' item.
-                            If httpResponse.StatusCode = System.Net.HttpStatusCode.OK Then
-                                httpContent = httpResponse.Content
-                                Using httpContent
-                                    Using contentStream As Stream = Await httpContent.ReadAsStreamAsync()
-                                        Using ms As FileStream = New FileStream(Mov, FileMode.Create, FileAccess.Write, FileShare.None)
-                                            contentStream.CopyTo(ms)
-                                        End Using
-                                    End Using
-                                End Using
-                            End If
-                        End Using
-                    End Using
-
-
-                    Dim img As System.Drawing.Bitmap
-                    ' The Windows shell extracts the frame from the saved mp4, so the download
-                    ' must be complete and its stream closed before this line.
-                    img = Microsoft.WindowsAPICodePack.Shell.ShellFile.FromFilePath(Mov).Thumbnail.ExtraLargeBitmap
-                    img.Save(PicName, System.Drawing.Imaging.ImageFormat.Jpeg)
-
-                    Dim Thumbnail As System.Drawing.Bitmap
-                    Using fs As New FileStream(PicName, FileMode.Open, FileAccess.Read)
-                        Thumbnail = CType(System.Drawing.Image.FromStream(fs), System.Drawing.Bitmap)
-
-                        fs.Close()
-                    End Using
-                    ' A portrait frame is recorded as needing a 90 degree turn.
-                    If Thumbnail.Height > Thumbnail.Width Then
-                        ii.RotateAngle = 90
-                    End If
-
-                    Dim g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(Thumbnail)
-                    ' The pen width is 10% of the height and each line is centred at 5% and 95%.
-                    ' The black bands therefore cover 0–10% and 90–100%, like film edges. For a
-                    ' 200×100 image: pen 10, bands at y 0–10 and 90–100.
-                    Dim p As System.Drawing.Pen = New System.Drawing.Pen(System.Drawing.Brushes.Black, CSng(img.Height / 10))
-
-                    g.DrawLine(p, 0, CSng(img.Height * 0.05), img.Width, CSng(img.Height * 0.05))
-                    g.DrawLine(p, 0, CSng(img.Height * 0.95), img.Width, CSng(img.Height * 0.95))
-
-
-                    Dim r As System.Drawing.Rectangle = New System.Drawing.Rectangle
-                    ' This step punches ten white sprocket holes into each band. Each hole is 5%
-                    ' wide and 6% high, set at x = i×10% of the width, y 2% and 92%. For 200×100:
-                    ' 10×6 holes at x 0, 20, …, 180 and y 2 and 92.
-                    For i As Integer = 0 To 9
-
-                        r.Width = img.Width * 0.05
-                        r.Height = img.Height * 0.06
-
-                        r.X = img.Width * i / 10
-                        r.Y = img.Height * 0.02
-                        g.FillRectangle(System.Drawing.Brushes.White, r)
-                        r.Y = img.Height * 0.92
-                        g.FillRectangle(System.Drawing.Brushes.White, r)
-
-                    Next
-                    ' This overwrites the plain shell thumbnail with the film-strip version.
-                    Thumbnail.Save(PicName, System.Drawing.Imaging.ImageFormat.Jpeg)
-
-                    GlobalRegistry.NXmlClass.SaveXmlClass(XmlName, ii, GetType(ImageInfomation), False, Nothing)
-
-                    SetLog(k.KaruteNo, k.KanjyaMei)
 
                     ' TPComplete is sent only after every step above succeeded. Any exception in
                     ' this Try skips it and the notice, and moves on to the next item.

@@ -393,7 +393,8 @@ Public Class Functions
         Return ret
     End Function
     Public Shared Function GetRegData(key As String, DefaultValue As Object) As Object
-        Dim ret As Object = Nothing
+        ' The default also stands when the DE\Temp key is not there yet.
+        Dim ret As Object = DefaultValue
         Try
             '現在のユーザー
             '読み込み用として開く

@@ -65,7 +65,7 @@ Partial Public Class MainWindow
         InitializeComponent()
 
         ' InitializeComponent() 呼び出しの後で初期化を追加します。
-        gr = New NarcRegistry.GlobalRegistry(False, True, False, False)
+        gr = New GlobalRegistry(False, True, False, False)
         BS = gr.BS
         Try
             Dim Args As String() = Environment.GetCommandLineArgs()
@@ -95,42 +95,26 @@ Partial Public Class MainWindow
             End If
 
             'ここで標準ビデオのリストを読み込む
-            VL = GlobalRegistry.NXmlClass.LoadXmlClass(NFil.GetFullPath(gr.GetBaseFolder, "Master\StdMovie.xml"),
-                                                       GetType(List(Of StdMovie)))
-            ' A missing or unreadable list file gives an empty standard list.
-            If VL Is Nothing Then
-                VL = New List(Of StdMovie)
-            End If
-            'まず存在しない情報は先に削除
-            Dim Lst3 As New List(Of StdMovie)
+            VL = StdMovieList.Load(gr)
             For Each CurMov As StdMovie In VL
-                If NFil.FileExt(NFil.GetFullPath(gr.GetBaseFolder, CurMov.Video)) Then
-                    Dim Wrk As New ThumItemClass(NFil.GetFullPath(gr.GetBaseFolder, CurMov.Video))
-                    ' Companion files share the video's folder and base name, so a video named
-                    ' walk.mp4 goes with walk.jpg and walk.xml.
-                    Wrk.Filename = Path.Combine(Path.GetDirectoryName(Wrk.vFilename),
-                                                Path.GetFileNameWithoutExtension(Wrk.vFilename) + ".jpg")
-                    Wrk.xFilename = Path.Combine(Path.GetDirectoryName(Wrk.vFilename),
-                                                Path.GetFileNameWithoutExtension(Wrk.vFilename) + ".xml")
-                    Wrk.tFilename = MakeThumbnail.GetThumFileName(Wrk.Filename)
-                    Wrk.t5Filename = MakeThumbnail.GetThumFileName500(Wrk.Filename)
-                    Wrk.SM = CurMov
-                    Dim CurII As ImageInfomation = GlobalRegistry.NXmlClass.LoadXmlClass(Wrk.xFilename, GetType(ImageInfomation))  '情報クラスの読込
-                    Wrk.Satsueibi = CurII.ImageDate
-                    Wrk.II = CurII
-                    Lst2.Add(Wrk)
-                Else    'ないので削除リストに入れる
-                    Lst3.Add(CurMov)
-                End If
+                Dim Wrk As New ThumItemClass(NFil.GetFullPath(gr.GetBaseFolder, CurMov.Video))
+                ' Companion files share the video's folder and base name, so a video named
+                ' walk.mp4 goes with walk.jpg and walk.xml.
+                Wrk.Filename = Path.Combine(Path.GetDirectoryName(Wrk.vFilename),
+                                            Path.GetFileNameWithoutExtension(Wrk.vFilename) + ".jpg")
+                Wrk.xFilename = Path.Combine(Path.GetDirectoryName(Wrk.vFilename),
+                                            Path.GetFileNameWithoutExtension(Wrk.vFilename) + ".xml")
+                Wrk.tFilename = MakeThumbnail.GetThumFileName(Wrk.Filename)
+                Wrk.t5Filename = MakeThumbnail.GetThumFileName500(Wrk.Filename)
+                Wrk.SM = CurMov
+                Dim CurII As ImageInfomation = GlobalRegistry.NXmlClass.LoadXmlClass(Wrk.xFilename, GetType(ImageInfomation))  '情報クラスの読込
+                ' A video without its info file is listed with an empty one.
+                If CurII Is Nothing Then CurII = New ImageInfomation
+                Wrk.Satsueibi = CurII.ImageDate
+                Wrk.II = CurII
+                Lst2.Add(Wrk)
 
             Next
-            If Lst3.Count > 0 Then
-                For Each CurMov2 As StdMovie In Lst3
-                    VL.Remove(CurMov2)
-                Next
-                GlobalRegistry.NXmlClass.SaveXmlClass(NFil.GetFullPath(gr.GetBaseFolder, "Master\StdMovie.xml"),
-                                                      VL, GetType(List(Of StdMovie)), False, Nothing)
-            End If
 
 
             If Not Lst Is Nothing Then
@@ -142,6 +126,7 @@ Partial Public Class MainWindow
                     CL.tFilename = MakeThumbnail.GetThumFileName(CL.Filename)
                     CL.t5Filename = MakeThumbnail.GetThumFileName500(CL.Filename)
                     Dim CurII As ImageInfomation = GlobalRegistry.NXmlClass.LoadXmlClass(CL.xFilename, GetType(ImageInfomation)) '情報クラスの読込
+                    If CurII Is Nothing Then CurII = New ImageInfomation
                     CL.Satsueibi = CurII.ImageDate
                     CL.II = CurII
                 Next
@@ -323,8 +308,7 @@ Partial Public Class MainWindow
     Private Sub MainWindow_Closing(sender As Object, e As CancelEventArgs) Handles Me.Closing
         'もし変更があったら
         If DFlg Then
-            GlobalRegistry.NXmlClass.SaveXmlClass(NFil.GetFullPath(gr.GetBaseFolder, "Master\StdMovie.xml"),
-                                                  VL, GetType(List(Of StdMovie)), False, Nothing)
+            StdMovieList.Save(gr, VL)
         End If
 
 
@@ -466,14 +450,15 @@ Partial Public Class MainWindow
     Private Sub Sli1_ValueChanged(sender As Object, e As RoutedPropertyChangedEventArgs(Of Double)) Handles Sli1.ValueChanged
         ' The tick handler moves the slider itself. This guard keeps that move from being read as
         ' a user seek, which would set the position the video already has.
-        If NotAction1 Then Return
+        ' No position to seek to before a video has opened.
+        If NotAction1 OrElse Not Video1.NaturalDuration.HasTimeSpan Then Return
         ' Turns the fraction back into a time: 0.25 on a 120 s video seeks to 30 s.
         Video1.Position = TimeSpan.FromSeconds(Sli1.Value * Video1.NaturalDuration.TimeSpan.TotalSeconds)
     End Sub
 
     Private Sub Sli2_ValueChanged(sender As Object, e As RoutedPropertyChangedEventArgs(Of Double)) Handles Sli2.ValueChanged
         ' Same guard as for the first player, using NotAction2.
-        If NotAction2 Then Return
+        If NotAction2 OrElse Not Video2.NaturalDuration.HasTimeSpan Then Return
         Video2.Position = TimeSpan.FromSeconds(Sli2.Value * Video2.NaturalDuration.TimeSpan.TotalSeconds)
     End Sub
 End Class

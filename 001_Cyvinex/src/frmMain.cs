@@ -6,7 +6,6 @@ using System.IO;
 using System.Drawing;
 using System.Drawing.Imaging;
 using System.Diagnostics;
-using BaseSetting;
 using Microsoft;
 using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.CompilerServices;
@@ -142,6 +141,7 @@ namespace Cyvinex
                 return;
             }
 
+            Directory.CreateDirectory(NFil.GetFullPath(gr.GetBaseFolder(), "LOG\\Import"));
             NowRun = true;
             CmdStart.Text = "連携停止";
             Tim.Enabled = true;

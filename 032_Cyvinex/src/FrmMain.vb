@@ -32,7 +32,7 @@ Public Class FrmMain
             Exit Sub
         End If
 
-        Dim DR As DialogResult = MessageBox.Show("コピー処理を開始します。コピー元と出力先は正しいですか？", "確認", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+        Dim DR As DialogResult = If(Batch, DialogResult.Yes, MessageBox.Show("コピー処理を開始します。コピー元と出力先は正しいですか？", "確認", MessageBoxButtons.YesNo, MessageBoxIcon.Question))
         If DR <> Windows.Forms.DialogResult.Yes Then Exit Sub
 
         ' The log folder is created up front. A failure is ignored here and surfaces later as the
@@ -55,7 +55,7 @@ Public Class FrmMain
                 Dim kno As Long = -1
                 ' Narrow conversion turns full-width digits into half-width, so a folder named
                 ' "１２３" parses as 123. Folders with non-numeric names are skipped.
-                If Long.TryParse(StrConv(d.Name, VbStrConv.Narrow), kno) Then
+                If Long.TryParse(StrConv(d.Name, VbStrConv.Narrow), kno) AndAlso kno >= FromKno AndAlso kno <= ToKno Then
                     If Not Directory.Exists(Path.Combine(TxtDcf.Text, gr.GetPatientNo(kno), "Import")) Then
                         Directory.CreateDirectory(Path.Combine(TxtDcf.Text, gr.GetPatientNo(kno), "Import"))
                     End If
@@ -75,6 +75,7 @@ Public Class FrmMain
                 System.Threading.Thread.Sleep(500)
                 PB.Value = PBValue
             Loop
+            Environment.ExitCode = 1
         Catch ex As Exception
             LogList.Add(ex.Message)
         End Try
@@ -82,7 +83,7 @@ Public Class FrmMain
 
         Me.Enabled = True
         PB.Value = PB.Maximum
-        MessageBox.Show("コピーが終了しました")
+        If Not Batch Then MessageBox.Show("コピーが終了しました")
         If LogList.Count > 0 Then
             Dim i As Integer = 1
             Dim logPath As String
@@ -101,7 +102,7 @@ Public Class FrmMain
                         sw.Close()
                         sw.Dispose()
                     End Using
-                    If MessageBox.Show("エラーが発生しています。ログファイルを開きますか", "", MessageBoxButtons.YesNo, MessageBoxIcon.Error) = Windows.Forms.DialogResult.Yes Then
+                    If Not Batch AndAlso MessageBox.Show("エラーが発生しています。ログファイルを開きますか", "", MessageBoxButtons.YesNo, MessageBoxIcon.Error) = Windows.Forms.DialogResult.Yes Then
                         Process.Start(logPath)
                     End If
                 Else
@@ -117,6 +118,26 @@ Public Class FrmMain
     End Sub
     Dim kiLst As New List(Of KItem)
     Private PBValue As Integer = 0
+    ''' <summary>
+    ''' The patient numbers imported (both included), and whether the batch import started it.
+    ''' </summary>
+    Dim FromKno As Long = Long.MinValue, ToKno As Long = Long.MaxValue, Batch As Boolean
+
+    ''' <summary>
+    ''' Started by the batch import (034) as PicImport2.exe /f &lt;from&gt; /t &lt;to&gt; /fp "&lt;source&gt;" /tp "&lt;base&gt;":
+    ''' imports that range of patient folders without asking, closes, and ends with exit code 1
+    ''' once the import has run.
+    ''' </summary>
+    Private Sub FrmMain_Shown(sender As Object, e As EventArgs) Handles Me.Shown
+        Dim args = Environment.GetCommandLineArgs().ToList
+        If Not args.Contains("/fp") Then Exit Sub
+        FromKno = CLng(args(args.IndexOf("/f") + 1))
+        ToKno = CLng(args(args.IndexOf("/t") + 1))
+        TxtParent.Text = args(args.IndexOf("/fp") + 1)
+        TxtDcf.Text = args(args.IndexOf("/tp") + 1)
+        Batch = True
+        BtnImport.PerformClick()
+    End Sub
     Dim DcfPath As String
     Private Sub TStart()
         Try

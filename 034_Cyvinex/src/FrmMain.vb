@@ -5,6 +5,7 @@ Public Class FrmMain
     Dim kiLst As New List(Of KItem) 'DirectoryInfoの内部クラス
     Dim PBValue As Integer = 0
     Dim Tani As Integer = 25
+    Dim curDir As String
 
     Public Sub New()
 
@@ -12,7 +13,7 @@ Public Class FrmMain
         InitializeComponent()
 
         ' InitializeComponent() 呼び出しの後で初期化を追加します。
-        Dim curDir As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location)
+        curDir = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location)
         TxtDcf.Text = gr.GetBaseFolder()
 
     End Sub
@@ -104,10 +105,10 @@ Public Class FrmMain
 
                         Try
 
-                            ' Each batch runs from the first number of one slice to the first
-                            ' number of the next. With Tani 50 and 120 folders, the runs are
-                            ' kno[0]–kno[50] and kno[50]–kno[100]. The remainder goes to the final
-                            ' call below.
+                            ' Each batch runs from the first to the last number of one slice, and
+                            ' MadeKno then holds the first number of the next. With Tani 50 and 120
+                            ' folders, the runs are kno[0]–kno[49] and kno[50]–kno[99]. The
+                            ' remainder, from kno[100], goes to the final call below.
                             For i As Long = 0 To serList.Count Step Tani
 
                                 If MadeKno < CInt(TxtLastKno.Text) Then
@@ -117,7 +118,7 @@ Public Class FrmMain
                                     If serList.Count > i + Tani Then
 
                                         proc = New System.Diagnostics.Process
-                                        proc.StartInfo.FileName = "PicImport2.exe"
+                                        proc.StartInfo.FileName = Path.Combine(curDir, "PicImport2.exe")
 
                                         Dim ToNo As Long = 0
                                         If serList(CInt(i + Tani)) Is Nothing Then
@@ -126,7 +127,7 @@ Public Class FrmMain
                                             ToNo = serList(CInt(i + Tani)).Kno
                                         End If
 
-                                        proc.StartInfo.Arguments = " /f " & serList(CInt(i)).Kno & " /t " & ToNo & " /fp """ & fpath & """ /tp """ & tpath & """"
+                                        proc.StartInfo.Arguments = " /f " & serList(CInt(i)).Kno & " /t " & serList(CInt(i + Tani - 1)).Kno & " /fp """ & fpath & """ /tp """ & tpath & """"
 
                                         proc.Start()
                                         proc.WaitForExit()
@@ -147,7 +148,7 @@ Public Class FrmMain
                             ' final patient number.
                             If MadeKno < CInt(TxtLastKno.Text) Then
                                 proc = New System.Diagnostics.Process
-                                proc.StartInfo.FileName = "PicImport2.exe"
+                                proc.StartInfo.FileName = Path.Combine(curDir, "PicImport2.exe")
                                 proc.StartInfo.Arguments = " /f " & MadeKno & " /t " & TxtLastKno.Text & " /fp """ & fpath & """ /tp """ & tpath & """"
                                 proc.Start()
                                 proc.WaitForExit()

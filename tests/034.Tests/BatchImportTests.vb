@@ -1,0 +1,44 @@
+Imports System.IO
+Imports Xunit
+
+Public Class BatchImportTests
+
+    <Fact>
+    Public Sub PicImport2IsStartedFromItsFolderOncePerBatchWithoutOverlap()
+        Using base As New TestBase()
+            Dim src = Path.Combine(base.Folder, "src")
+            For k = 1 To 7
+                Directory.CreateDirectory(Path.Combine(src, k.ToString))
+                Using bmp As New Bitmap(40, 30)
+                    bmp.Save(Path.Combine(src, k.ToString, "a.jpg"), Imaging.ImageFormat.Jpeg)
+                End Using
+            Next
+            ' Patient 4 starts the second batch; its error would be logged once by each batch that
+            ' imports it.
+            File.WriteAllText(Path.Combine(src, "4", "bad.jpg"), "broken")
+
+            ' Started from another folder than its own, as from a shortcut.
+            Directory.SetCurrentDirectory(src)
+            Using f As New FrmMain
+                f.Show()
+                f.TxtParent.Text = src
+                f.TxtTani.Text = "3"
+                f.TxtLastKno.Text = "8"
+                Using t As New Timer With {.Interval = 200}
+                    AddHandler t.Tick, Sub()
+                                           For Each o In Application.OpenForms.Cast(Of Form).Where(Function(d) d IsNot f).ToList
+                                               If o.Text = "確認" Then o.AcceptButton.PerformClick() Else o.Close()
+                                           Next
+                                       End Sub
+                    t.Start()
+                    f.BtnImport.PerformClick()
+                End Using
+            End Using
+
+            For k = 1 To 7
+                Assert.Equal(2, Directory.GetFiles(Path.Combine(base.Folder, k.ToString, "Import")).Length)
+            Next
+            Assert.Equal({"Pic" & Today.ToString("yyyyMMdd") & "-1.txt"}, Directory.GetFiles(Path.Combine(base.Folder, "LOG", "Import")).Select(Function(p) Path.GetFileName(p)))
+        End Using
+    End Sub
+End Class

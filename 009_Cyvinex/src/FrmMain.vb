@@ -239,11 +239,13 @@ Public Class FrmMain
         Sp3.Panel1.Controls.Add(CC)
         TB.Enabled = False
         SetC()
-        ' Sound and auto stop default to on; local cache and debug default to off.
-        If gr.regkey.GetValue("VIDEO_SOUND", 1) = 1 Then
+        ' Sound and auto stop default to on; local cache and debug default to off. Sound, auto stop and
+        ' the clip length are the settings dialog's, under HKCU Software\Cyvinex\DE\Temp.
+        Dim Temp As Microsoft.Win32.RegistryKey = gr.regkey2.CreateSubKey("Temp")
+        If Temp.GetValue("VIDEO_SOUND", 1) = 1 Then
             SoundFlg = True
         End If
-        If gr.regkey.GetValue("VIDEO_AUTO_STOP", 1) = 1 Then
+        If Temp.GetValue("VIDEO_AUTO_STOP", 1) = 1 Then
             AutoStop = True
         End If
         If gr.regkey.GetValue("CAMERA_LOCAL_CASHE", 0) = 1 Then
@@ -254,7 +256,7 @@ Public Class FrmMain
         End If
 
         ' VIDEO_TIME is in seconds: the default 5 gives 5000 ms. 300000 ms is five minutes.
-        T5S.Interval = gr.regkey.GetValue("VIDEO_TIME", 5) * 1000
+        T5S.Interval = Temp.GetValue("VIDEO_TIME", 5) * 1000
         TAuto.Interval = 300000
         TFirst.Interval = 1000
 
@@ -483,8 +485,8 @@ Public Class FrmMain
                     ' bands sit at y 24 and 456, and ten white 32x29 holes start at x 0, 64 … 576,
                     ' at y 10 and 442.
                     Dim p As New Pen(Brushes.Black, im.ImageHeight / 10)
-                    g.Graphics.DrawLine(p, 0, im.Height * 0.05, im.Width, im.Height * 0.05)
-                    g.Graphics.DrawLine(p, 0, im.Height * 0.95, im.Width, im.Height * 0.95)
+                    g.Graphics.DrawLine(p, 0, CSng(im.Height * 0.05), im.Width, CSng(im.Height * 0.05))
+                    g.Graphics.DrawLine(p, 0, CSng(im.Height * 0.95), im.Width, CSng(im.Height * 0.95))
                     Dim r As New Rectangle
                     For i As Integer = 0 To 9
                         r.Width = im.Width * 0.05
@@ -810,10 +812,11 @@ Public Class FrmMain
     End Sub
 
     ''' <summary>
-    ''' One-shot: both timers are disabled first so an automatic recording is stopped once. Here
+    ''' Ends an automatic clip after VIDEO_TIME (T5S), and with auto stop any recording after five
+    ''' minutes (TAuto). One-shot: both timers are disabled first so an automatic recording is stopped once. Here
     ''' preview restarts only after the copy, while CmdRec_Click restarts it before.
     ''' </summary>
-    Private Sub T5S_Tick(sender As Object, e As EventArgs) Handles T5S.Tick
+    Private Sub T5S_Tick(sender As Object, e As EventArgs) Handles T5S.Tick, TAuto.Tick
         TAuto.Enabled = False
         T5S.Enabled = False
 

@@ -243,12 +243,12 @@ Public Class FrmSetting
 
     ''' <summary>
     ''' Exceptions propagate to the caller. False is returned only when the subkey cannot be
-    ''' created.
+    ''' created. A String value is written as the value's text, as .NET does (Mono refuses a number).
     ''' </summary>
     Private Function SetRegData(ByVal key As String, ByVal value As Object, ByVal kind As RegistryValueKind) As Boolean
         Using hKey As RegistryKey = Registry.CurrentUser.CreateSubKey("Software\Cyvinex\DE\Temp")
             If hKey IsNot Nothing Then
-                hKey.SetValue(key, value, kind)
+                hKey.SetValue(key, If(kind = RegistryValueKind.String, CStr(value), value), kind)
                 hKey.Close()
             Else
                 Return False

@@ -49,7 +49,10 @@ Public Class MakeThumbnail
                     End Try
                 End If
                 ' Always JPEG, whatever extension TargetFile has.
-                tbm.Save(TargetFile, System.Drawing.Imaging.ImageFormat.Jpeg)
+                ' Through a stream, so that a backslash path is mapped under Mono like other file calls.
+                Using fs As New FileStream(TargetFile, FileMode.Create)
+                    tbm.Save(fs, System.Drawing.Imaging.ImageFormat.Jpeg)
+                End Using
                 tbm.Dispose()
                 tbm = Nothing
             End If
@@ -101,7 +104,9 @@ Public Class MakeThumbnail
 
                     End Try
                 End If
-                tbm.Save(TargetFile, System.Drawing.Imaging.ImageFormat.Jpeg)
+                Using fs As New FileStream(TargetFile, FileMode.Create)
+                    tbm.Save(fs, System.Drawing.Imaging.ImageFormat.Jpeg)
+                End Using
                 tbm.Dispose()
                 tbm = Nothing
             End If

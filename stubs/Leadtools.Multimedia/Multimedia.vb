@@ -1,8 +1,9 @@
 ' Stand-in for the LEADTOOLS multimedia assembly (Leadtools.Multimedia), which no package registry
 ' serves. Capture and playback talk to cameras and video decoders, which are not rebuilt here:
-' these are plain stand-ins that let the callers run. The capture control finds no device, the
-' player opens a file and keeps its play state but shows no frames, and the converter copies the
-' file unchanged. Only the members that the callers call.
+' these are plain stand-ins that let the callers run. The capture control finds one stand-in
+' camera whose frames are plain grey pictures, the player opens a file and keeps its play state
+' but shows no frames, and the converter copies the file unchanged. Only the members that the
+' callers call.
 Imports System.Drawing
 Imports System.IO
 Imports System.Windows.Forms
@@ -85,15 +86,20 @@ Public Class Compressors
 End Class
 
 ''' <summary>
-''' A capture window. No capture device is found, so its lists stay empty and capture cannot start.
+''' A capture window with one stand-in camera (640×480, no inputs or formats to choose). Once it
+''' is selected capture starts; a still is a plain grey frame, and a recording is a video of such
+''' frames that Debian's ffmpeg writes to TargetFile until capture stops.
 ''' </summary>
 Public Class CaptureCtrl
     Inherits Control
 
-    Public ReadOnly Property VideoDevices As New DeviceList(Of Device)
+    Private Capturing As Boolean
+    Private Recorder As Process
+
+    Public ReadOnly Property VideoDevices As New DeviceList(Of Device) From {New Device With {.FriendlyName = "Stand-in camera"}}
     Public ReadOnly Property VideoInputs As New DeviceList(Of Device)
     Public ReadOnly Property VideoCaptureSubTypes As New DeviceList(Of Device)
-    Public ReadOnly Property VideoCaptureSizes As New DeviceList(Of VideoCaptureSize)
+    Public ReadOnly Property VideoCaptureSizes As New DeviceList(Of VideoCaptureSize) From {New VideoCaptureSize With {.Width = 640, .Height = 480}}
     Public ReadOnly Property VideoCompressors As New Compressors
     Public Property VideoWindowSizeMode As SizeMode
     Public Property Preview As Boolean
@@ -101,18 +107,44 @@ Public Class CaptureCtrl
     Public Property TargetFormat As TargetFormatType
 
     Public Sub StartCapture(mode As CaptureMode)
-        Throw New InvalidOperationException("No capture device is selected.")
+        If VideoDevices.Selection < 0 Then Throw New InvalidOperationException("No capture device is selected.")
+        If mode = CaptureMode.RecordToFile Then
+            Recorder = Process.Start(New ProcessStartInfo("ffmpeg", "-y -loglevel error -re -f lavfi -i color=c=gray:s=640x480:r=15 -c:v mjpeg -f avi """ & TargetFile & """") With {.UseShellExecute = False, .RedirectStandardInput = True})
+        End If
+        Capturing = True
     End Sub
 
+    ''' <summary>
+    ''' Ends a recording: ffmpeg finishes the file when it reads q.
+    ''' </summary>
     Public Sub StopCapture()
+        If Recorder IsNot Nothing Then
+            Recorder.StandardInput.Write("q")
+            Recorder.StandardInput.Close()
+            Recorder.WaitForExit()
+            Recorder = Nothing
+        End If
+        Capturing = False
+    End Sub
+
+    Protected Overrides Sub Dispose(disposing As Boolean)
+        StopCapture()
+        MyBase.Dispose(disposing)
     End Sub
 
     Public Sub SaveStillBitmap(fileName As String, format As StillFormatType, quality As Integer, flags As Integer, timeout As Integer)
-        Throw New InvalidOperationException("No capture is running.")
+        Using frame = GetStillImage(timeout), fs = File.Create(fileName)
+            frame.Save(fs, Imaging.ImageFormat.Jpeg)
+        End Using
     End Sub
 
     Public Function GetStillImage(timeout As Integer) As Image
-        Throw New InvalidOperationException("No capture is running.")
+        If Not Capturing Then Throw New InvalidOperationException("No capture is running.")
+        Dim frame As New Bitmap(640, 480)
+        Using g = Graphics.FromImage(frame)
+            g.Clear(Color.Gray)
+        End Using
+        Return frame
     End Function
 End Class
 

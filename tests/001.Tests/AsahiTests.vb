@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Text
 Imports Microsoft.Win32
 Imports Xunit
 
@@ -15,35 +14,16 @@ Public Class AsahiTests
         End Sub
     End Class
 
-    ''' <summary>
-    ''' A small JPEG whose EXIF ImageDescription tag holds Description (none when Nothing).
-    ''' </summary>
-    Private Shared Sub SaveJpeg(FileName As String, Optional Description As String = Nothing)
-        Using bmp As New Bitmap(40, 30), ms As New MemoryStream
-            bmp.Save(ms, Imaging.ImageFormat.Jpeg)
-            Dim b = ms.ToArray()
-            If Description IsNot Nothing Then
-                Dim text = Encoding.ASCII.GetBytes(Description & vbNullChar)
-                Dim seg As New MemoryStream, w As New BinaryWriter(seg)
-                w.Write(Encoding.ASCII.GetBytes("Exif" & vbNullChar & vbNullChar & "II*" & vbNullChar))
-                w.Write(8) : w.Write(1S) : w.Write(&H10ES) : w.Write(2S) : w.Write(text.Length) : w.Write(26) : w.Write(0) : w.Write(text)
-                Dim app1 = seg.ToArray()
-                b = b.Take(2).Concat({&HFF, &HE1, CByte((app1.Length + 2) >> 8), CByte((app1.Length + 2) And 255)}).Concat(app1).Concat(b.Skip(2)).ToArray()
-            End If
-            File.WriteAllBytes(FileName, b)
-        End Using
-    End Sub
-
     <Fact>
     Public Sub RelayPicturesAreImportedOnTheTimerUntilStopped()
         Using base As New TestBase()
             Dim relay = Path.Combine(base.Folder, "relay")
             Directory.CreateDirectory(relay)
-            SaveJpeg(Path.Combine(relay, "12_0007109.jpg"), "2023:05:17 10:11:12")
-            SaveJpeg(Path.Combine(relay, "12_0008000.jpg"))
+            SavePicture(Path.Combine(relay, "12_0007109.jpg"), Tag:=&H10ES, Text:="2023:05:17 10:11:12")
+            SavePicture(Path.Combine(relay, "12_0008000.jpg"))
             File.SetLastWriteTime(Path.Combine(relay, "12_0008000.jpg"), #1/2/2022 3:00:00 PM#)
             File.WriteAllText(Path.Combine(relay, "12_0009300.jpg"), "no picture")
-            SaveJpeg(Path.Combine(relay, "unnamed.jpg"))
+            SavePicture(Path.Combine(relay, "unnamed.jpg"))
 
             Using f As New Form
                 f.Show()
@@ -87,15 +67,7 @@ Public Class AsahiTests
         Using base As New TestBase(), f As New Form
             f.Show()
             f.FBD.SelectedPath = base.Folder
-            Using t As New Timer With {.Interval = 300}
-                AddHandler t.Tick, Sub()
-                                       For Each o In Application.OpenForms.Cast(Of System.Windows.Forms.Form).Where(Function(d) d IsNot f).ToList
-                                           o.AcceptButton.PerformClick()
-                                       Next
-                                   End Sub
-                t.Start()
-                f.CmdFolder.PerformClick()
-            End Using
+            Answer(f, Sub() f.CmdFolder.PerformClick(), Function(d) True)
             Assert.Equal(base.Folder, f.tFil.Text)
         End Using
     End Sub
@@ -111,9 +83,7 @@ Public Class AsahiTests
             GetType(FrmMain).GetMethod("NI_DoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {f.NI, EventArgs.Empty})
             Assert.True(f.Visible)
             Assert.False(f.NI.Visible)
-            Using t As New Timer With {.Interval = 100}
-                AddHandler t.Tick, Sub() Application.OpenForms.Cast(Of System.Windows.Forms.Form).Where(Function(o) o IsNot f).ToList.ForEach(Sub(o) o.AcceptButton.PerformClick())
-                t.Start()
+            Using New Dialogs(f)
                 f.CmdClose.PerformClick()
             End Using
             Assert.True(f.IsDisposed)

@@ -9,9 +9,7 @@ Public Class BatchImportTests
             Dim src = Path.Combine(base.Folder, "src")
             For k = 1 To 7
                 Directory.CreateDirectory(Path.Combine(src, k.ToString))
-                Using bmp As New Bitmap(40, 30)
-                    bmp.Save(Path.Combine(src, k.ToString, "a.jpg"), Imaging.ImageFormat.Jpeg)
-                End Using
+                SavePicture(Path.Combine(src, k.ToString, "a.jpg"))
             Next
             ' Patient 4 starts the second batch; its error would be logged once by each batch that
             ' imports it.
@@ -24,13 +22,7 @@ Public Class BatchImportTests
                 f.TxtParent.Text = src
                 f.TxtTani.Text = "3"
                 f.TxtLastKno.Text = "8"
-                Using t As New Timer With {.Interval = 200}
-                    AddHandler t.Tick, Sub()
-                                           For Each o In Application.OpenForms.Cast(Of Form).Where(Function(d) d IsNot f).ToList
-                                               If o.Text = "確認" Then o.AcceptButton.PerformClick() Else o.Close()
-                                           Next
-                                       End Sub
-                    t.Start()
+                Using New Dialogs(f)
                     f.BtnImport.PerformClick()
                 End Using
             End Using

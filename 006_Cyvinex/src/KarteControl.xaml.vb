@@ -832,7 +832,7 @@ DirectCast(Scl.Template.FindName("PART_HorizontalScrollBar", Scl), Primitives.Sc
         IMG.Source = BI
         Dim ii As New ImageInfomation
         ii.ImageType = ImageTypeEnum.Sound
-        ii.ExeID = ExeIDEnum.Sound
+        ii.ExeID = ExeIDEnum.Other
         ii.ID = FN
         ii.ImageDate = Today
         ii.KNo = Me.KI.KaruteNo
@@ -1704,26 +1704,26 @@ DirectCast(Scl.Template.FindName("PART_HorizontalScrollBar", Scl), Primitives.Sc
                 MakeThumbnail.GetThumImage(NewPath, MakeThumbnail.GetThumFileName(NewPath))
                 MakeThumbnail.GetThumImage500(NewPath, MakeThumbnail.GetThumFileName500(NewPath))
                 If SourceFile = "" Then
-                    ii.ImageType = Cyvinex.ImageTypeEnum.Image
-                    ii.ExeID = ExeIDEnum.Image
+                    ii.ImageType = Cyvinex.ImageTypeEnum.Other
+                    ii.ExeID = ExeIDEnum.Picture
                 Else
                     ' Unknown extensions are treated as documents.
                     Select Case Path.GetExtension(SourceFile).ToLower
                         Case ".pdf"
-                            ii.ImageType = ImageTypeEnum.Document
+                            ii.ImageType = ImageTypeEnum.PDF
                             ii.ExeID = ExeIDEnum.Pdf
                         Case ".doc", ".xls", ".docx", ".xlsx", ".ppt", ".pptx"
-                            ii.ImageType = ImageTypeEnum.Document
-                            ii.ExeID = ExeIDEnum.Document
+                            ii.ImageType = ImageTypeEnum.Other
+                            ii.ExeID = ExeIDEnum.Other
                         Case ".png", ".bmp"
-                            ii.ImageType = ImageTypeEnum.Image
-                            ii.ExeID = ExeIDEnum.Image
+                            ii.ImageType = ImageTypeEnum.Other
+                            ii.ExeID = ExeIDEnum.Picture
                         Case ".mp4"
-                            ii.ImageType = ImageTypeEnum.Movie
-                            ii.ExeID = ExeIDEnum.Movie
+                            ii.ImageType = ImageTypeEnum.Video
+                            ii.ExeID = ExeIDEnum.VideoMP4
                         Case Else
-                            ii.ImageType = ImageTypeEnum.Document
-                            ii.ExeID = ExeIDEnum.Document
+                            ii.ImageType = ImageTypeEnum.Other
+                            ii.ExeID = ExeIDEnum.Other
                     End Select
                     System.IO.File.Copy(SourceFile, Path.Combine(NewFolder, FN & Path.GetExtension(SourceFile).ToLower))
                     ii.SourceFile = FN & Path.GetExtension(SourceFile).ToLower
@@ -1778,7 +1778,7 @@ DirectCast(Scl.Template.FindName("PART_HorizontalScrollBar", Scl), Primitives.Sc
             Else
                 Dim s As String = MakeThumbnail.GetThumFileName(FileName)
                 If Not File.Exists(s) Then
-                    MakeThumbnail.GetThumImage500(FileName, s)
+                    MakeThumbnail.GetThumImage(FileName, s)
                 End If
                 BI = New BitmapImage
                 ReadBitmapImageFromStream(BI, s)

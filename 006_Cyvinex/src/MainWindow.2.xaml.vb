@@ -64,37 +64,7 @@ Partial Public Class MainWindow
 
         Dim BkFolder As String = Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "Clinical")
         Try
-            '２）バックアップファイル生成処理(５世代)
-            '  削除前のバックアップファイル生成
-
-            For i As Integer = 5 To 1 Step -1
-                Dim fn1 As String = Path.Combine(BkFolder, fname2 & "_" & CStr(i) & fext)
-                Dim fn2 As String = Path.Combine(BkFolder, fname2 & "_" & CStr(i + 1) & fext)
-
-                ' A failed delete or copy here is ignored and the save carries on.
-                If File.Exists(fn1) Then
-                    Try
-                        If i = 5 Then
-                            File.Delete(fn1)
-                        Else
-                            File.Copy(fn1, fn2, True)
-                        End If
-                    Catch ex As Exception
-
-                    End Try
-                End If
-            Next
-            ''  保存前バックアップファイル
-            If File.Exists(Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "Clinical", "KN" & CStr(NowKni.No) & ".isf")) Then
-                ' Generation 1 is the chart file as it stood before this save; it sits in the same
-                ' Clinical folder as the live file.
-                Dim fn As String = Path.Combine(BkFolder, fname2 & "_" & CStr(1) & fext)
-                Try
-                    File.Copy(Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "Clinical", "KN" & CStr(NowKni.No) & ".isf"), fn, True)
-                Catch ex As Exception
-
-                End Try
-            End If
+            KNFile.Backup(BkFolder, fname2, fext)
 
 
             ' This must run before the stroke and XML writes, because it rebuilds NowKni's image

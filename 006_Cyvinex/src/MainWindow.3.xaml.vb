@@ -233,44 +233,7 @@ Partial Public Class MainWindow
             WriteLog("データ削除：" & System.IO.Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "Clinical", "KN" & itm.No & ".xml"))
             IC.InkC.Visibility = Visibility.Collapsed
 
-            ' The main file and the _1 to _5 files, both .isf and .xml, are removed. Each file is
-            ' checked first so that a missing one is skipped.
-            If File.Exists(Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "Clinical", "KN" & itm.No & ".isf")) Then
-                File.Delete(Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "Clinical", "KN" & itm.No & ".isf"))
-            End If
-            If File.Exists(Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "Clinical", "KN" & itm.No & ".xml")) Then
-                File.Delete(Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "Clinical", "KN" & itm.No & ".xml"))
-            End If
-            If File.Exists(Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "Clinical", "KN" & itm.No & "_1.isf")) Then
-                File.Delete(Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "Clinical", "KN" & itm.No & "_1.isf"))
-            End If
-            If File.Exists(Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "Clinical", "KN" & itm.No & "_1.xml")) Then
-                File.Delete(Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "Clinical", "KN" & itm.No & "_1.xml"))
-            End If
-            If File.Exists(Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "Clinical", "KN" & itm.No & "_2.isf")) Then
-                File.Delete(Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "Clinical", "KN" & itm.No & "_2.isf"))
-            End If
-            If File.Exists(Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "Clinical", "KN" & itm.No & "_2.xml")) Then
-                File.Delete(Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "Clinical", "KN" & itm.No & "_2.xml"))
-            End If
-            If File.Exists(Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "Clinical", "KN" & itm.No & "_3.isf")) Then
-                File.Delete(Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "Clinical", "KN" & itm.No & "_3.isf"))
-            End If
-            If File.Exists(Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "Clinical", "KN" & itm.No & "_3.xml")) Then
-                File.Delete(Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "Clinical", "KN" & itm.No & "_3.xml"))
-            End If
-            If File.Exists(Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "Clinical", "KN" & itm.No & "_4.isf")) Then
-                File.Delete(Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "Clinical", "KN" & itm.No & "_4.isf"))
-            End If
-            If File.Exists(Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "Clinical", "KN" & itm.No & "_4.xml")) Then
-                File.Delete(Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "Clinical", "KN" & itm.No & "_4.xml"))
-            End If
-            If File.Exists(Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "Clinical", "KN" & itm.No & "_5.isf")) Then
-                File.Delete(Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "Clinical", "KN" & itm.No & "_5.isf"))
-            End If
-            If File.Exists(Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "Clinical", "KN" & itm.No & "_5.xml")) Then
-                File.Delete(Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "Clinical", "KN" & itm.No & "_5.xml"))
-            End If
+            KNFile.Delete(Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "Clinical"), itm.No)
             MakeList()
             If BS.KarteNoteMenuFlg Then
                 If SpPage.Children.Count > 1 Then
@@ -404,6 +367,7 @@ Partial Public Class MainWindow
                             rect.Y = bmp.Height * 0.92
                             g.FillRectangle(System.Drawing.Brushes.White, rect)
                         Next
+                        bmp.Save(tmp, System.Drawing.Imaging.ImageFormat.Jpeg)
                     End If
                 End If
             End If
@@ -432,12 +396,7 @@ Partial Public Class MainWindow
             If IO.Directory.Exists(Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "Clinical")) = False Then
                 IO.Directory.CreateDirectory(Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "Clinical"))
             End If
-            ' KN.lock is overwritten with this computer's name each time a patient is opened.
-            Using sw As New StreamWriter(Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "Clinical", "KN.lock"))
-                sw.WriteLine(My.Computer.Name)
-                sw.Flush()
-                sw.Close()
-            End Using
+            KNFile.Lock(Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "Clinical"))
 
             ' Resetting the flag makes the image list load again for the new patient.
             LoadILFlg = False

@@ -16,10 +16,6 @@ Imports System.Windows.Automation.Peers
 Partial Public Class MainWindow
     Inherits System.Windows.Window
 
-    Public Property gr As GlobalRegistry
-    Public Property BS As BaseSettingInfo
-    Public Property KI As KanjyaItem
-
     ''' <summary>
     ''' Records where a left-button press starts on the toolbar, relative to the toolbar itself; the
     ''' move handler compares against it.

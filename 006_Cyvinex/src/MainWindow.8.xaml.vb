@@ -10,8 +10,6 @@ Imports System.Windows.Media
 Partial Public Class MainWindow
     Inherits System.Windows.Window
 
-    Private _contentLoaded As Boolean
-
     Private Class ButtonItemClass
         Public Property Year As String
         Public Property KbnName As String

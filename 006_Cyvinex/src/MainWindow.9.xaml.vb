@@ -117,8 +117,8 @@ Partial Public Class MainWindow
                         If fn > -1 Then
                             ki.Filename = ki.Filename.Substring(fn, ki.Filename.Length - fn)
                             ki.ii.SchemaFlg = 1
-                            ki.ii.ImageType = ImageTypeEnum.マスタ
-                            ki.ii.ExeID = ExeIDEnum.カルテノート
+                            ki.ii.ImageType = ImageTypeEnum.Other
+                            ki.ii.ExeID = ExeIDEnum.Other
                         End If
                     End If
 

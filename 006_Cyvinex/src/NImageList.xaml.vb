@@ -256,7 +256,7 @@ Public Class NImageList
                 If _IntraOralVisible = False Then
                     B = False
                 End If
-            Case ImageTypeEnum.Pano
+            Case ImageTypeEnum.Panorama
                 If _PanoVisible = False Then
                     B = False
                 End If
@@ -533,8 +533,8 @@ Public Class NImageList
         Dim ItemHeight As Integer = 120
 
         Dim I2 As New ImageInfomation
-        I2.ExeID = ExeIDEnum.FileKanri
-        I2.ImageType = ImageTypeEnum.Select
+        I2.ExeID = ExeIDEnum.Other
+        I2.ImageType = ImageTypeEnum.Other
         I2.SchemaFlg = 1
 
         AddHandler Bt.Click, AddressOf Image_Click

@@ -13,7 +13,8 @@ Public Class WinEraseWidth
                                                                         Cmd4.Click,
                                                                         Cmd5.Click,
                                                                         Cmd6.Click
-    ' Tag comes from XAML as a string such as "16". CInt turns it into 4 to 32.
+    ' Tag comes from XAML as a string, "1" to "6": KarteControl.EraseWidth's squares of 8, 16 and 24
+    ' (1 to 3) and circles of the same sizes (4 to 6).
     EraseWidth = CInt(CType(sender, Button).Tag)
     Me.DialogResult = True
   End Sub

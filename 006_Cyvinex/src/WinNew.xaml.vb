@@ -50,9 +50,8 @@ Public Class WinNew
       Else
         ReturnKnItem.Name = Now.ToString("yyyy/MM")
       End If
-      ReturnKnItem.Name = Now.ToString("yyyy/MM")
       ReturnKnItem.KbnName = "ノート"
-      ReturnKnItem.PaperType = KNPaperTypeEnum.Base
+      ReturnKnItem.PaperType = KNPaperTypeEnum.Note
       ReturnKnItem.Width = BS.KarteNoteDefaultWidth
       ReturnKnItem.Height = BS.KarteNoteDefaultHeight
       ' The string round trip drops fractions of a second, so 12:34:56.789 becomes 12:34:56.
@@ -71,7 +70,7 @@ Public Class WinNew
       With ReturnKnItem
         .Name = Now.ToString("yyyy/MM")
         .KbnName = template.Name
-        .PaperType = KNPaperTypeEnum.Background
+        .PaperType = KNPaperTypeEnum.Paper
         .BackImageH = template.ImageH
         .BackImageW = template.ImageW
         .BackImageX = template.ImageX

@@ -76,15 +76,15 @@ Partial Public Class WinPrint
                         doc.Pages.Add(New PDFPage())
                         Select Case MWindow.NowKni.PrintSIze
                             Case KNPrintSizeEnum.短冊
-                                doc.Pages(doc.Pages.Count - 1).Size = PDFPageSize.A3
+                                doc.Pages(doc.Pages.Count - 1).Size = PDFPageSize.A7
                             Case KNPrintSizeEnum.A6
-                                doc.Pages(doc.Pages.Count - 1).Size = PDFPageSize.A4
+                                doc.Pages(doc.Pages.Count - 1).Size = PDFPageSize.A6
                             Case KNPrintSizeEnum.A5
                                 doc.Pages(doc.Pages.Count - 1).Size = PDFPageSize.A5
                             Case KNPrintSizeEnum.A4
-                                doc.Pages(doc.Pages.Count - 1).Size = PDFPageSize.A6
+                                doc.Pages(doc.Pages.Count - 1).Size = PDFPageSize.A4
                             Case KNPrintSizeEnum.A3
-                                doc.Pages(doc.Pages.Count - 1).Size = PDFPageSize.A7
+                                doc.Pages(doc.Pages.Count - 1).Size = PDFPageSize.A3
                         End Select
                         Dim canvas As PDFCanvas = doc.Pages(doc.Pages.Count - 1).Canvas
                         Dim imgx = New PDFImage(im)

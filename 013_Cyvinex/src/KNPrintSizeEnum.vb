@@ -7,4 +7,7 @@ Public Enum KNPrintSizeEnum
     A5
     B4
     B5
+    A6
+    ''' <summary>短冊: a strip, printed on A7</summary>
+    短冊
 End Enum

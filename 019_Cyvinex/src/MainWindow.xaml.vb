@@ -29,7 +29,6 @@ Public Class MainWindow
     Private PlusMode As Boolean = False
     Private NotSave As Boolean = False
     Private MakePictureMode As Boolean = False
-    Private Codec As New RasterCodecs         '//image保存用
 
     Public sXInfo As New List(Of String)
     Public TpNewFlg As Boolean = False
@@ -169,8 +168,8 @@ Public Class MainWindow
             Exit Sub
         End If
 
-        Functions.SetTantoCmb(BS, CmbIshi, TantosyaEnum.医師, True)
-        Functions.SetTantoCmb(BS, CmbEiseishi, TantosyaEnum.衛生士, True)
+        Functions.SetTantoCmb(BS, CmbIshi, TantosyaEnum.Dr, True)
+        Functions.SetTantoCmb(BS, CmbEiseishi, TantosyaEnum.Dh, True)
 
         MakeList()
         ' An exact date match reopens the saved record; otherwise a blank one is started. In
@@ -387,7 +386,7 @@ Public Class MainWindow
         DataChange = False
         ' In picture mode the process writes the chart JPEG for this record and exits with 0 on
         ' success or -1 on failure. This happens inside the constructor, so the window is never
-        ' shown.
+        ' shown. RC.exe's own start (RCStart) serves -a before any window is made.
         If MakePictureMode Then
             Try
                 Dim ImageFile = NFil.GetFullPath(GR.GetPatientFolder(RD.KNo), "CP\RC" & RD.Kensabi.ToString("yyyyMMdd") & ".jpg")
@@ -530,8 +529,8 @@ Public Class MainWindow
                 Dim II As New ImageInfomation
                 II.SourceFile = "RC" & cl.Kensabi.ToString("yyyyMMdd") & ".xml"
                 II.ImageDate = RD.Kensabi
-                II.ExeID = ExeIDEnum.RC管理
-                II.ImageType = ImageTypeEnum.職員指導
+                II.ExeID = ExeIDEnum.RC
+                II.ImageType = ImageTypeEnum.Clinical
                 II.KNo = GR.GetPatientNo(KNo)
                 ' The chart JPEG is rendered only after its info XML is written. The XML path is
                 ' queued in sXInfo so that it can be passed to DE.exe on close.
@@ -554,106 +553,6 @@ Public Class MainWindow
         Catch ex As Exception
             Return False
         End Try
-    End Function
-    ''' <summary>
-    ''' Renders the radar chart for the record into a 24-bit JPEG at Fn, independently of the
-    ''' on-screen chart. It returns False on any failure.
-    ''' </summary>
-    Private Function SetImage(ByVal rd As RCItem, ByVal Fn As String) As Boolean
-
-        Dim Rx As Integer = 2000
-        Dim Ry As Integer = 1140
-        Dim R As Integer = 500
-        Dim Ct As New System.Drawing.Point(Rx / 2, Ry / 2)
-        Dim ItemMargin As String = 5
-        Dim MeisyoMargin As String = 3
-        Dim ItemCount = rd.Items.Count
-        Try
-            Dim RI As New Leadtools.RasterImage(Leadtools.RasterMemoryFlags.Conventional, Rx, Ry, 24, Leadtools.RasterByteOrder.Bgr, Leadtools.RasterViewPerspective.TopLeft, Nothing, IntPtr.Zero, 0)
-            Try
-                Dim Fil As New FillCommand
-                Fil.Color = Leadtools.Drawing.RasterColorConverter.FromColor(System.Drawing.ColorTranslator.FromHtml("#FFF"))
-                Fil.Run(RI)
-            Catch ex As Exception
-                MessageBox.Show("背景色設定が正しくありません。")
-                Return False
-            End Try
-            Using gc As Leadtools.Drawing.RasterImageGdiPlusGraphicsContainer = New Leadtools.Drawing.RasterImageGdiPlusGraphicsContainer(RI)
-                Using g = gc.Graphics
-                    Using p = New System.Drawing.Pen(System.Drawing.ColorTranslator.FromHtml("#000"), 2)
-                        Using p2 = New System.Drawing.Pen(System.Drawing.ColorTranslator.FromHtml("#0080FF"), 2)
-                            Using sb = New System.Drawing.SolidBrush(System.Drawing.ColorTranslator.FromHtml("#0080FF"))
-                                Using f = New System.Drawing.Font("ＭＳ ゴシック", 60, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Pixel)
-                                    Dim pi1(ItemCount - 1) As System.Drawing.Point
-                                    Dim pi2(ItemCount - 1) As System.Drawing.Point
-                                    For i = 0 To ItemCount - 1
-                                        ' Spoke i sits at angle PI - i*2*PI/n, so item 0 points
-                                        ' straight up and the items run clockwise. With 4 items on
-                                        ' the 2000x1140 canvas (centre 1000,570, radius 500), the
-                                        ' tips are at (1000,70), (1500,570), (1000,1070) and
-                                        ' (500,570).
-                                        pi1(i).X = Math.Sin(Math.PI - i * 2 * Math.PI / ItemCount) * R + Ct.X
-                                        pi1(i).Y = Math.Cos(Math.PI - i * 2 * Math.PI / ItemCount) * R + Ct.Y
-                                        Dim HyokaChart = rd.Items(i).HyokaChart
-                                        If HyokaChart = 0.0 Then
-                                            HyokaChart = 0.1
-                                        End If
-                                        ' The score point lies on the same spoke, scaled by
-                                        ' HyokaChart. A score of 0 is drawn at 0.1 of the radius,
-                                        ' the same floor SetData uses, so the shape never
-                                        ' collapses into the centre.
-                                        pi2(i).X = Math.Sin(Math.PI - i * 2 * Math.PI / ItemCount) * R * HyokaChart + Ct.X
-                                        pi2(i).Y = Math.Cos(Math.PI - i * 2 * Math.PI / ItemCount) * R * HyokaChart + Ct.Y
-                                    Next
-
-                                    ' The filled score polygon is drawn first, so the outline,
-                                    ' spokes and labels stay visible on top of it.
-                                    g.FillPolygon(sb, pi2)
-                                    g.DrawPolygon(p, pi1)
-                                    For i = 0 To ItemCount - 1
-                                        Dim Msize = g.MeasureString(rd.Items(i).Meisyo, f)
-                                        Dim NewP As New System.Drawing.Point
-                                        ' Labels are placed by which side of the centre the tip
-                                        ' lies on. A tip level with the centre gets a vertically
-                                        ' centred label. A tip below the centre gets a label
-                                        ' underneath it, and a tip above gets one on top. The
-                                        ' exact comparisons work because the coordinates are whole
-                                        ' numbers, so a near-zero sine times the radius rounds to
-                                        ' the centre value.
-                                        If pi1(i).Y = Ct.Y Then
-                                            NewP.Y = (pi1(i).Y - Msize.Height / 2)
-                                        Else
-                                            If pi1(i).Y > Ct.Y Then
-                                                NewP.Y = pi1(i).Y + MeisyoMargin
-                                            Else
-                                                NewP.Y = pi1(i).Y - Msize.Height - MeisyoMargin
-                                            End If
-                                        End If
-                                        If pi1(i).X = Ct.X Then
-                                            NewP.X = (pi1(i).X - Msize.Width / 2)
-                                        Else
-                                            If pi1(i).X > Ct.X Then
-                                                NewP.X = pi1(i).X + ItemMargin
-                                            Else
-                                                NewP.X = pi1(i).X - Msize.Width - ItemMargin
-                                            End If
-                                        End If
-                                        g.DrawString(rd.Items(i).Meisyo, f, System.Drawing.Brushes.Black, NewP)
-                                        g.DrawLine(p, Ct, pi1(i))
-                                    Next
-
-                                    Codec.Save(RI, Fn, Leadtools.RasterImageFormat.Jpg, 24)
-                                End Using
-                            End Using
-                        End Using
-                    End Using
-                End Using
-            End Using
-
-        Catch ex As Exception
-            Return False
-        End Try
-        Return True
     End Function
     ''' <summary>
     ''' The close is cancelled only when the save prompt is cancelled or the save fails. With -p,
@@ -749,7 +648,7 @@ Public Class MainWindow
             If dlg.ShowDialog Then
                 RD = (From c In RL Where c.Kensabi = CDate(dlg.SelectedDate)).FirstOrDefault
                 If RD Is Nothing Then
-                    NewData(UI.SelectedDate)
+                    NewData(CDate(dlg.SelectedDate))
                 End If
                 OpenData()
             End If
@@ -806,11 +705,13 @@ Public Class MainWindow
                     End If
                 End If
             Case "CmdPrint"
-                ' Printing always saves first. If that save succeeds, DataChange is False and
-                ' Print does not prompt. If it fails, the flag stays True and Print offers the
-                ' save again.
-                DataChange = True
-                DataSave()
+                ' Printing saves first, unless the record is locked. If that save succeeds,
+                ' DataChange is False and Print does not prompt. If it fails, the flag stays True
+                ' and Print offers the save again.
+                If Not NotSave Then
+                    DataChange = True
+                    DataSave()
+                End If
                 Print()
         End Select
     End Sub

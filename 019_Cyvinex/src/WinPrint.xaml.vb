@@ -40,23 +40,23 @@ Public Class WinPrint
     ''' </summary>
     Private Function SetAlign(ByVal bp As LayoutPosition, ByVal tfo As PDF4NET.Graphics.Shapes.PDFTextFormatOptions) As PDF4NET.Graphics.Shapes.PDFTextFormatOptions
         Select Case bp
-            Case LayoutPosition.LT
+            Case LayoutPosition.TopLeft
                 tfo.Align = PDFTextAlign.TopLeft
-            Case LayoutPosition.CT
+            Case LayoutPosition.TopCenter
                 tfo.Align = PDFTextAlign.TopCenter
-            Case LayoutPosition.RT
+            Case LayoutPosition.TopRight
                 tfo.Align = PDFTextAlign.TopRight
-            Case LayoutPosition.LM
+            Case LayoutPosition.MiddleLeft
                 tfo.Align = PDFTextAlign.MiddleLeft
-            Case LayoutPosition.CM
+            Case LayoutPosition.MiddleCenter
                 tfo.Align = PDFTextAlign.MiddleCenter
-            Case LayoutPosition.RM
+            Case LayoutPosition.MiddleRight
                 tfo.Align = PDFTextAlign.MiddleRight
-            Case LayoutPosition.LB
+            Case LayoutPosition.BottomLeft
                 tfo.Align = PDFTextAlign.BottomLeft
-            Case LayoutPosition.CB
+            Case LayoutPosition.BottomCenter
                 tfo.Align = PDFTextAlign.BottomCenter
-            Case LayoutPosition.RB
+            Case LayoutPosition.BottomRight
                 tfo.Align = PDFTextAlign.BottomRight
         End Select
         Return tfo
@@ -142,7 +142,7 @@ Public Class WinPrint
                         Dim bsh As New PDF4NET.Graphics.PDFBrush(fillcol)
                         g.DrawRectangle(bsh, rct.Print.X, rct.Print.Y + BaseY, rct.Print.W, rct.Print.H)
                     End If
-                    g.DrawLine(pen, rct.Print.X, rct.Print.Y + BaseY, rct.Print.X + rct.Print.W, rct.Print.Y + rct.Print.H + BaseY)
+                    g.DrawRectangle(pen, rct.Print.X, rct.Print.Y + BaseY, rct.Print.W, rct.Print.H)
                 Next
             End If
         End If
@@ -170,18 +170,18 @@ Public Class WinPrint
         ' Wider than the box keeps the full width and moves vertically. Top positions fall through
         ' and keep the whole box.
         If ImgW / ImgH > r.W / r.H Then
-            If bp = LayoutPosition.CB Or bp = LayoutPosition.LB Or bp = LayoutPosition.RB Then
+            If bp = LayoutPosition.BottomCenter Or bp = LayoutPosition.BottomLeft Or bp = LayoutPosition.BottomRight Then
                 ret.Y = r.Y + r.H - (r.W / ImgW * ImgH)
                 ret.Height = r.W / ImgW * ImgH
-            ElseIf bp = LayoutPosition.LM Or bp = LayoutPosition.CM Or bp = LayoutPosition.RM Then
+            ElseIf bp = LayoutPosition.MiddleLeft Or bp = LayoutPosition.MiddleCenter Or bp = LayoutPosition.MiddleRight Then
                 ret.Y = r.Y + (r.H - (r.W / ImgW * ImgH)) / 2
                 ret.Height = r.W / ImgW * ImgH
             End If
         ElseIf ImgW / ImgH < r.W / r.H Then
-            If bp = LayoutPosition.CB Or bp = LayoutPosition.CM Or bp = LayoutPosition.CT Then
+            If bp = LayoutPosition.BottomCenter Or bp = LayoutPosition.MiddleCenter Or bp = LayoutPosition.TopCenter Then
                 ret.Width = r.H / ImgH * ImgW
                 ret.X = r.X + (r.W - ret.Width) / 2
-            ElseIf bp = LayoutPosition.RB Or bp = LayoutPosition.RM Or bp = LayoutPosition.RT Then
+            ElseIf bp = LayoutPosition.BottomRight Or bp = LayoutPosition.MiddleRight Or bp = LayoutPosition.TopRight Then
                 ret.Width = r.H / ImgH * ImgW
                 ret.X = r.X + r.W - ret.Width
             End If
@@ -261,14 +261,14 @@ Public Class WinPrint
         Dim karuteno As String = NFil.GetFullPath(Registry.GetPatientFolder(Patient.KaruteNo), "CP\RC" & CurrentRecord.Kensabi.ToString("yyyyMMdd") & ".jpg")
         If NFil.FileExt(karuteno) And PrintProfile.Chart.W > 0 Then
             Dim ch As New PDF4NET.Graphics.Shapes.PDFImage(karuteno)
-            Dim size As Drawing.Rectangle = GetPosition(LayoutPosition.CT, ch.Width, ch.Height, PrintProfile.Chart)
+            Dim size As Drawing.Rectangle = GetPosition(LayoutPosition.TopCenter, ch.Width, ch.Height, PrintProfile.Chart)
             g.DrawImage(ch, size.X, size.Y, size.Width, size.Height, 0, PDF4NET.Graphics.Shapes.PDFKeepAspectRatio.Expand)
         End If
         If CurrentRecord.HanteiImage <> "" AndAlso PrintProfile.Hantei IsNot Nothing Then
             Dim Hantei As String = NFil.GetFullPath(Registry.GetBaseFolder, "Master\RCHantei\" & CurrentRecord.HanteiImage)
             If NFil.FileExt(Hantei) And PrintProfile.Hantei.W > 0 Then
                 Dim ch As New PDF4NET.Graphics.Shapes.PDFImage(Hantei)
-                Dim size As Drawing.Rectangle = GetPosition(LayoutPosition.CT, ch.Width, ch.Height, PrintProfile.Hantei)
+                Dim size As Drawing.Rectangle = GetPosition(LayoutPosition.TopCenter, ch.Width, ch.Height, PrintProfile.Hantei)
                 g.DrawImage(ch, size.X, size.Y, size.Width, size.Height, 0, PDF4NET.Graphics.Shapes.PDFKeepAspectRatio.Expand)
             End If
         End If
@@ -294,9 +294,10 @@ Public Class WinPrint
                 Dim fnt1 As New System.Drawing.Font(b.FontFamily, b.FontSize)
                 Dim trueTypeFont1 As New TrueTypeFont(fnt1, True, True)
                 Dim tfo1 As New PDF4NET.Graphics.Shapes.PDFTextFormatOptions
-                ' tfo1 ends up as the shared tfo, not a separate copy, so all entries in tfos
-                ' point to one object whose Align is whatever SetAlign set last.
-                tfo1 = SetAlign(b.Position, tfo)
+                ' Each field keeps options of its own, so its alignment is not changed by the next
+                ' field's.
+                tfo1.BreakLongWords = tfo.BreakLongWords
+                tfo1 = SetAlign(b.Position, tfo1)
                 Dim col As Drawing.Color = System.Drawing.ColorTranslator.FromHtml(b.Color)
                 Dim fcol1 As New PDF4NET.Graphics.PDFRgbColor(col)
                 Dim Brush1 As New PDF4NET.Graphics.PDFBrush(fcol1)
@@ -491,11 +492,11 @@ Public Class WinPrint
                 End Try
             End If
             Dim IInfo As New ImageInfomation
-            IInfo.ExeID = ExeIDEnum.CP
+            IInfo.ExeID = ExeIDEnum.RC
             IInfo.ID = fname
             ' Formatting and parsing the date drops the time part.
             IInfo.ImageDate = CDate(CurrentRecord.Kensabi.ToString("yyyy/MM/dd"))
-            IInfo.ImageType = ImageTypeEnum.RC
+            IInfo.ImageType = ImageTypeEnum.PDF
             IInfo.SourceFile = fname
             IInfo.KNo = Patient.KaruteNo
             Try

@@ -126,7 +126,7 @@ Namespace Graphics.Fonts
     ''' <summary>The face, size and style of a GDI+ font, used through PDFsharp.</summary>
     Public Class TrueTypeFont
         Private ReadOnly Name As String
-        Private ReadOnly Size As Double
+        Public ReadOnly Property Size As Double
         Private ReadOnly Style As XFontStyleEx
 
         Public Sub New(font As System.Drawing.Font, embed As Boolean, unicode As Boolean)
@@ -137,6 +137,14 @@ Namespace Graphics.Fonts
 
         Friend Function ToXFont() As XFont
             Return New XFont(Name, Size, Style, New XPdfFontOptions(PdfSharp.Pdf.PdfFontEncoding.Unicode))
+        End Function
+
+        ''' <summary>Width of the text in one line, in points.</summary>
+        Public Function MeasureString(Text As String) As Double
+            FontFiles.Register()
+            Using g = XGraphics.CreateMeasureContext(New XSize(1000, 1000), XGraphicsUnit.Point, XPageDirection.Downwards)
+                Return g.MeasureString(Text, ToXFont()).Width
+            End Using
         End Function
     End Class
 
@@ -211,6 +219,22 @@ Namespace Graphics.Shapes
         Public Sub New(img As System.Drawing.Image)
             Data = Png(img)
         End Sub
+
+        ''' <summary>Size of the picture in pixels.</summary>
+        Public ReadOnly Property Width As Integer
+            Get
+                Using img = System.Drawing.Image.FromStream(New IO.MemoryStream(Data))
+                    Return img.Width
+                End Using
+            End Get
+        End Property
+        Public ReadOnly Property Height As Integer
+            Get
+                Using img = System.Drawing.Image.FromStream(New IO.MemoryStream(Data))
+                    Return img.Height
+                End Using
+            End Get
+        End Property
 
         Private Shared Function Png(img As System.Drawing.Image) As Byte()
             Using ms As New IO.MemoryStream

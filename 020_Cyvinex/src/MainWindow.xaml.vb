@@ -14,9 +14,9 @@ Imports Leadtools.Windows.Controls
 ''' </summary>
 Public Class MainWindow
 
-    Dim UI As New UIHelper(gr, BS)
     Dim gr As New GlobalRegistry(False, True, False, False)
     Dim BS As BaseSettingInfo = gr.BS
+    Dim UI As New UIHelper(gr, BS)
     Dim KNo As String
     Dim KI As KanjyaItem
     Dim NotAction As Boolean = False
@@ -124,8 +124,8 @@ Public Class MainWindow
         End If
 
 
-        Functions.SetTantoCmb(BS, CmbEiseishi, TantosyaEnum.EiseiSi, True)
-        Functions.SetTantoCmb(BS, CmbIshi, TantosyaEnum.Ishi, True)
+        Functions.SetTantoCmb(BS, CmbEiseishi, TantosyaEnum.Dh, True)
+        Functions.SetTantoCmb(BS, CmbIshi, TantosyaEnum.Dr, True)
 
         VS(0) = V1
         VS(1) = V2
@@ -170,7 +170,7 @@ Public Class MainWindow
         End Try
         DataChange = False
         ' Picture mode forces a save even when nothing changed, then exits with 0 on success and
-        ' -1 on failure.
+        ' -1 on failure. Diagnodent.exe's own start (DiagStart) serves -a before any window is made.
         If MakePictureMode Then
             DataChange = True
             If DataSave() Then
@@ -213,21 +213,8 @@ Public Class MainWindow
     ''' dates, newest first. A missing folder leaves both lists empty.
     ''' </summary>
     Public Sub MakeList()
-        Dim DrInfo As DirectoryInfo
-        DrInfo = New DirectoryInfo(Path.Combine(gr.GetPatientFolder(KNo), "Clinical"))
-
         DL.Clear()
-        If DrInfo.Exists Then
-
-
-            For Each FI As FileInfo In DrInfo.GetFiles("DIAG*.xml")
-
-                Dim KD As DiagItem = GlobalRegistry.NXmlClass.LoadXmlClass(FI.FullName, GetType(DiagItem))
-                If KD IsNot Nothing Then
-                    DL.Add(KD)
-                End If
-            Next
-        End If
+        DL.AddRange(LoadExams(gr, KNo))
         Dim d0 = (From p As DiagItem In DL Order By p.Kensabi Descending)
         KL.Clear()
 
@@ -243,40 +230,7 @@ Public Class MainWindow
     ''' Any other character adds nothing, so ShishikiSave must hold only the digits 0–7.
     ''' </summary>
     Private Sub SetNewData(D As Date)
-        Dim DD1 As New DiagItem
-        DD1.Kensabi = D
-        DD1.Point = 0
-        DD1.Biko = ""
-        DD1.Data = New List(Of DiagSubItem)
-
-        DD1.KNo = KI.KaruteNo
-        If KI.ShishikiSave = "" Or KI.ShishikiSave = Nothing Then
-            ' Default chart used when the patient has none. It is also written back into KI.
-            KI.ShishikiSave = "00000000001111111700111111170011111117001111111700"
-        End If
-        For ii As Integer = 1 To 50
-            Dim S As String = KI.ShishikiSave.Substring(ii - 1, 1)
-            If S = CStr(0) Then
-                DD1.KensashiSave &= "0"
-            ElseIf S = CStr(1) Then
-                DD1.KensashiSave &= "1"
-            ElseIf S = CStr(2) Then
-                DD1.KensashiSave &= "2"
-            ElseIf S = CStr(3) Then
-                DD1.KensashiSave &= "1"
-            ElseIf S = CStr(4) Then
-                DD1.KensashiSave &= "3"
-            ElseIf S = CStr(5) Then
-                DD1.KensashiSave &= "3"
-            ElseIf S = CStr(6) Then
-                DD1.KensashiSave &= "3"
-            ElseIf S = CStr(7) Then
-                DD1.KensashiSave &= "3"
-            End If
-        Next
-
-        DD1.NewFlg = True
-        DD = DD1
+        DD = NewExam(KI, D)
     End Sub
 
     ''' <summary>
@@ -317,8 +271,13 @@ Public Class MainWindow
 
         If Riv2.Image IsNot Nothing Then
             Riv2.Image.Dispose()
+            Riv2.Image = Nothing
         End If
-        If RI IsNot Nothing Then
+        ' A tooth with no picture leaves no readings on the rows, so their delete buttons act on
+        ' nothing.
+        If RI Is Nothing Then
+            ClearValueList()
+        Else
             ' Magenta pixels of the tooth image become a region and are filled with the plaque
             ' background colour before the region is cleared.
             RI.AddColorToRegion(Rc, RasterRegionCombineMode.Set)
@@ -529,95 +488,12 @@ Public Class MainWindow
 
         End If
 
-        DD.KNo = gr.GetPatientNo(KNo)
-        ' Names are keyed by exam date, so saving onto a date that already has a file overwrites
-        ' it.
-        Dim FileSaveName As String = Path.Combine(gr.GetPatientFolder(KNo), "Clinical\DIAG" & DD.Kensabi.ToString("yyyyMMdd") & ".xml")
-        Dim JpegSaveName As String = Path.Combine(gr.GetPatientFolder(KNo), "CP\DIAG" & DD.Kensabi.ToString("yyyyMMdd") & ".jpg")
-        Dim ImageSaveName As String = Path.Combine(gr.GetPatientFolder(KNo), "CP\DIAG" & DD.Kensabi.ToString("yyyyMMdd") & ".xml")
-
-        ' Writes back one character per position 1–50, with zero stored as "0".
-        DD.KensashiSave = ""
-        For ii As Integer = 1 To 50
-            If DD.Kensashi(ii) = 0 Then
-                DD.KensashiSave &= "0"
-            Else
-                DD.KensashiSave &= DD.Kensashi(ii)
-            End If
-        Next
-        ' Holds the highest reading per tooth number, indexed 0 to 50. A DiagSubItem with sNo
-        ' outside that range throws here.
-        Dim IBs(50) As Integer
-        For Each DS1 In DD.Data
-            If IBs(DS1.sNo) < DS1.Value Then
-                IBs(DS1.sNo) = DS1.Value
-            End If
-        Next
-        ' Each tooth adds the points of one band only, chosen from its highest reading, and the
-        ' bands are tested from 3 down with strict greater-than. For example, with Diag1/2/3Value
-        ' at 10/20/30 and points 1/2/3, teeth whose maxima are 25 and 31 give 2 + 3 = 5. A tooth
-        ' at exactly 10 adds nothing.
-        Dim ITotal As Integer = 0
-        For ii As Integer = 0 To 50
-            If IBs(ii) > 0 Then
-                If IBs(ii) > BS.Diag3Value Then
-                    ITotal += BS.Diag3Point
-
-                ElseIf IBs(ii) > BS.Diag2Value Then
-                    ITotal += BS.Diag2Point
-
-                ElseIf IBs(ii) > BS.Diag1Value Then
-                    ITotal += BS.Diag1Point
-                End If
-            End If
-        Next
-        DD.Point = ITotal
-        If GlobalRegistry.NXmlClass.SaveXmlClass(FileSaveName, DD, GetType(DiagItem), False) = False Then
-            Return False
-        End If
-        ' OldDate is set only by a date change. The old date's files are removed after the new XML
-        ' is written, so a failed write keeps the old exam, and a success leaves the exam under
-        ' one date only.
-        If OldDate <> Nothing Then
-            NFil.FileDelete(Path.Combine(gr.GetPatientFolder(KNo), "Clinical\DIAG" & OldDate.ToString("yyyyMMdd") & ".xml"))
-            NFil.FileDelete(Path.Combine(gr.GetPatientFolder(KNo), "CP\DIAG" & OldDate.ToString("yyyyMMdd") & ".jpg"))
-            NFil.FileDelete(Path.Combine(gr.GetPatientFolder(KNo), "CP\Thumbnail\DIAG" & OldDate.ToString("yyyyMMdd") & ".jpg"))
-            NFil.FileDelete(Path.Combine(gr.GetPatientFolder(KNo), "CP\Thumbnail500\DIAG" & OldDate.ToString("yyyyMMdd") & ".jpg"))
-            NFil.FileDelete(Path.Combine(gr.GetPatientFolder(KNo), "CP\DIAG" & OldDate.ToString("yyyyMMdd") & "_1.jpg"))
-            NFil.FileDelete(Path.Combine(gr.GetPatientFolder(KNo), "CP\DIAG" & OldDate.ToString("yyyyMMdd") & ".xml"))
-            NFil.FileDelete(MakeThumbnail.GetThumFileName(Path.Combine(gr.GetPatientFolder(KNo), "CP\DIAG" & OldDate.ToString("yyyyMMdd") & ".jpg")))
-            NFil.FileDelete(MakeThumbnail.GetThumFileName500(Path.Combine(gr.GetPatientFolder(KNo), "CP\DIAG" & OldDate.ToString("yyyyMMdd") & ".jpg")))
-            gr.SetLog("Diagnodent", KI.KaruteNo, KI.KanjyaMei, "(日付変更削除)" & OldDate.ToString("yyyyMMdd"))
-        End If
-        ' Stale variants and thumbnails for this date are removed so they do not show the previous
-        ' chart.
-        NFil.FileDelete(Path.Combine(gr.GetPatientFolder(KNo), "CP\DIAG" & DD.Kensabi.ToString("yyyyMMdd") & "_1.jpg"))
-        NFil.FileDelete(MakeThumbnail.GetThumFileName(JpegSaveName))
-        NFil.FileDelete(MakeThumbnail.GetThumFileName500(JpegSaveName))
-
-        DMI.NowsNo = 0
-        DMI.MakeImage(gr, BS, DD, False)
-        DMI.Save(JpegSaveName)
-        Dim IMI As New ImageInfomation
-        IMI.SourceFile = "Clinical\DIAG" & DD.Kensabi.ToString("yyyyMMdd") & ".xml"
-        IMI.ImageDate = DD.Kensabi
-        IMI.KNo = gr.GetPatientNo(KNo)
-
-        IMI.ExeID = ExeIDEnum.Sonota
-        IMI.ImageType = ImageTypeEnum.Sonota
-        IMI.KNo = gr.GetPatientNo(KNo)
-        ' The dirty flag, OldDate and the list are reset only when the image-info XML also saves.
-        ' If it fails, this returns False even though the exam XML has already been written.
-        If GlobalRegistry.NXmlClass.SaveXmlClass(ImageSaveName, IMI, GetType(ImageInfomation), False) Then
-            gr.SetLog("Diagnodent", KI.KaruteNo, KI.KanjyaMei, "(保存)" & DD.Kensabi.ToString("yyyyMMdd"))
+        If SaveExam(gr, BS, KI, KNo, DD, OldDate, DMI) Then
             DataChange = False
             OldDate = Nothing
             MakeList()
-
-
             Return True
         End If
-
         Return False
     End Function
 
@@ -688,7 +564,7 @@ Public Class MainWindow
         If WS.ShowDialog = True Then
             DD = (From p As DiagItem In DL Where p.Kensabi = WS.SelectedDate).FirstOrDefault
             If DD Is Nothing Then
-                SetNewData(UI.SelectedDate)
+                SetNewData(CDate(WS.SelectedDate))
             End If
             OpenData()
 
@@ -832,7 +708,7 @@ Public Class MainWindow
                     DD.Biko = ""
                     DD.Kensabi = CDate(tDate.Text)
                     If KI.ShishikiSave <> "" Then
-                        DD.KensashiSave = KI.ShishikiSave
+                        DD.KensashiSave = NewExam(KI, DD.Kensabi).KensashiSave
                     End If
                     OpenData()
                 End If
@@ -854,6 +730,7 @@ Public Class MainWindow
         WT.BS = BS
         WT.pj1 = DD
         WT.BikoString = tBiko.Text
+        WT.BikoM = BikoM
         WT.OriginalDate = DD.Kensabi
         WT.ShowDialog()
 

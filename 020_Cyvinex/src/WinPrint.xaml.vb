@@ -66,7 +66,6 @@ Public Class WinPrint
         MP.BikoString = BikoString
         MP.PP = pp
         MP.Title = CmbTitle.SelectedItem
-        MP.BikoString = pj1.Biko
 
         ' On failure the viewer keeps showing the previous file.
         If MP.MakePDF("") Then

@@ -36,6 +36,8 @@ Public Class CKList
     Public Property BorderColor As SolidColorBrush = Brushes.Black
 
     Public Property Items As New List(Of CKListItem)
+    ''' <summary>Set in MainWindow.xaml; no handler of the list takes a drop.</summary>
+    Public Property AcceptDrop As Boolean
 
     Private Sub Item_PreviewMouseLeftButtonUp(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs)
 
@@ -344,6 +346,9 @@ Public Class CKList
         ' added to the grid but still holds the total.
         NewItem.tGokei = tSuryo
         NewItem.Cmb = cmb
+        ' A typed total or another choice marks the plan changed, as a tooth does.
+        AddHandler tSuryo.TextChanged, Sub() MWindow.DataChange = True
+        If cmb IsNot Nothing Then AddHandler cmb.SelectionChanged, Sub() MWindow.DataChange = True
 
         Items.Add(NewItem)
 

@@ -24,7 +24,7 @@ Public Class MainWindow
     Public Property RC As RCItem
 
     Public CKI As CKItem
-    Private KKMaster As KokuMaster
+    Friend KKMaster As KokuMaster
     Public DataChange As Boolean
     Private KI As KanjyaItem
     Private NotAction As Boolean = False
@@ -37,18 +37,7 @@ Public Class MainWindow
 
     Private BikoM1, BikoM2, BikoM3 As List(Of BikoMasterItem)
     Public Sub MakeList()
-        Dim di As New DirectoryInfo(Path.Combine(gr.GetPatientFolder(KNo), "Clinical"))
-        CKLst.Clear()
-        If di.Exists = True Then
-            ' Loads that return Nothing are skipped, so one unreadable plan does not block the
-            ' others.
-            For Each fi In di.GetFiles("CHIRYO_KEIKAKU*.xml")
-                Dim ch1 As CKItem = GlobalRegistry.NXmlClass.LoadXmlClass(fi.FullName, GetType(CKItem))
-                If ch1 IsNot Nothing Then
-                    CKLst.Add(ch1)
-                End If
-            Next
-        End If
+        CKLst = CKFile.Load(gr, KNo)
         KL.Clear()
         ' KL lists plan dates newest first. The calendar and the date picker take their choices
         ' from it.
@@ -235,40 +224,23 @@ Public Class MainWindow
         Pic4.Source = Nothing
         Pic5.Tag = Nothing
         Pic5.Source = Nothing
+        Pic6.Tag = Nothing
+        Pic6.Source = Nothing
     End Sub
     ''' <summary>
     ''' Shows CKI on screen and ends with DataChange False, so a plan that has just been opened
-    ''' counts as unchanged.
+    ''' counts as unchanged; a date change of the plan shown before is forgotten.
     ''' </summary>
     Private Sub OpenData()
         Clear()
+        OldDate = Nothing
         tDate.Text = CKI.Sakuseibi
         tKBiko.Text = CKI.KBiko
         tCBiko.Text = CKI.CBiko
         tPBiko.Text = CKI.PBiko
 
-        Dim i As Integer = 1
-        Do
-            If CKI.KokuSubItem IsNot Nothing Then
-                For j As Integer = 0 To CKI.KokuSubItem.Count - 1
-                    ' Shishiki holds one digit per slot for slots 1 to 50, so slot i is character
-                    ' i-1. A string shorter than 50 or holding a non-digit throws here, and only
-                    ' the constructor's call is wrapped in Try.
-                    CKI.KokuSubItem(j).S(i) = CInt(CKI.KokuSubItem(j).Shishiki.Substring(i - 1, 1))
-                Next
-            End If
-            If CKI.CSubItem IsNot Nothing Then
-                For j As Integer = 0 To CKI.CSubItem.Count - 1
-                    CKI.CSubItem(j).S(i) = CInt(CKI.CSubItem(j).Shishiki.Substring(i - 1, 1))
-                Next
-            End If
-            If CKI.PSubItem IsNot Nothing Then
-                For j As Integer = 0 To CKI.PSubItem.Count - 1
-                    CKI.PSubItem(j).S(i) = CInt(CKI.PSubItem(j).Shishiki.Substring(i - 1, 1))
-                Next
-            End If
-            i += 1
-        Loop Until i > 50
+        CKFile.ReadShishiki(CKI)
+        Dim i As Integer
         If CKI.Picture1 <> "" Then
             Pic1.Tag = CKI.Picture1
             Dim bm As New BitmapImage
@@ -487,14 +459,9 @@ Public Class MainWindow
         CKI.KBiko = tKBiko.Text
         CKI.CBiko = tCBiko.Text
         CKI.PBiko = tPBiko.Text
-        If GlobalRegistry.NXmlClass.SaveXmlClass(NFil.GetFullPath(gr.GetPatientFolder(KNo), "Clinical\" + "CHIRYO_KEIKAKU" + CKI.Sakuseibi.ToString("yyyyMMdd") + ".xml"),
-                                                    CKI, GetType(CKItem), False) Then
+        If CKFile.Save(gr, KNo, CKI, OldDate) Then
             DataChange = False
-            ' The new file is written before the old one is removed, so a failed save leaves the
-            ' plan under its previous date.
-            If OldDate <> Nothing Then
-                NFil.FileDelete(NFil.GetFullPath(gr.GetPatientFolder(KNo), "Clinical\" + "CHIRYO_KEIKAKU" + OldDate.ToString("yyyyMMdd") + ".xml"))
-            End If
+            OldDate = Nothing
             Return True
         End If
         Return False
@@ -518,8 +485,7 @@ Public Class MainWindow
         If UI.ShowCalendar() = True Then
             CKI = (From n In CKLst Where n.Sakuseibi = UI.SelectedDate).FirstOrDefault
             If CKI Is Nothing Then
-                ' A date with no saved plan opens a new plan dated today, not the chosen date.
-                CKI = New CKItem With {.Sakuseibi = Today}
+                CKI = New CKItem With {.Sakuseibi = UI.SelectedDate}
             End If
             OpenData()
             DataChange = False
@@ -581,9 +547,9 @@ Public Class MainWindow
                     Dim cki2 = (From n In KL Where n = UI.SelectedDate).FirstOrDefault
                     ' A date that already has a saved plan is refused, so the rename cannot
                     ' overwrite it. The file itself moves only on the next successful DataSave,
-                    ' which deletes the OldDate file.
+                    ' which deletes the OldDate file; after several changes that is the first date.
                     If cki2 = Nothing Then
-                        OldDate = CDate(tDate.Text)
+                        If OldDate = Nothing Then OldDate = CDate(tDate.Text)
                         tDate.Text = UI.SelectedDate
                         CKI.Sakuseibi = UI.SelectedDate
                         DataChange = True
@@ -645,6 +611,7 @@ Public Class MainWindow
                 If tmplst IsNot Nothing Then
                     If tmplst.Count > 0 Then
                         Dim pI = tmplst(0)
+                        DataChange = True
                         If sender Is CmdPic1 Then
                             ' The name is stored in the form returned by GetDynamicFileName, and
                             ' OpenData resolves it against the patient folder again.
@@ -663,6 +630,7 @@ Public Class MainWindow
                 If tmplst IsNot Nothing Then
                     If tmplst.Count > 0 Then
                         Dim pI = tmplst(0)
+                        DataChange = True
                         Pic3.Tag = Functions.GetDynamicFileName(pI.source, gr.GetPatientFolder(KNo))
                         Pic3.Source = pI.bmp
                         ' The exam's XML is found by the picture's file name stem, so PLAQUE plus
@@ -680,6 +648,7 @@ Public Class MainWindow
                 If tmplst IsNot Nothing Then
                     If tmplst.Count > 0 Then
                         Dim pI = tmplst(0)
+                        DataChange = True
                         Pic4.Tag = Functions.GetDynamicFileName(pI.source, gr.GetPatientFolder(KNo))
                         Pic4.Source = pI.bmp
                         Pocket = GlobalRegistry.NXmlClass.LoadXmlClass(NFil.GetFullPath(gr.GetPatientFolder(KNo), "Clinical\" + Path.GetFileNameWithoutExtension(pI.source) + ".xml"), GetType(PocketItem))
@@ -693,6 +662,7 @@ Public Class MainWindow
                 If tmplst IsNot Nothing Then
                     If tmplst.Count > 0 Then
                         Dim pI = tmplst(0)
+                        DataChange = True
                         Pic5.Tag = Functions.GetDynamicFileName(pI.source, gr.GetPatientFolder(KNo))
                         Pic5.Source = pI.bmp
                         Kokujyoho = GlobalRegistry.NXmlClass.LoadXmlClass(NFil.GetFullPath(gr.GetPatientFolder(KNo), "Clinical\" + Path.GetFileNameWithoutExtension(pI.source) + ".xml"), GetType(KokuItem))
@@ -710,6 +680,7 @@ Public Class MainWindow
                 If tmplst IsNot Nothing Then
                     If tmplst.Count > 0 Then
                         Dim pI = tmplst(0)
+                        DataChange = True
                         Pic6.Tag = Functions.GetDynamicFileName(pI.source, gr.GetPatientFolder(KNo))
                         Pic6.Source = pI.bmp
                         RC = GlobalRegistry.NXmlClass.LoadXmlClass(NFil.GetFullPath(gr.GetPatientFolder(KNo), "Clinical\" + Path.GetFileNameWithoutExtension(pI.source) + ".xml"), GetType(RCItem))
@@ -804,6 +775,13 @@ Public Class MainWindow
             Case 8
                 TempKK(4) = value
         End Select
+    End Sub
+
+    ''' <summary>
+    ''' Remarks typed or chosen mark the plan changed; OpenData clears the mark after filling them.
+    ''' </summary>
+    Private Sub Biko_TextChanged(sender As Object, e As TextChangedEventArgs) Handles tKBiko.TextChanged, tCBiko.TextChanged, tPBiko.TextChanged
+        DataChange = True
     End Sub
 
     Private Sub CmdB1_Click(sender As Object, e As RoutedEventArgs) Handles CmdB1.Click

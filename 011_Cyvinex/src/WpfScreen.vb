@@ -21,6 +21,11 @@ Public Class WpfScreen
         End Get
     End Property
 
+    ''' <summary>The screen that holds the larger part of the window (its handle must exist).</summary>
+    Public Shared Function GetScreenFrom(ByVal window As Window) As WpfScreen
+        Return New WpfScreen(System.Windows.Forms.Screen.FromHandle(New System.Windows.Interop.WindowInteropHelper(window).Handle))
+    End Function
+
     Public Shared ReadOnly Property PrimaryScreen() As WpfScreen
         Get
             Return New WpfScreen(System.Windows.Forms.Screen.PrimaryScreen)

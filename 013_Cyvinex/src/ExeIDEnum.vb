@@ -49,4 +49,8 @@ Public Enum ExeIDEnum
     RayScan
     Osada
     XOther
+    ''' <summary>The ortho visit sheet (023), its PDFs in the patient's PDF folder</summary>
+    Ortho
+    ''' <summary>The medicine handout (026, Medicine.exe), its PDFs in the patient's PDF folder</summary>
+    Medicine
 End Enum

@@ -33,10 +33,6 @@ Partial Public Class MainWindow
 
   Dim PlusMode As Boolean = False
   Dim IInfo As IINInfo
-  Private Class AgeItem
-    Public Year As Integer
-    Public Month As Integer
-  End Class
   Dim DataChange As Boolean
   Dim NowPP As OrthoPrint  ' Printing layout.
   Friend WithEvents Tim As New System.Windows.Threading.DispatcherTimer
@@ -80,6 +76,11 @@ Partial Public Class MainWindow
     IC.TextFontLockMode = True
     IC.Owner = Me
     Tim.Interval = TimeSpan.FromSeconds(0.5)
+    ' Text typed anywhere in the record (comment, diagnosis) and ticks of the checklist and the
+    ' diagnosis mark it changed, as the combos do; OpenData clears the mark after filling them.
+    MainGrid.AddHandler(Primitives.TextBoxBase.TextChangedEvent, New TextChangedEventHandler(Sub() DataChange = True))
+    MainGrid.AddHandler(Primitives.ToggleButton.CheckedEvent, New RoutedEventHandler(Sub() DataChange = True))
+    MainGrid.AddHandler(Primitives.ToggleButton.UncheckedEvent, New RoutedEventHandler(Sub() DataChange = True))
 
 
     If BS Is Nothing Then
@@ -160,7 +161,7 @@ Partial Public Class MainWindow
     Else
       tTanto.Text = ""
     End If
-    Functions.SetTantoCmb(BS, CmbIshi, TantosyaEnum.Ishi, True)
+    Functions.SetTantoCmb(BS, CmbIshi, TantosyaEnum.Dr, True)
 
 
     'コメント設定
@@ -381,6 +382,8 @@ Partial Public Class MainWindow
     Gazou.Source = CType(FindResource("EditFreeline"), ImageSource)
     ' Filling the combo boxes above can raise the change handlers, so the flag is cleared last.
     DataChange = False
+    IC.DataChange = False
+    OldDate = Nothing
 
   End Sub
 
@@ -467,6 +470,9 @@ Partial Public Class MainWindow
       IC.Save(FNI)
       gr.SetLog("Ortho", KI.KaruteNo, KI.KanjyaMei, OI.Kensabi & "のデータを保存しました", 0, Date.MinValue, "")
       DataChange = False
+      IC.DataChange = False
+      ' DE shows the patient's pictures anew on close, the sketch among them.
+      TpAllNewFlg = True
       OldDate = Nothing
       MakeList()
       Return True
@@ -537,7 +543,7 @@ Partial Public Class MainWindow
     If s = True Then
       OI = (From o In PL Where o.Kensabi = CDate(WDS.SelectedDate)).FirstOrDefault
       If OI Is Nothing Then
-        Shinryobi = UI.SelectedDate
+        Shinryobi = WDS.SelectedDate
         SetNewData()
       End If
       OpenData()
@@ -587,8 +593,8 @@ Partial Public Class MainWindow
       OOI = (From p In KL Where p = UI.SelectedDate).FirstOrDefault
       If OOI = Nothing Then
         ' Remembering the old date lets DataSave delete the old date's files once the record is
-        ' saved under the new one.
-        OldDate = CDate(tDate.Text)
+        ' saved under the new one; after several changes that is the first date.
+        If OldDate = Nothing Then OldDate = CDate(tDate.Text)
         tDate.Text = UI.SelectedDate
         OI.Kensabi = UI.SelectedDate
         DataChange = True
@@ -753,49 +759,6 @@ Partial Public Class MainWindow
     IC.DeleteElements()
   End Sub
  
-  Private Function GetAge2(ByVal Birth As Date) As AgeItem
-    '変数定義
-    Dim Age As New AgeItem
-
-    '年齢測定不能なら終わる
-    If Birth = Nothing Then
-      Age.Year = 0
-      Age.Month = 0
-      Return Age
-    End If
-
-    ' DateDiff in years counts calendar-year boundaries, so a year is taken off before the
-    ' birthday is reached. In the same month but before the day, the age is one year less plus 11
-    ' months.
-    If Birth.Month = Today.Month Then
-      If Today.Day >= Birth.Day Then
-        Age.Year = DateDiff(DateInterval.Year, Birth, Today)
-        Age.Month = 0
-      Else
-        Age.Year = DateDiff(DateInterval.Year, Birth, Today) - 1
-        Age.Month = 11
-      End If
-    ElseIf Today.Month > Birth.Month Then
-      Age.Year = DateDiff(DateInterval.Year, Birth, Today)
-      If Today.Day >= Birth.Day Then
-        Age.Month = Today.Month - Birth.Month
-      Else
-        ' Example: born in month 3 on day 20, today in month 5 on day 10 gives month 5 - 3 - 1 =
-        ' 1.
-        Age.Month = Today.Month - Birth.Month - 1
-      End If
-    Else
-      Age.Year = DateDiff(DateInterval.Year, Birth, Today) - 1
-      If Today.Day >= Birth.Day Then
-        ' Example: born in month 11 on day 5, today in month 2 on day 10 gives year difference - 1
-        ' and month 2 - 11 + 12 = 3.
-        Age.Month = Today.Month - Birth.Month + 12
-      Else
-        Age.Month = Today.Month - Birth.Month - 1 + 12
-      End If
-    End If
-    Return Age
-  End Function
 
   Private Sub Preview()
 
@@ -816,7 +779,7 @@ Partial Public Class MainWindow
       Dim c As PDFCanvas = pg.Canvas
 
       If IC.Visibility = Visibility.Visible And Not y.Pic Is Nothing Then
-        Dim aa As New PDFImage(CType(IC.GetImage, Drawing.Bitmap))
+        Dim aa As New PDFImage(CType(IC.GetImage, System.Drawing.Bitmap))
         ' The drawing is scaled to fit inside the layout's picture box, keeping its aspect ratio.
         c.DrawImage(aa, CDbl(y.Pic.X), CDbl(y.Pic.Y), CDbl(y.Pic.W), CDbl(y.Pic.H), 0, O2S.Components.PDF4NET.Graphics.Shapes.PDFKeepAspectRatio.ScaleInside)
       End If
@@ -948,7 +911,6 @@ Partial Public Class MainWindow
                   Dim cc = (From ci In OI.Chk Where ci.Key = T).FirstOrDefault
                   If cc Is Nothing Then
                     ReplaceText(s, "#C" & T & "#", "□")
-                    s = "□"
                   Else
                     If cc.Value Then
                       ReplaceText(s, "#C" & T & "#", "☑")
@@ -960,8 +922,8 @@ Partial Public Class MainWindow
               End If
             Next
 
-            Dim fnt As New Drawing.Font(p.FontFamily, CType(p.FontSize, Single))
-            Dim fn As New TrueTypeFont(CType(fnt, Drawing.Font), True, True)
+            Dim fnt As New System.Drawing.Font(p.FontFamily, CType(p.FontSize, Single))
+            Dim fn As New TrueTypeFont(CType(fnt, System.Drawing.Font), True, True)
             FO = PrintFunctions.SetAlign(p.Position, FO)
 
             FO.KeepWhiteSpaces = True
@@ -972,7 +934,7 @@ Partial Public Class MainWindow
             Else
               ' ColorTranslator.FromHtml accepts "#RRGGBB" or a named colour. An empty colour
               ' falls back to black.
-              Dim col = Drawing.ColorTranslator.FromHtml(p.Color)
+              Dim col = System.Drawing.ColorTranslator.FromHtml(p.Color)
               Dim d2 = New PDFRgbColor(col)
               fc = New PDFBrush(d2)
             End If
@@ -1036,7 +998,7 @@ Partial Public Class MainWindow
       II.ID = FN
       ' The string round trip keeps only the date part of today.
       II.ImageDate = CDate(Today.ToString("yyyy/MM/dd"))
-      II.ImageType = ImageTypeEnum.Ortho
+      II.ImageType = ImageTypeEnum.PDF
       II.SourceFile = FN
       II.KNo = KI.KaruteNo
 
@@ -1067,7 +1029,7 @@ Partial Public Class MainWindow
   ''' Yes returns the save result, No discards changes and continues, and Cancel stops the caller.
   ''' </summary>
   Private Function CheckAndSave() As Boolean
-    If DataChange Then
+    If DataChange Or IC.DataChange Then
       Select Case (MessageBox.Show("保存しますか", "", MessageBoxButton.YesNoCancel, MessageBoxImage.Question))
         Case Windows.MessageBoxResult.Yes
           Return DataSave()
@@ -1124,7 +1086,7 @@ Partial Public Class MainWindow
   Private Sub MainWindow_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
     WinOpe.LoadWindowPosition()
     ' On screens wider than 1599 px the preview panel starts open and is built at load.
-    If WpfScreen.GetScreenFrom(Me).DeviceBounds.Width > 1599 Then
+    If WpfScreen.GetScreenFrom(Me).Bounds.Width > 1599 Then
       DockPic.Width = 950
       Preview()
     End If

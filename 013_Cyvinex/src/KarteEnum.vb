@@ -32,4 +32,6 @@ Public Enum KarteEnum
     CSV10
     Santemed
     DentalHeart
+    ''' <summary>An electronic chart that hands its prescriptions to Medicine.exe in an INI file</summary>
+    電子
 End Enum

@@ -5,4 +5,5 @@ Public Enum MedicineKbnEnum
     Naifuku
     Gaiyo
     Tonpuku
+    注射薬
 End Enum

@@ -136,7 +136,7 @@ Class MainWindow
             spKanjya.Visibility = Visibility.Hidden
         End If
 
-        tDate.Text = Today.ToString("yyyy/MM/dd")
+        tDate.Text = Rsvd.ToString("yyyy/MM/dd")
 
         If NFil.FileExt(gr.GetBaseFolder, "Master\MedicineBiko.xml") Then
             BikoM = GlobalRegistry.NXmlClass.LoadXmlClass(NFil.GetFullPath(gr.GetBaseFolder, "Master\MedicineBiko.xml"), GetType(List(Of BikoMasterItem)))
@@ -231,63 +231,11 @@ Class MainWindow
             End If
             Dim rc As Integer = 0
             If NFil.FileExt(f) Then
-                Dim ini As New NIni(f)
-                For i As Integer = 1 To 6
-                    ' Sections are named INNAI01 to INNAI06 (i = 3 reads INNAI03). A section
-                    ' counts if it has either a name or a code.
-                    If ini.GetIniString("INNAI" & String.Format("{0:D2}", i), "MEISHO", "") <> "" Or ini.GetIniString("INNAI" & String.Format("{0:D2}", i), "YAKUCD", "") <> "" Then
-
-                        Dim Yun As MedicineKbnEnum
-                        ' Yun has no initializer, so a TOYAKU value other than 1, 2 or 3 keeps the
-                        ' kind from the previous section, because VB keeps loop-body locals across
-                        ' iterations. On the first section it stays at the enum's zero value.
-                        Select Case ini.GetIniString("INNAI" & String.Format("{0:D2}", i), "TOYAKU", "")
-                            Case "1"
-                                Yun = MedicineKbnEnum.内用薬
-                            Case "2"
-                                Yun = MedicineKbnEnum.注射薬
-                            Case "3"
-                                Yun = MedicineKbnEnum.外用薬
-                        End Select
-                        ' A master item matches by code and kind together, or by its KaruteCode
-                        ' equal to the name. The first match wins.
-                        Dim y1 As MedicineMasterItem = m.Items.Where(Function(c) (c.KaruteCode = ini.GetIniString("INNAI" & String.Format("{0:D2}", i), "YAKUCD", "") And c.Kbn = Yun) Or c.KaruteCode = ini.GetIniString("INNAI" & String.Format("{0:D2}", i), "MEISHO", "")).FirstOrDefault
-                        If y1 IsNot Nothing Then
-                            Lst.SetItem(Lst.Items(rc), y1)
-                            If y1.Kbn <> MedicineKbnEnum.外用薬 Then
-                                ' When YoryoEnzanFlg is set, the dose field gets SURYO divided by
-                                ' YohoKaisu. For example, SURYO 6 with YohoKaisu 3 shows 2, and
-                                ' SURYO 10 shows 3.333333 because the division is done in Single.
-                                If y1.YoryoEnzanFlg Then
-                                    If IsNumeric(ini.GetIniString("INNAI" & String.Format("{0:D2}", i), "SURYO", "0")) Then
-                                        Dim y2 As Single = ini.GetIniString("INNAI" & String.Format("{0:D2}", i), "SURYO", "0")
-                                        Dim y3 As Integer = y1.YohoKaisu
-                                        ' A YohoKaisu of zero or less shows the raw SURYO instead
-                                        ' of dividing.
-                                        If y3 > 0 Then
-                                            Lst.Items(rc).tYoryo.Text = y2 / y3
-                                        Else
-                                            Lst.Items(rc).tYoryo.Text = ini.GetIniString("INNAI" & String.Format("{0:D2}", i), "SURYO", "")
-                                        End If
-                                    Else
-                                        Lst.Items(rc).tYoryo.Text = ini.GetIniString("INNAI" & String.Format("{0:D2}", i), "SURYO", "")
-                                    End If
-                                Else
-                                    Lst.Items(rc).tYoryo.Text = ini.GetIniString("INNAI" & String.Format("{0:D2}", i), "SURYO", "")
-                                End If
-                                Lst.Items(rc).tSyohoryo.Text = ini.GetIniString("INNAI" & String.Format("{0:D2}", i), "KAISU", "")
-                            Else
-                                ' For external medicines SURYO and KAISU are not copied, and a
-                                ' dose of "0" is shown as blank.
-                                If Lst.Items(rc).tYoryo.Text = "0" Then
-                                    Lst.Items(rc).tYoryo.Text = ""
-                                End If
-                            End If
-                            ' rc advances only on a match, so unmatched sections leave no empty
-                            ' rows between filled ones.
-                            rc += 1
-                        End If
-                    End If
+                For Each r In MedicineImport.Read(f, m)
+                    Lst.SetItem(Lst.Items(rc), r.Item)
+                    If r.Yoryo IsNot Nothing Then Lst.Items(rc).tYoryo.Text = r.Yoryo
+                    If r.Syohoryo IsNot Nothing Then Lst.Items(rc).tSyohoryo.Text = r.Syohoryo
+                    rc += 1
                 Next
                 ' A preview is built only if at least one medicine was placed.
                 If rc > 0 Then
@@ -377,7 +325,7 @@ Class MainWindow
                             Dim fp As New PDFBrush(New PDFRgbColor(cf))
                             g.DrawRectangle(fp, l.Print.X, l.Print.Y, l.Print.W, l.Print.H)
                         End If
-                        g.DrawLine(lp, l.Print.X, l.Print.Y, l.Print.X + l.Print.W, l.Print.Y + l.Print.H)
+                        g.DrawRectangle(lp, l.Print.X, l.Print.Y, l.Print.W, l.Print.H)
                     Next
                 End If
 
@@ -560,23 +508,23 @@ Class MainWindow
 
     Private Function SetAlign(ByVal bp As LayoutPosition, tfo As PDFTextFormatOptions) As PDFTextFormatOptions
         Select Case bp
-            Case LayoutPosition.右中
+            Case LayoutPosition.MiddleRight
                 tfo.Align = PDFTextAlign.MiddleRight
-            Case LayoutPosition.右上
+            Case LayoutPosition.TopRight
                 tfo.Align = PDFTextAlign.TopRight
-            Case LayoutPosition.右下
+            Case LayoutPosition.BottomRight
                 tfo.Align = PDFTextAlign.BottomRight
-            Case LayoutPosition.上中
+            Case LayoutPosition.TopCenter
                 tfo.Align = PDFTextAlign.TopCenter
-            Case LayoutPosition.中央
+            Case LayoutPosition.MiddleCenter
                 tfo.Align = PDFTextAlign.MiddleCenter
-            Case LayoutPosition.下中
+            Case LayoutPosition.BottomCenter
                 tfo.Align = PDFTextAlign.BottomCenter
-            Case LayoutPosition.左中
+            Case LayoutPosition.MiddleLeft
                 tfo.Align = PDFTextAlign.MiddleLeft
-            Case LayoutPosition.左上
+            Case LayoutPosition.TopLeft
                 tfo.Align = PDFTextAlign.TopLeft
-            Case LayoutPosition.左下
+            Case LayoutPosition.BottomLeft
                 tfo.Align = PDFTextAlign.BottomLeft
         End Select
         Return tfo
@@ -678,10 +626,10 @@ Class MainWindow
 
             Dim Info As New ImageInfomation
             Info.ExeID = ExeIDEnum.Medicine
-            Info.PDFType = PDFTypeEnum.処方薬
+            Info.PDFType = PDFTypeEnum.Medicine
             Info.ID = png
             Info.ImageDate = Today.ToString("yyyy/MM/dd")
-            Info.ImageType = ImageTypeEnum.薬
+            Info.ImageType = ImageTypeEnum.PDF
             Info.SourceFile = png
             Info.KNo = KI.KaruteNo
 

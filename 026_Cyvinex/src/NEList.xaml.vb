@@ -392,8 +392,8 @@ Public Class NEList
             End If
             ni.tSyohoryoTani.Text = Item.SyohoTani
             ni.tYoho.Text = Item.Yoho
-            ' CDbl throws if Yoryo cannot be converted to a number.
-            If CDbl(Item.Yoryo) > 0 Then
+            ' A dose of zero or less is shown blank; a dose that is no number is shown as it is.
+            If Not IsNumeric(Item.Yoryo) OrElse CDbl(Item.Yoryo) > 0 Then
                 ni.tYoryo.Text = Item.Yoryo
             Else
                 ni.tYoryo.Text = ""
@@ -409,7 +409,7 @@ Public Class NEList
                 Case MedicineKbnEnum.Gaiyo
                     CType(ni.sB.Child, TextBlock).Text = "外用薬"
                     ni.sB.Background = New SolidColorBrush(ColorConverter.ConvertFromString("#66C66D"))
-                Case MedicineKbnEnum.Ton
+                Case MedicineKbnEnum.Tonpuku
                     CType(ni.sB.Child, TextBlock).Text = "頓服薬"
                     ni.sB.Background = New SolidColorBrush(ColorConverter.ConvertFromString("#FF7A4D"))
             End Select
@@ -443,7 +443,7 @@ Public Class NEList
             Case MedicineKbnEnum.Gaiyo
                 CType(ni.sB.Child, TextBlock).Text = "外用薬"
                 ni.sB.Background = New SolidColorBrush(ColorConverter.ConvertFromString("#66C66D"))
-            Case MedicineKbnEnum.Ton
+            Case MedicineKbnEnum.Tonpuku
                 CType(ni.sB.Child, TextBlock).Text = "頓服薬"
                 ni.sB.Background = New SolidColorBrush(ColorConverter.ConvertFromString("#FF7A4D"))
         End Select
@@ -465,6 +465,8 @@ Public Class NEList
         ni.tYoryoTani.Text = ""
         ni.sB.Visibility = Windows.Visibility.Collapsed
         ni.Item = Nothing
+        ' The preview drops the row at once, as it takes in a picked one.
+        MWindow.Preview()
 
     End Sub
 

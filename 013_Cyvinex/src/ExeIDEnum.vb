@@ -49,6 +49,8 @@ Public Enum ExeIDEnum
     RayScan
     Osada
     XOther
+    ''' <summary>お口を録画 (TVM): a patient's video fetched by TvmRelay</summary>
+    TVM
     ''' <summary>The ortho visit sheet (023), its PDFs in the patient's PDF folder</summary>
     Ortho
     ''' <summary>The medicine handout (026, Medicine.exe), its PDFs in the patient's PDF folder</summary>

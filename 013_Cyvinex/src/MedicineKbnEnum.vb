@@ -5,5 +5,5 @@ Public Enum MedicineKbnEnum
     Naifuku
     Gaiyo
     Tonpuku
-    注射薬
+    Injection
 End Enum

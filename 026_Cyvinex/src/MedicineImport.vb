@@ -28,7 +28,7 @@ Public Class MedicineImport
                     Case "1"
                         Yun = MedicineKbnEnum.Naifuku
                     Case "2"
-                        Yun = MedicineKbnEnum.注射薬
+                        Yun = MedicineKbnEnum.Injection
                     Case "3"
                         Yun = MedicineKbnEnum.Gaiyo
                 End Select

@@ -17,6 +17,7 @@ Public Class WinData
     Property gr As GlobalRegistry = New GlobalRegistry(False, True, False, False)
     Property BS As BaseSettingInfo = gr.BS
     Property UI As UIHelper = New UIHelper(gr, BS)
+    Dim Hanyo As HanyoFile = New HanyoFile(gr)
     Dim KI As KanjyaItem
 
     Dim WinOpe As WindowOperation
@@ -81,7 +82,7 @@ Public Class WinData
     ''' </summary>
     Private Sub WinData_Closing(sender As Object, e As CancelEventArgs) Handles Me.Closing
         If Not ReadOnlyFlg Then
-            NFil.FileDelete(NFil.GetFullPath(gr.GetBaseFolder, "Master\HanyoData.lock"))
+            NFil.FileDelete(Hanyo.LockFile)
         End If
 
 
@@ -92,8 +93,7 @@ Public Class WinData
     Private Sub WinData_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         WinOpe.LoadWindowPosition()
 
-        ' Only the lock file's existence is checked. The "LOCK" text written below is never read.
-        If NFil.FileExt(NFil.GetFullPath(gr.GetBaseFolder, "Master\HanyoData.lock")) Then
+        If Not Hanyo.Lock() Then
             Dim msg As String = "他のPCで汎用データが開かれています。読み取り専用で開きますか" & vbCrLf & vbCrLf
             msg &= "双方でデータを保存すると保存データの一部が欠落する可能性がございます。"
             If MessageBox.Show(msg, "", vbYesNo, MessageBoxImage.Question) = MessageBoxResult.Yes Then
@@ -101,12 +101,6 @@ Public Class WinData
                 ' Read-only mode also hides the change and delete buttons in MakeListRow.
                 CmdInput.IsEnabled = False
             End If
-        Else
-            Using sw As New StreamWriter(NFil.GetFullPath(gr.GetBaseFolder, "Master\HanyoData.lock"))
-                sw.Write("LOCK")
-                sw.Flush()
-                sw.Close()
-            End Using
         End If
 
         ' The lock is checked or written before the data is read. A Nothing result with the file
@@ -208,6 +202,8 @@ Public Class WinData
         If UI.PatientSearch Then
             KI = UI.KI
             tKanjya.Text = KI.KanjyaMei
+            ' The chosen patient is the one searched for.
+            RbKYes.IsChecked = True
         End If
     End Sub
 
@@ -263,80 +259,24 @@ Public Class WinData
 
         StcKomoku.Children.Clear()
         ' StartDate/EndDate are kept for HitTest. An empty box leaves the previous value in place,
-        ' so HitTest also checks the box text.
-        If tDate1.Text <> "" Then
+        ' so HitTest also checks the box text. Text that is no date is not applied.
+        If tDate1.Text <> "" AndAlso IsDate(tDate1.Text) Then
             StartDate = CDate(tDate1.Text)
         End If
 
-        If tDate2.Text <> "" Then
+        If tDate2.Text <> "" AndAlso IsDate(tDate2.Text) Then
             EndDate = CDate(tDate2.Text)
         End If
 
-        Dim tmpLst As New List(Of HanyoData)
-
         Dim tBun As String = FindSelectedBunruiMeisyo()
-        Dim Src As List(Of HanyoData)
         ' The selected name comes from a button built from BunruiLst, so a matching entry is
         ' expected here.
         Dim kBun As HanyoBunrui = BunruiLst.Where(Function(a) a.Meisyo = tBun).FirstOrDefault
-        If KI IsNot Nothing AndAlso RbKYes.IsChecked Then
-            Src = hdLst.Where(Function(a) gr.GetPatientNo(a.KaruteNo) = KI.KaruteNo).ToList
-        Else
-            Src = hdLst
-        End If
 
-        If Src Is Nothing Then
-            MessageBox.Show("検索結果が0件です")
-            Exit Sub
-        End If
-
-        Dim lst As List(Of HanyoData)
-
-        ' Dates filter only categories whose DateFlg is set. For other categories the date boxes
-        ' are ignored.
-        If kBun.DateFlg Then
-            Dim sDate As Date
-            Dim eDate As Date
-
-            If tDate1.Text <> "" AndAlso IsDate(tDate1.Text) Then
-                sDate = CDate(tDate1.Text)
-            End If
-
-            If tDate2.Text <> "" AndAlso IsDate(tDate2.Text) Then
-                eDate = CDate(tDate2.Text)
-            End If
-
-            ' An unset Date equals Nothing (Date.MinValue), so a boundary left blank or unparsable
-            ' is simply not applied. Both bounds are inclusive.
-            If sDate <> Nothing And eDate <> Nothing Then
-                lst = Src.Where(Function(a) a.BunruiMeisyo = tBun And a.Seteibi >= sDate And a.Seteibi <= eDate).ToList
-            ElseIf sDate <> Nothing Then
-                lst = Src.Where(Function(a) a.BunruiMeisyo = tBun And a.Seteibi >= sDate).ToList
-            ElseIf eDate <> Nothing Then
-                lst = Src.Where(Function(a) a.BunruiMeisyo = tBun And a.Seteibi <= eDate).ToList
-            Else
-                lst = Src.Where(Function(a) a.BunruiMeisyo = tBun).ToList
-            End If
-        Else
-            lst = Src.Where(Function(a) a.BunruiMeisyo = tBun).ToList
-        End If
-
-        ' An empty item selection means every item of the category.
-        Dim KomokuKana As List(Of String) = FindSelectedKomokuMeisyo()
-
-        For Each itm In lst
-            If KomokuKana.Count > 0 Then
-                If KomokuKana.Contains(itm.KomokuMeisyo) Then
-                    tmpLst.Add(itm)
-                End If
-            Else
-                tmpLst.Add(itm)
-            End If
-        Next
-
-        ' Newest first. The row index also drives the alternating background.
-        Dim lst1 As List(Of HanyoData) = tmpLst.OrderByDescending(Function(a) a.Seteibi).ToList
-        If tmpLst.Count = 0 Then
+        ' An empty item selection means every item of the category. Newest first; the row index
+        ' also drives the alternating background.
+        Dim lst1 As List(Of HanyoData) = Hanyo.Search(hdLst, If(RbKYes.IsChecked, KI.KaruteNo, Nothing), kBun, FindSelectedKomokuMeisyo(), tDate1.Text, tDate2.Text)
+        If lst1.Count = 0 Then
             MessageBox.Show("検索結果が0件です")
             Exit Sub
         End If
@@ -344,7 +284,7 @@ Public Class WinData
         ' Above 1000 hits the user chooses whether to draw the rows. Example: 1500 hits, answer
         ' No, then Yes, and all 1500 are written to CSV without any row being drawn. Declining
         ' both leaves the list empty.
-        If tmpLst.Count > 1000 AndAlso MessageBox.Show("検索結果が" & tmpLst.Count & "件です。" & vbCrLf & "表示に時間がかかりますが表示しますか", "", vbYesNo, MessageBoxImage.Question) = MessageBoxResult.No Then
+        If lst1.Count > 1000 AndAlso MessageBox.Show("検索結果が" & lst1.Count & "件です。" & vbCrLf & "表示に時間がかかりますが表示しますか", "", vbYesNo, MessageBoxImage.Question) = MessageBoxResult.No Then
             If MessageBox.Show("エキスポートしますか", "", vbYesNo, MessageBoxImage.Question) = MessageBoxResult.Yes Then
                 ExportAll2(lst1)
                 Exit Sub
@@ -603,10 +543,7 @@ Public Class WinData
                 ' The new item is added to hdLst before saving, and stays there even when the save
                 ' fails.
                 hdLst.Add(WinS.hdGbl)
-                If GlobalRegistry.NXmlClass.SaveXmlClass(System.IO.Path.Combine(gr.GetBaseFolder, "Master\HanyoData.xml"),
-                                                         hdLst, GetType(List(Of HanyoData)), True, Nothing) = True Then
-                    gr.SetLog("汎用データ", "", "", "(保存)(カルテ番号：" & WinS.hdGbl.KaruteNo & ")(項目名：" & WinS.hdGbl.KomokuMeisyo & ")", 0, Date.MinValue, "")
-                Else
+                If Not Hanyo.Save(hdLst, "(保存)(カルテ番号：" & WinS.hdGbl.KaruteNo & ")(項目名：" & WinS.hdGbl.KomokuMeisyo & ")") Then
                     MessageBox.Show("保存に失敗しました")
                 End If
 
@@ -645,17 +582,13 @@ Public Class WinData
 
         If WinS.ShowDialog = True Then
 
-            If GlobalRegistry.NXmlClass.SaveXmlClass(System.IO.Path.Combine(gr.GetBaseFolder, "Master\HanyoData.xml"),
-                                                     hdLst, GetType(List(Of HanyoData)), True, Nothing) = True Then
-                gr.SetLog("汎用データ", "", "", "(保存)(カルテ番号：" & WinS.hdGbl.KaruteNo & ")(項目名：" & WinS.hdGbl.KomokuMeisyo & ")", 0, Date.MinValue, "")
-            Else
+            If Not Hanyo.Save(hdLst, "(保存)(カルテ番号：" & WinS.hdGbl.KaruteNo & ")(項目名：" & WinS.hdGbl.KomokuMeisyo & ")") Then
                 MessageBox.Show("保存に失敗しました")
             End If
 
             ' With patient filtering on, an item moved to another chart number no longer matches.
-            ' It is removed from hdLst and from the display.
+            ' It is removed from the display; it stays in hdLst, so later saves keep it.
             If RbKYes.IsChecked AndAlso KI.KaruteNo <> WinS.hdGbl.KaruteNo Then
-                hdLst.Remove(btn.DataContext)
                 StcKomoku.Children.Remove(lstI.MB)
                 ' Removing a row shifts the indices below it, so every remaining row is restriped.
                 For i As Integer = 0 To StcKomoku.Children.Count - 1
@@ -712,10 +645,7 @@ Public Class WinData
                     End If
                 Next
 
-                If GlobalRegistry.NXmlClass.SaveXmlClass(System.IO.Path.Combine(gr.GetBaseFolder, "Master\HanyoData.xml"),
-                                                         hdLst, GetType(List(Of HanyoData)), True, Nothing) = True Then
-                    gr.SetLog("汎用データ", "", "", msg, 0, Date.MinValue, "")
-                Else
+                If Not Hanyo.Save(hdLst, msg) Then
                     MessageBox.Show("削除に失敗しました")
                 End If
 
@@ -810,7 +740,7 @@ Public Class WinData
         If sf.ShowDialog = True Then
 
             Dim sb As New System.Text.StringBuilder
-            sb.Append("カルテ番号,名前,担当医,担当衛生士,分類,項目,日付,値,備考" & vbCrLf)
+            sb.Append(HanyoFile.CsvHeader)
 
             Dim idx As Integer = 0
             For Each itm In StcKomoku.Children
@@ -819,48 +749,15 @@ Public Class WinData
                 Dim lstI As LstItem = grid.Tag
                 Dim hd As HanyoData = lstI.hd
                 Dim ki As KanjyaItem = lstI.KI
-                sb.Append("""" & hd.KaruteNo & """")
-                sb.Append(",")
-                If ki IsNot Nothing Then
-                    sb.Append("""" & ki.KanjyaMei & """")
-                    sb.Append(",")
-                    sb.Append("""" & ki.TantoIshi & """")
-                    sb.Append(",")
-                    sb.Append("""" & ki.TantoEiseishi & """")
-                    sb.Append(",")
-                Else
-                    sb.Append(",,,")
-                End If
-
-                sb.Append("""" & hd.BunruiMeisyo & """")
-                sb.Append(",")
-                sb.Append("""" & hd.KomokuMeisyo & """")
-                sb.Append(",")
                 Dim sct As Integer = 0
                 Me.FindSelectedBunruiMeisyo(sct)
                 ' Clicking a category clears the rows, so every displayed row belongs to the
                 ' selected category. Its DateFlg decides whether the date column is filled.
-                If BunruiLst(sct).DateFlg = True Then
-                    sb.Append("""" & hd.Seteibi & """")
-                Else
-                    sb.Append("""""")
-                End If
-                sb.Append(",")
-                sb.Append("""" & hd.Value & """")
-                sb.Append(",")
-                ' CR becomes a space and LF is dropped, so a CRLF break becomes one space. For
-                ' example, "a" CRLF "b" becomes "a b".
-                sb.Append("""" & Replace(Replace(hd.Biko, vbCr, " "), vbLf, "") & """")
-                sb.Append(vbCrLf)
+                sb.Append(Hanyo.CsvLine(hd, ki, BunruiLst(sct).DateFlg))
                 idx += 1
             Next
             Try
-                ' Code page 932 is the Windows Japanese (Shift_JIS) encoding.
-                Using sw As New StreamWriter(sf.FileName, False, System.Text.Encoding.GetEncoding(932))
-                    sw.WriteLine(sb.ToString)
-                    sw.Flush()
-                    sw.Close()
-                End Using
+                HanyoFile.WriteCsv(sf.FileName, sb.ToString)
             Catch ex As Exception
                 MessageBox.Show(ex.Message.ToString)
             End Try
@@ -882,7 +779,7 @@ Public Class WinData
 
         If sf.ShowDialog = True Then
             Dim sb As New System.Text.StringBuilder
-            sb.Append("カルテ番号,名前,担当医,担当衛生士,分類,項目,日付,値,備考" & vbCrLf)
+            sb.Append(HanyoFile.CsvHeader)
             Me.Cursor = Cursors.Wait
             Dim Pmes As WinMater = New WinMater
             Me.IsEnabled = False
@@ -892,45 +789,15 @@ Public Class WinData
 
             For Each hd In Lst
                 Dim ki As KanjyaItem = gr.GetKanjya(hd.KaruteNo, True)
-                sb.Append("""" & gr.GetPatientNo(hd.KaruteNo) & """")
-                sb.Append(",")
-                If ki IsNot Nothing Then
-                    sb.Append("""" & ki.KanjyaMei & """")
-                    sb.Append(",")
-                    sb.Append("""" & ki.TantoIshi & """")
-                    sb.Append(",")
-                    sb.Append("""" & ki.TantoEiseishi & """")
-                    sb.Append(",")
-                Else
-                    sb.Append(",,,")
-                End If
-
-                sb.Append("""" & hd.BunruiMeisyo & """")
-                sb.Append(",")
-                sb.Append("""" & hd.KomokuMeisyo & """")
-                sb.Append(",")
                 Dim sct As Integer = 0
                 Me.FindSelectedBunruiMeisyo(sct)
-                If BunruiLst(sct).DateFlg = True Then
-                    sb.Append("""" & hd.Seteibi & """")
-                Else
-                    sb.Append("""""")
-                End If
-                sb.Append(",")
-                sb.Append("""" & hd.Value & """")
-                sb.Append(",")
-                sb.Append("""" & Replace(Replace(hd.Biko, vbCr, " "), vbLf, "") & """")
-                sb.Append(vbCrLf)
+                sb.Append(Hanyo.CsvLine(hd, ki, BunruiLst(sct).DateFlg))
                 Pmes.PB.Value += 1
                 Pmes.DoEvents()
             Next
 
             Try
-                Using sw As New StreamWriter(sf.FileName, False, System.Text.Encoding.GetEncoding(932))
-                    sw.WriteLine(sb.ToString)
-                    sw.Flush()
-                    sw.Close()
-                End Using
+                HanyoFile.WriteCsv(sf.FileName, sb.ToString)
             Catch ex As Exception
                 MessageBox.Show(ex.Message.ToString)
             End Try

@@ -73,8 +73,8 @@ Public Class WinDataSub
         Else
             tDate.Text = hdGbl.Seteibi
         End If
-        ' Zero or negative values are shown as 0.
-        If hdGbl.Value > 0 Then
+        ' The value is shown as saved, negative ones too; none is 0.
+        If hdGbl.Value <> 0 Then
             tValue.Text = hdGbl.Value.ToString
         Else
             tValue.Text = "0"

@@ -49,4 +49,5 @@ Public Enum ExeIDEnum
     RayScan
     Osada
     XOther
+    Letter
 End Enum

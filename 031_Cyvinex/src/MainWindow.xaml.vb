@@ -19,6 +19,7 @@ Public Class MainWindow
     Private PlusMode As Boolean = False
     Private KI As KanjyaItem
     Private UI As New UIHelper(gr, BS)
+    Private Pam As New PamphletFile(gr, BS)
     ''' <summary>
     ''' Bound data for one template button. Meisyo raises PropertyChanged so a rename updates the
     ''' label. Img must be set before the item becomes the DataContext, since it raises no
@@ -128,8 +129,8 @@ Public Class MainWindow
                 CmbTitle.Items.Add(B.Meisyo)
             Next
         End If
-        If CmbKeisyo.Items.Count > 0 Then
-            CmbKeisyo.SelectedIndex = 0
+        If CmbTitle.Items.Count > 0 Then
+            CmbTitle.SelectedIndex = 0
         End If
 
 
@@ -180,159 +181,25 @@ Public Class MainWindow
     ''' last preview, not later edits until a refresh.
     ''' </summary>
     Private Sub Preview()
-        Dim PP As PamphletPrint
-        Dim Doc As PDF4NET.PDFDocument
-        Dim PDF As O2S.Components.PDF4NET.PDFFile.PDFFile
-        Dim pagr As Single
         Try
-            PP = NowPP
-            If PP Is Nothing Then Exit Sub
-            Doc = New PDF4NET.PDFDocument
-            Doc.SerialNumber = "YOUR-PDF4NET-SERIAL-NUMBER"
-
-            PDF = PDF4NET.PDFFile.PDFFile.FromFile(PP.PDFPath)
-            ' Only the first page of the template PDF is used; later pages are ignored.
-            Doc.Pages.Add(PDF.ExtractPage(0))
-
-            Dim P As O2S.Components.PDF4NET.PDFPage = Doc.Pages(0)
-            pagr = 28.348572F
-            Dim c As O2S.Components.PDF4NET.Graphics.PDFCanvas = P.Canvas
-
-            Dim opt As New O2S.Components.PDF4NET.Graphics.Shapes.PDFTextFormatOptions()
-            opt.BreakLongWords = True
-
-            Dim II As IINInfo = gr.GetIinInfo
-            If PP.Others IsNot Nothing Then
-                Dim PosS As BikoPositionItem
-                For Each PosS In PP.Others
-                    Dim s As String = PosS.StringFormat
-                    ' A field containing #PIC# draws the clinic logo instead of text, scaled into
-                    ' the field box. Nothing is drawn when Master\IIN.png was absent at startup.
-                    If InStr(PosS.StringFormat, "#PIC#") > 0 Then
-                        'ロゴ
-                        If IinLogo IsNot Nothing Then
-                            c.DrawImage(IinLogo, PosS.Print.X, PosS.Print.Y, PosS.Print.W, PosS.Print.H, 0, O2S.Components.PDF4NET.Graphics.Shapes.PDFKeepAspectRatio.OutsideClip)
-                        End If
-                    Else
-                        ' Errors are caught per field, so one bad font, colour or position skips
-                        ' only that field and the rest of the page is still drawn.
-                        Try
-                            If KI IsNot Nothing Then
-                                ' The patient number and name are printed only when "no patient
-                                ' name" is unchecked and the base setting PamphletName is off;
-                                ' otherwise the whole field is blanked, not just the placeholder.
-                                ' The honorific from CmbKeisyo is appended to the name.
-                                If s.IndexOf("#KNO#") > -1 Or s.IndexOf("KMEI") > -1 Then
-                                    If ChkNoKanjya.IsChecked = False And
-                                        BS.PamphletName = False Then
-                                        If KI Is Nothing Then
-                                            ReplaceText(s, "#KNO#", "")
-                                            ReplaceText(s, "#KMEI#", "")
-                                        Else
-                                            ReplaceText(s, "#KNO#", KI.KaruteNo)
-                                            ReplaceText(s, "#KMEI#", KI.KanjyaMei & CmbKeisyo.Text)
-                                        End If
-                                    Else
-                                        s = ""
-                                    End If
-                                End If
-                            Else
-                                ReplaceText(s, "#KNO#", "")
-                                ReplaceText(s, "#KMEI#", "")
-                            End If
-                            ReplaceText(s, "#IMEI#", II.Name)
-                            ReplaceText(s, "#IJ1#", II.J1)
-                            ReplaceText(s, "#IJ2#", II.J2)
-                            ReplaceText(s, "#ITEL#", II.TEL)
-                            ReplaceText(s, "#IMAIL#", II.Mail)
-                            ReplaceText(s, "#IURL#", II.URL)
-                            ReplaceText(s, "#IOTHER1#", II.Other1)
-                            ReplaceText(s, "#IOTHER2#", II.Other2)
-
-                            ' When the base setting PamphletSakuseibi is on, any field containing
-                            ' #TODAY# or #DATE# is dropped entirely rather than left with the
-                            ' placeholder.
-                            If s.IndexOf("#TODAY#") > -1 Then
-                                If BS.PamphletSakuseibi = False Then
-                                    ReplaceText(s, "#TODAY#", Today.ToString("yyyy/MM/dd"))
-                                Else
-                                    s = ""
-                                End If
-                            End If
-                            If s.IndexOf("#DATE#") > -1 Then
-                                If BS.PamphletSakuseibi = False Then
-                                    ' An empty date box drops the #DATE# field, so the date clear
-                                    ' button removes the date line from the page.
-                                    If tDate.Text = "" Then
-                                        s = ""
-                                    Else
-                                        ReplaceText(s, "#DATE#", tDate.Text)
-                                    End If
-                                Else
-                                    s = ""
-                                End If
-                            End If
-
-                            ReplaceText(s, "#TITLE#", CStr(CmbTitle.SelectedItem))
-                            ReplaceText(s, "#TITLE1#", tT1Title.Text)
-                            ReplaceText(s, "#TEXT1#", tT1Text.Text)
-                            ReplaceText(s, "#TITLE2#", tT2Title.Text)
-                            ReplaceText(s, "#TEXT2#", tT2Text.Text)
-
-                            Dim F As Font = New Font(PosS.FontFamily, PosS.FontSize)
-                            Dim tf As PDF4NET.Graphics.Fonts.TrueTypeFont = New O2S.Components.PDF4NET.Graphics.Fonts.TrueTypeFont(F, True, True)
-                            ' opt is shared by all fields, so SetAlign must run for every field to
-                            ' overwrite the alignment left by the previous one.
-                            opt = PrintFunctions.SetAlign(PosS.Position, opt)
-                            opt.KeepWhiteSpaces = True
-                            Dim B As O2S.Components.PDF4NET.Graphics.PDFBrush
-                            ' Colour is an HTML-style string read by ColorTranslator.FromHtml; a
-                            ' missing colour means black.
-                            If String.IsNullOrEmpty(PosS.Color) Then
-                                B = New O2S.Components.PDF4NET.Graphics.PDFBrush(New O2S.Components.PDF4NET.Graphics.PDFRgbColor(0, 0, 0))
-                            Else
-                                Dim c1 = System.Drawing.ColorTranslator.FromHtml(PosS.Color)
-                                Dim c2 As New O2S.Components.PDF4NET.Graphics.PDFRgbColor(c1)
-                                B = New O2S.Components.PDF4NET.Graphics.PDFBrush(c2)
-                            End If
-                            ' Fields left empty after substitution are not drawn at all.
-                            If s = Nothing Then Continue For
-
-                            If s = "" Then Continue For
-
-                            c.DrawTextBox(s, tf, B, PosS.Print.X, PosS.Print.Y, PosS.Print.W, PosS.Print.H, opt)
-                            F.Dispose()
-                        Catch ex As Exception
-
-                        End Try
-                    End If
-                Next
-
-            End If
-            FileName = System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments),
-"Tatsujin6\Pamphlet")
-            If System.IO.Directory.Exists(FileName) = False Then
-                System.IO.Directory.CreateDirectory(FileName)
-            End If
-            ' The preview file name is the current time to the second, so each preview normally
-            ' gets a new file. CmdSave reuses this name in the patient folder.
-            FileName = System.IO.Path.Combine(FileName, Now.ToString("yyyyMMddHHmmss") & ".pdf")
-            Doc.Save(FileName)
+            If NowPP Is Nothing Then Exit Sub
+            Pam.KI = KI
+            Pam.IinLogo = IinLogo
+            Pam.NoKanjya = ChkNoKanjya.IsChecked
+            Pam.Keisyo = CmbKeisyo.Text
+            Pam.DateText = tDate.Text
+            Pam.Title = CStr(CmbTitle.SelectedItem)
+            Pam.T1Title = tT1Title.Text
+            Pam.T1Text = tT1Text.Text
+            Pam.T2Title = tT2Title.Text
+            Pam.T2Text = tT2Text.Text
+            FileName = Pam.MakePDF(NowPP, System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments),
+"Tatsujin6\Pamphlet"))
             PdfV.LoadFile(FileName)
-            Doc.Dispose()
         Catch ex As Exception
             MessageBox.Show("エラーが発生し、印刷プレビューを作成できませんでした")
         End Try
 
-    End Sub
-    ''' <summary>
-    ''' Replaces every occurrence of dis in s. A null or empty s is left as it is.
-    ''' </summary>
-    Private Sub ReplaceText(ByRef s As String, ByVal dis As String, ByVal tar As String)
-        If String.IsNullOrEmpty(s) = True Then Exit Sub
-        If s.IndexOf(dis) > -1 Then
-            s = Replace(s, dis, tar)
-        End If
     End Sub
     ''' <summary>
     ''' Lists the templates in the folder for the checked mode, with Letter as the fallback. A
@@ -351,26 +218,9 @@ Public Class MainWindow
             SD = NFil.GetFullPath(gr.GetBaseFolder, "Master\Letter")
 
         End If
-        If NFol.FolderExt(SD) = False Then Exit Sub
-        Dim DI As New DirectoryInfo(SD)
-        Dim F As FileInfo
-        Dim L As New List(Of PamphletPrint)
-        Dim PP As PamphletPrint
-        For Each F In DI.GetFiles("*.xml")
-            Dim jf As String = NFil.GetFullPath(F.Directory.FullName, System.IO.Path.GetFileNameWithoutExtension(F.Name) & ".jpg")
-            If NFil.FileExt(jf) = False Then Continue For
-            PP = CType(GlobalRegistry.NXmlClass.LoadXmlClass(F.FullName, GetType(PamphletPrint)), PamphletPrint)
-            If PP IsNot Nothing Then
-                ' The PDF path comes from the .xml file name, not from the XML content, so
-                ' renaming files on disk keeps a template working.
-                PP.PDFPath = NFil.GetFullPath(F.Directory.FullName, System.IO.Path.GetFileNameWithoutExtension(F.Name) & ".pdf")
-                PP.FileName = F.FullName
-                L.Add(PP)
-            End If
-        Next
         ' Buttons appear in ascending SortNo order.
-        Dim S1 = From o In L
-                 Order By o.SortNo
+        Dim S1 = PamphletFile.Templates(SD)
+        Dim PP As PamphletPrint
         Dim FN As String
         For Each PP In S1
             FN = NFil.GetFullPath(System.IO.Path.GetDirectoryName(PP.FileName), System.IO.Path.GetFileNameWithoutExtension(PP.FileName) & ".jpg")
@@ -455,26 +305,7 @@ Public Class MainWindow
             Dim CM As ContextMenu = CType(MT.Parent, ContextMenu)
             Dim B As Primitives.ToggleButton = CType(CM.PlacementTarget, Primitives.ToggleButton)
             Dim PP As PamphletPrint = CType(B.Tag, PamphletPrint)
-            Dim fno As String = NFil.GetFullPath(System.IO.Path.GetDirectoryName(PP.PDFPath), System.IO.Path.GetFileNameWithoutExtension(PP.PDFPath))
-            Dim fnn As String
-            Dim NNo As Integer
-            ' Takes the first suffix from 1 to 100 whose .xml does not exist; for example, with
-            ' a-1.xml present, a.xml is copied as a-2. If all 100 exist, NNo stays 0 and the copy
-            ' is named a-0.
-            For i As Integer = 1 To 100
-                fnn = NFil.GetFullPath(System.IO.Path.GetDirectoryName(PP.PDFPath), System.IO.Path.GetFileNameWithoutExtension(PP.PDFPath) & "-" & i & ".xml")
-                If NFil.FileExt(fnn) = False Then
-                    NNo = i
-                    Exit For
-                End If
-            Next
-            fnn = NFil.GetFullPath(System.IO.Path.GetDirectoryName(PP.PDFPath), System.IO.Path.GetFileNameWithoutExtension(PP.PDFPath) & "-" & NNo)
-            ' Copies are made without overwriting. The copied .xml keeps its Meisyo and SortNo, so
-            ' the copy appears with the same name next to the original.
-            NFil.FileCopy(fno & ".xml", fnn & ".xml", False)
-            NFil.FileCopy(fno & ".pdf", fnn & ".pdf", False)
-            NFil.FileCopy(fno & ".docx", fnn & ".docx", False)
-            NFil.FileCopy(fno & ".jpg", fnn & ".jpg", False)
+            PamphletFile.CopyTemplate(PP)
             MakeList()
         Catch ex As Exception
             MessageBox.Show("コピーの作成に失敗しました")
@@ -487,13 +318,9 @@ Public Class MainWindow
             Dim CM As ContextMenu = CType(MT.Parent, ContextMenu)
             Dim B As Primitives.ToggleButton = CType(CM.PlacementTarget, Primitives.ToggleButton)
             Dim PP As PamphletPrint = CType(B.Tag, PamphletPrint)
-            Dim fno As String = NFil.GetFullPath(System.IO.Path.GetDirectoryName(PP.PDFPath), System.IO.Path.GetFileNameWithoutExtension(PP.PDFPath))
             ' All four files of the template are removed only after the user confirms.
             If MessageBox.Show("削除してもよろしいですか", "", MessageBoxButton.YesNo, MessageBoxImage.Question) = MessageBoxResult.Yes Then
-                NFil.FileDelete(fno & ".xml")
-                NFil.FileDelete(fno & ".pdf")
-                NFil.FileDelete(fno & ".docx")
-                NFil.FileDelete(fno & ".jpg")
+                PamphletFile.DeleteTemplate(PP)
                 MakeList()
             End If
         Catch ex As Exception
@@ -513,12 +340,8 @@ Public Class MainWindow
             NNM = InputBox("変更する名称を入力してください", "名前の変更", PP.Meisyo)
             ' An empty answer, which is also what Cancel returns, leaves the name unchanged.
             If NNM = "" Then Exit Sub
-            PP.Meisyo = NNM
             IL1.Meisyo = NNM
-            Dim fn As String = NFil.GetFullPath(System.IO.Path.GetDirectoryName(PP.FileName), System.IO.Path.GetFileNameWithoutExtension(PP.FileName))
-            ' The new name is written back to the template's .xml, so it persists across MakeList
-            ' rebuilds.
-            GlobalRegistry.NXmlClass.SaveXmlClass(fn & ".xml", PP, GetType(PamphletPrint), False, Nothing)
+            PamphletFile.RenameTemplate(PP, NNM)
         Catch ex As Exception
             MessageBox.Show("名前の変更に失敗しました")
         End Try
@@ -624,8 +447,13 @@ Public Class MainWindow
     End Sub
 
     Private Sub MainWindow_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
-        ' Every file in the preview folder is deleted on close; delete errors are ignored, so a
-        ' file that is still in use stays until a later close.
+        ' The viewer lets go of the preview first; then every file in the preview folder is
+        ' deleted. Delete errors are ignored, so a file that is still in use stays until a later
+        ' close.
+        Try
+            PdfV.Close()
+        Catch ex As Exception
+        End Try
         Dim saveDirectory As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "Tatsujin6\Pamphlet")
         Dim DI As New DirectoryInfo(saveDirectory)
         If DI.Exists Then
@@ -637,10 +465,6 @@ Public Class MainWindow
                 End Try
             Next
         End If
-        Try
-            PdfV.Close()
-        Catch ex As Exception
-        End Try
 
         If PlusMode = False Then GoTo SKP1
         ' DE.exe is started only in plus mode and only when CheckTPProcess returns True.
@@ -649,20 +473,8 @@ Public Class MainWindow
         If TpAllNewFlg = True Then
             Process.Start(Path.Combine(D1, "DE.exe"), "/r /k " & KI.KaruteNo)
         ElseIf TpNewFlg = True Then
-            If sXInfo.Count = 0 Then
-                Process.Start(Path.Combine(D1, "DE.exe"), "/r /k " & KI.KaruteNo)
-
-            Else
-                ' This local CmdL hides the CmdL toggle button inside this block.
-                Dim CmdL As String = "/r /k " & KI.KaruteNo
-                Dim fN As String
-                ' Each saved record's .xml path is passed to DE.exe as its own /x argument, in
-                ' save order.
-                For Each fN In sXInfo
-                    CmdL &= " /x """ & fN & """"
-                Next
-                Process.Start(Path.Combine(D1, "DE.exe"), CmdL)
-            End If
+            ' Each saved record's .xml path is passed to DE.exe as its own /x argument.
+            Process.Start(Path.Combine(D1, "DE.exe"), PamphletFile.DEArguments(KI.KaruteNo, sXInfo))
         End If
 SKP1:
         ' The window position is saved on every close, including when DE.exe is skipped.
@@ -688,61 +500,12 @@ SKP1:
         If PdfV.FileName = "" Then GoTo SKP1
         ' Saving needs both a loaded preview and a patient given with -c.
         If KI Is Nothing Then GoTo SKP1
-        Dim fn As String = System.IO.Path.GetFileName(PdfV.FileName)
-        Dim fno As String = NFil.GetFullPath(gr.GetPatientFolder(KI.KaruteNo), "PDF\" & fn)
-        Dim x1 As String = NFil.GetFullPath(gr.GetPatientFolder(KI.KaruteNo), "PDF\" & System.IO.Path.GetFileNameWithoutExtension(fn) & ".xml")
-        Dim i1 As String = NFil.GetFullPath(gr.GetPatientFolder(KI.KaruteNo), "PDF\" & System.IO.Path.GetFileNameWithoutExtension(fn) & ".jpg")
-        If NFil.FileExt(System.IO.Path.GetDirectoryName(fno)) = False Then
-            Try
-                System.IO.Directory.CreateDirectory(System.IO.Path.GetDirectoryName(fno))
-            Catch ex As Exception
-                MessageBox.Show("フォルダを作成できませんでした")
-                Me.IsEnabled = True
-                Exit Sub
-            End Try
+        Dim x1 As String = Pam.Save(PdfV.FileName)
+        If x1 = "" Then
+            MessageBox.Show("フォルダを作成できませんでした")
+            Me.IsEnabled = True
+            Exit Sub
         End If
-        Dim II As New ImageInfomation
-        II.ExeID = ExeIDEnum.Letter
-        II.ID = fn
-        ' The record date is today's date with the time removed, not the date in the date box.
-        II.ImageDate = CDate(Today.ToString("yyyy/MM/dd"))
-        II.ImageType = ImageTypeEnum.Pamphlet
-        II.SourceFile = fn
-        II.KNo = KI.KaruteNo
-        Try
-            ' A failed copy or thumbnail render is ignored, and the .xml record is still written
-            ' afterwards.
-            System.IO.File.Copy(PdfV.FileName, fno, True)
-            Dim pr As New Bytescout.PDFRenderer.RasterRenderer("demo@company.example", "YOUR-BYTESCOUT-REGISTRATION-KEY")
-            pr.LoadDocumentFromFile(fno)
-            pr.Save(i1, Bytescout.PDFRenderer.RasterImageFormat.JPG, 0, -1, 500)
-        Catch ex As Exception
-        End Try
-        GlobalRegistry.NXmlClass.SaveXmlClass(x1, II, GetType(ImageInfomation), False, gr)
-        Try
-            ' The files are also copied to the data folder from GetAGDataFolder only when the
-            ' registry value AG_MYPAGE is 1 and the clinic is not a light edition. Failures there
-            ' never stop the save.
-            If gr.regkey.GetValue("AG_MYPAGE", 0) = 1 Then
-                Dim II1 As IINInfo = gr.GetIinInfo
-                If II1.LightFlg = False Then
-                    Dim fnd As String = Functions.GetAGDataFolder(gr, KI.KaruteNo)
-
-                    If fnd <> "" Then
-                        ' In that folder the .xml is overwritten but an existing PDF is kept.
-                        NFil.FileCopy(x1, NFil.GetFullPath(fnd, System.IO.Path.GetFileName(x1)), True)
-                        NFil.FileCopy(fno, NFil.GetFullPath(fnd, System.IO.Path.GetFileName(fno)), False)
-                        Try
-                            Dim pr As New Bytescout.PDFRenderer.RasterRenderer("demo@company.example", "YOUR-BYTESCOUT-REGISTRATION-KEY")
-                            pr.LoadDocumentFromFile(fno)
-                            pr.Save(NFil.GetFullPath(fnd, System.IO.Path.GetFileName(i1)), Bytescout.PDFRenderer.RasterImageFormat.JPG, 0, -1, 750)
-                        Catch ex As Exception
-                        End Try
-                    End If
-                End If
-            End If
-        Catch ex As Exception
-        End Try
         ' The saved .xml path and TpNewFlg are used on close to tell DE.exe which records are new.
         sXInfo.Add(x1)
         TpNewFlg = True
@@ -771,7 +534,7 @@ SKP1:
 
     End Sub
 
-    Private Sub ChkNoKanjya_Checked(sender As Object, e As RoutedEventArgs) Handles ChkNoKanjya.Checked
+    Private Sub ChkNoKanjya_Checked(sender As Object, e As RoutedEventArgs) Handles ChkNoKanjya.Checked, ChkNoKanjya.Unchecked
         If NotAction = True Then Exit Sub
         Preview()
     End Sub

@@ -48,7 +48,11 @@ Public Class RasterRenderer
                 Using outBmp As New Bitmap(tw, th, PixelFormat.Format24bppRgb), g = Graphics.FromImage(outBmp)
                     g.Clear(Color.White)
                     g.DrawImage(bmp, 0, 0, tw, th)
-                    outBmp.Save(FileName, ImageFormat.Jpeg)
+                    ' Through a FileStream, which Mono's MONO_IOMAP maps, as libgdiplus would take a
+                    ' backslash in the name as part of the file name.
+                    Using fs = IO.File.Create(FileName)
+                        outBmp.Save(fs, ImageFormat.Jpeg)
+                    End Using
                 End Using
             End Using
         End Using

@@ -55,4 +55,5 @@ Public Enum ExeIDEnum
     Ortho
     ''' <summary>The medicine handout (026, Medicine.exe), its PDFs in the patient's PDF folder</summary>
     Medicine
+    Letter
 End Enum

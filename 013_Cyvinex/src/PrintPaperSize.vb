@@ -4,4 +4,5 @@
 Public Enum PrintPaperSize
     A4
     B5
+    B4
 End Enum

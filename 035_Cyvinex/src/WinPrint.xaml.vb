@@ -40,31 +40,31 @@ Public Class WinPrint
     Private Function SetAlign(bp As LayoutPosition, tfo As PDFTextFormatOptions) As PDFTextFormatOptions
         Select Case bp
 
-            Case LayoutPosition.RightTop
+            Case LayoutPosition.TopRight
                 tfo.Align = PDFTextAlign.TopRight
 
-            Case LayoutPosition.Right
+            Case LayoutPosition.MiddleRight
                 tfo.Align = PDFTextAlign.MiddleRight
 
-            Case LayoutPosition.RightBottom
+            Case LayoutPosition.BottomRight
                 tfo.Align = PDFTextAlign.BottomRight
 
-            Case LayoutPosition.Center
+            Case LayoutPosition.MiddleCenter
                 tfo.Align = PDFTextAlign.MiddleCenter
 
-            Case LayoutPosition.CenterTop
+            Case LayoutPosition.TopCenter
                 tfo.Align = PDFTextAlign.TopCenter
 
-            Case LayoutPosition.CenterBottom
+            Case LayoutPosition.BottomCenter
                 tfo.Align = PDFTextAlign.BottomCenter
 
-            Case LayoutPosition.LeftTop
+            Case LayoutPosition.TopLeft
                 tfo.Align = PDFTextAlign.TopLeft
 
-            Case LayoutPosition.Left
+            Case LayoutPosition.MiddleLeft
                 tfo.Align = PDFTextAlign.MiddleLeft
 
-            Case LayoutPosition.LeftBottom
+            Case LayoutPosition.BottomLeft
                 tfo.Align = PDFTextAlign.BottomLeft
 
         End Select
@@ -702,12 +702,12 @@ Public Class WinPrint
             Dim ti As New ImageInfomation
 
             ti.ExeID = ExeIDEnum.Plaque
-            ti.PDFType = PDFTypeEnum.PlaqueChart
+            ti.PDFType = PDFTypeEnum.Plaque
             ti.ID = S
-            ' Plaque1 must be set here. Formatting and converting back leaves only the date, with
-            ' no time part.
-            ti.ImageDate = CType(Plaque1.Kensabi.ToString("yyyy/MM/dd"), Date)
-            ti.ImageType = ImageTypeEnum.PdfImage
+            ' Dated by the first exam on the page (a slot may be left empty). Formatting and
+            ' converting back leaves only the date, with no time part.
+            ti.ImageDate = CType(If(Plaque1, If(Plaque2, If(Plaque3, Plaque4))).Kensabi.ToString("yyyy/MM/dd"), Date)
+            ti.ImageType = ImageTypeEnum.PDF
 
             ti.SourceFile = S
             ti.KNo = KanjyaInfo.KaruteNo

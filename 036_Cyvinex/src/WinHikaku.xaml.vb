@@ -167,7 +167,7 @@ Public Class WinHikaku
         ' grid. If even 20 does not fit, w keeps its default of 20 and the grid is wider than the
         ' canvas.
         For i As Integer = 60 To 20 Step -2
-            If PJ.PMode = PocketModeEnum.Tokui Then
+            If PJ.PMode = PocketModeEnum.Mode6 Then
                 If BC.ActualWidth > ((i * 49) - 16) Then
                     w = i
                     Exit For
@@ -202,7 +202,7 @@ Public Class WinHikaku
         ' Left margin that centres the grid. With the example above it is (1500 - 1463) / 2 =
         ' 18.5, which CInt rounds to 18. It goes negative when the grid is wider than the canvas.
         Dim MergeL As Integer = 0
-        If PJ.PMode = PocketModeEnum.Tokui Then
+        If PJ.PMode = PocketModeEnum.Mode6 Then
             MergeL = CInt(((BC.ActualWidth - ((w * 49) - 16)) / 2))
         Else
             MergeL = CInt(((BC.ActualWidth - ((w * 49) - 7)) / 2))
@@ -234,7 +234,7 @@ Public Class WinHikaku
         Dim lind As New Line
         lind.Stroke = Brushes.Black
         lind.X1 = Px(1)
-        If PJ.PMode = PocketModeEnum.Daisyuuki Or PJ.PMode = PocketModeEnum.Hotan Then
+        If PJ.PMode = PocketModeEnum.Mode1 Or PJ.PMode = PocketModeEnum.Mode4 Then
             lind.X2 = Px(2) + (w * 24) - 7
         Else
             lind.X2 = Px(2) + (w * 24) - 15
@@ -250,7 +250,7 @@ Public Class WinHikaku
 
         ' The vertical midline sits half a column left of the right-hand quadrants, inside the gap
         ' between the halves.
-        If PJ.PMode = PocketModeEnum.Daisyuuki Or PJ.PMode = PocketModeEnum.Hotan Then
+        If PJ.PMode = PocketModeEnum.Mode1 Or PJ.PMode = PocketModeEnum.Mode4 Then
             lind2.X1 = Px(2) - (w / 2) - 3
             lind2.X2 = Px(2) - (w / 2) - 3
         Else
@@ -284,13 +284,13 @@ Public Class WinHikaku
         ' Layout per tooth: 1 draws one cell spanning the tooth, 4 draws four triangles meeting at
         ' the tooth centre, and 6 draws two rows of three site cells. The choice follows InputMode
         ' together with PMode and BMode.
-        If ((InputMode = InputModeItem.Pocket Or InputMode = InputModeItem.AL) And PJ.PMode = PocketModeEnum.Daisyuuki) Or _
-           ((InputMode = InputModeItem.Syuketsu Or InputMode = InputModeItem.Haino Or InputMode = InputModeItem.GBI) And PJ.BMode = PocketBloodModeEnum.Single And PJ.PMode = PocketModeEnum.Daisyuuki) Or _
-           ((InputMode = InputModeItem.Syuketsu Or InputMode = InputModeItem.Haino Or InputMode = InputModeItem.GBI) And PJ.BMode = PocketBloodModeEnum.Multi) Or _
+        If ((InputMode = InputModeItem.Pocket Or InputMode = InputModeItem.AL) And PJ.PMode = PocketModeEnum.Mode1) Or _
+           ((InputMode = InputModeItem.Syuketsu Or InputMode = InputModeItem.Haino Or InputMode = InputModeItem.GBI) And PJ.BMode = PocketBloodModeEnum.PocketBloodBui And PJ.PMode = PocketModeEnum.Mode1) Or _
+           ((InputMode = InputModeItem.Syuketsu Or InputMode = InputModeItem.Haino Or InputMode = InputModeItem.GBI) And PJ.BMode = PocketBloodModeEnum.PocketBloodHa) Or _
            InputMode = InputModeItem.Taisyuku Or InputMode = InputModeItem.Doyo Or InputMode = InputModeItem.Fuchaku Then
             FoormatMode = 1
-        ElseIf ((InputMode = InputModeItem.Pocket Or InputMode = InputModeItem.AL) And PJ.PMode = PocketModeEnum.Hotan) Or _
-               ((InputMode = InputModeItem.Syuketsu Or InputMode = InputModeItem.Haino Or InputMode = InputModeItem.GBI) And PJ.BMode = PocketBloodModeEnum.Single And PJ.PMode = PocketModeEnum.Hotan) Then
+        ElseIf ((InputMode = InputModeItem.Pocket Or InputMode = InputModeItem.AL) And PJ.PMode = PocketModeEnum.Mode4) Or _
+               ((InputMode = InputModeItem.Syuketsu Or InputMode = InputModeItem.Haino Or InputMode = InputModeItem.GBI) And PJ.BMode = PocketBloodModeEnum.PocketBloodBui And PJ.PMode = PocketModeEnum.Mode4) Then
             FoormatMode = 4
         Else
             FoormatMode = 6
@@ -325,7 +325,7 @@ Public Class WinHikaku
                         TB(7, f).Width = w * 3
 
                         fs = CInt((h / 36) * 20)
-                        If fs > ((w / 20) * 14) Then fs = ((w / 20) * 20)
+                        If fs > ((w / 20) * 20) Then fs = ((w / 20) * 20)
                     ElseIf FoormatMode = 4 Then
                         Canvas.SetLeft(Rec(7, f), Px(z) + (((ReverseNo(z, c) - 1) * w) * 3) - ((ReverseNo(z, c) - 1)))
                         Canvas.SetLeft(TB(7, f), Px(z) + (((ReverseNo(z, c) - 1) * w) * 3) - ((ReverseNo(z, c) - 1)))
@@ -624,7 +624,7 @@ Public Class WinHikaku
                                     IsKeson(L, f) = True
                                 Else
                                     If InputMode = InputModeItem.Furcation Then
-                                        If BS.PocketFurcationMode = PocketFurcationEnum.Mokushin Then
+                                        If BS.PocketFurcationMode = PocketFurcationEnum.Normal Then
                                             ' In this furcation mode only the tooth and site pairs
                                             ' listed here keep a value. Every other site is greyed
                                             ' and left blank.
@@ -735,7 +735,7 @@ Public Class WinHikaku
                     Canvas.SetTop(TBK(f), Py(1) + (h * 2.75) - TBK(f).FontSize - 5)
                 End If
 
-                If PJ.PMode = PocketModeEnum.Daisyuuki Or PJ.PMode = PocketModeEnum.Hotan Then
+                If PJ.PMode = PocketModeEnum.Mode1 Or PJ.PMode = PocketModeEnum.Mode4 Then
                     Canvas.SetLeft(TBK(f), Px(z) + (((ReverseNo(z, c) - 1) * w) * 3) - ReverseNo(z, c) - 1)
                 Else
                     Canvas.SetLeft(TBK(f), Px(z) + (((ReverseNo(z, c) - 1) * w) * 3) - ((ReverseNo(z, c) - 1) * 3))
@@ -750,7 +750,7 @@ Public Class WinHikaku
         ' In Single blood mode only the flagged site's text is coloured; otherwise all six sites
         ' of the tooth are. Null entries are skipped because layouts 1 and 4 create fewer text
         ' blocks.
-        If PJ.BMode = PocketBloodModeEnum.Single Then
+        If PJ.BMode = PocketBloodModeEnum.PocketBloodBui Then
             If TB(P.Pos, P.sNo) IsNot Nothing Then TB(P.Pos, P.sNo).Foreground = Color
         Else
             For i As Integer = 1 To 6
@@ -783,7 +783,7 @@ Public Class WinHikaku
             Dim Syuketsu1 As Integer = 0
             Dim Syuketsu2 As Integer = 0
 
-            If PJ1.BMode = PocketBloodModeEnum.Single Then
+            If PJ1.BMode = PocketBloodModeEnum.PocketBloodBui Then
                 If PJ1.Syuketsu(P.Pos, P.sNo) = 1 Then Syuketsu1 = 1
                 If PJ1.Haino(P.Pos, P.sNo) = 1 Then Syuketsu1 = 1
             Else
@@ -791,7 +791,7 @@ Public Class WinHikaku
                 If PJ1.Haino(1, P.sNo) = 1 Then Syuketsu1 = 1
             End If
 
-            If PJ2.BMode = PocketBloodModeEnum.Single Then
+            If PJ2.BMode = PocketBloodModeEnum.PocketBloodBui Then
                 If PJ2.Syuketsu(P.Pos, P.sNo) = 1 Then Syuketsu2 = 1
                 If PJ2.Haino(P.Pos, P.sNo) = 1 Then Syuketsu2 = 1
             Else

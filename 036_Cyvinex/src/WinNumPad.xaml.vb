@@ -3,6 +3,8 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Input
 
+' In a namespace of its own: UIHelper (011) has a WinNumPad too, and Pocket.exe uses both.
+Namespace Selvolia
 Public Class WinNumPad
 
     ''' <summary>
@@ -66,14 +68,14 @@ Public Class WinNumPad
                         Dim sData() As Byte = ClsSelvoliaPamLink.GetXmlString(rq, GetType(ClsSelvoliaPamLink.PamPatientInformationRequest))
                         ' A failed send returns without any message. The Using blocks still close
                         ' the stream and the client.
-                        If ClsSelvoliaPamLink.SendMessage(client.GetStream, ClsSelvoliaPamLink.SendTypeEnum.StartAcquisition, sData, False, Nothing) = False Then
+                        If ClsSelvoliaPamLink.SendMessage(client.GetStream, ClsSelvoliaPamLink.SendTypeEnum.Request, sData, False, Nothing) = False Then
                             Return
                         End If
 
                         Dim msg As ClsSelvoliaPamLink.ReadMessageItem = ClsSelvoliaPamLink.ReadMessage(client.GetStream)
                         If msg IsNot Nothing Then
-                            Dim strMsg As String = System.Text.Encoding.UTF8.GetString(msg.Message)
-                            If msg.Type = ClsSelvoliaPamLink.MessageTypeEnum.PamPutientInformationResponse Then
+                            Dim strMsg As String = System.Text.Encoding.GetEncoding(932).GetString(msg.Message)
+                            If msg.Type = &H12 Then ' Response
                                 Dim pt As ClsSelvoliaPamLink.PamPatientInformationResponse = _
                                     CType(ClsSelvoliaPamLink.SetXmlToObj(strMsg, GetType(ClsSelvoliaPamLink.PamPatientInformationResponse)), ClsSelvoliaPamLink.PamPatientInformationResponse)
                                 Kanjya = New KanjyaItem
@@ -93,12 +95,12 @@ Public Class WinNumPad
                                 Kanjya.Tanjyobi = CDate(pt.Patient.BirthDate)
                                 Kanjya.Nenrei = gr.GetAge(Kanjya.Tanjyobi)
 
-                                ClsSelvoliaPamLink.SendMessage(client.GetStream, ClsSelvoliaPamLink.SendTypeEnum.EndAcquisition, Nothing, False, Nothing)
+                                ClsSelvoliaPamLink.SendMessage(client.GetStream, ClsSelvoliaPamLink.SendTypeEnum.Close, Nothing, False, Nothing)
 
                                 ' This closes the window and returns True to ShowDialog. Only this
                                 ' branch does so.
                                 Me.DialogResult = True
-                            ElseIf msg.Type = ClsSelvoliaPamLink.MessageTypeEnum.Actuator3EComReturnError Then
+                            ElseIf msg.Type = &HF2 Then ' Error
                                 Dim er As ClsSelvoliaPamLink.ErrorResponse = _
                                     CType(ClsSelvoliaPamLink.SetXmlToObj(strMsg, GetType(ClsSelvoliaPamLink.ErrorResponse)), ClsSelvoliaPamLink.ErrorResponse)
                                 ' The server's message code is used as the box caption.
@@ -106,7 +108,7 @@ Public Class WinNumPad
                             End If
                             ' The acquisition is ended for every message received, including error
                             ' responses.
-                            ClsSelvoliaPamLink.SendMessage(client.GetStream, ClsSelvoliaPamLink.SendTypeEnum.EndAcquisition, Nothing, False, Nothing)
+                            ClsSelvoliaPamLink.SendMessage(client.GetStream, ClsSelvoliaPamLink.SendTypeEnum.Close, Nothing, False, Nothing)
                         End If
                     End Using
                     client.Close()
@@ -139,3 +141,4 @@ Public Class WinNumPad
     End Sub
 
 End Class
+End Namespace

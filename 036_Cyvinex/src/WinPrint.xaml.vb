@@ -43,11 +43,11 @@ Public Class WinPrint
     ''' </summary>
     Private Function SetAlign(bp As LayoutPosition, tfo As PDFTextFormatOptions) As PDFTextFormatOptions
         Select Case bp
-            Case LayoutPosition.RightMiddle
+            Case LayoutPosition.MiddleRight
                 tfo.Align = PDFTextAlign.MiddleRight
-            Case LayoutPosition.RightTop
+            Case LayoutPosition.TopRight
                 tfo.Align = PDFTextAlign.TopRight
-            Case LayoutPosition.RightBottom
+            Case LayoutPosition.BottomRight
                 tfo.Align = PDFTextAlign.BottomRight
             Case LayoutPosition.TopCenter
                 tfo.Align = PDFTextAlign.TopCenter
@@ -55,11 +55,11 @@ Public Class WinPrint
                 tfo.Align = PDFTextAlign.MiddleCenter
             Case LayoutPosition.BottomCenter
                 tfo.Align = PDFTextAlign.BottomCenter
-            Case LayoutPosition.LeftMiddle
+            Case LayoutPosition.MiddleLeft
                 tfo.Align = PDFTextAlign.MiddleLeft
-            Case LayoutPosition.LeftTop
+            Case LayoutPosition.TopLeft
                 tfo.Align = PDFTextAlign.TopLeft
-            Case LayoutPosition.LeftBottom
+            Case LayoutPosition.BottomLeft
                 tfo.Align = PDFTextAlign.BottomLeft
         End Select
         Return tfo
@@ -98,7 +98,7 @@ Public Class WinPrint
     ''' <summary>
     ''' Despite the name, this first unpacks pj's stored strings into its per-tooth arrays and then
     ''' returns the chart image path for layout Type, building the image only when no file exists
-    ''' there. Only types 3 to 6 map to an image; any other type, or a failed build, returns an
+    ''' there. Only types 3 to 7 map to an image; any other type, or a failed build, returns an
     ''' empty string, which the callers take as a signal to stop drawing.
     ''' </summary>
     Private Function GetFileName(pj As PocketItem, Type As Integer) As String
@@ -143,7 +143,7 @@ Public Class WinPrint
             ' and layout has one cached file; an existing file is reused as is, whatever the exam
             ' data now holds.
             Case 3
-                Imgname = Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "CP\POCKET" & pj.Kensabi.ToString("yyyyMMdd") & "_4.jpg")
+                Imgname = Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "CP\POCKET" & pj.Kensabi.ToString("yyyyMMdd") & "_3.jpg")
                 If Not NFil.FileExt(Imgname) Then
                     If Not Ope.PocketKarteImageWithDoyo(gr, BS, pj, Imgname, Nothing, 0, False, "") Then
                         MessageBox.Show("検査画像の作成に失敗しました")
@@ -171,6 +171,14 @@ Public Class WinPrint
                 Imgname = Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "CP\POCKET" & pj.Kensabi.ToString("yyyyMMdd") & "_10.jpg")
                 If Not NFil.FileExt(Imgname) Then
                     If Not Ope.PocketKarteImage(gr, BS, pj, Imgname, MakePocket.ModeEnum.Bunkatsu) Then
+                        MessageBox.Show("検査画像の作成に失敗しました")
+                        Return ""
+                    End If
+                End If
+            Case 7
+                Imgname = Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "CP\POCKET" & pj.Kensabi.ToString("yyyyMMdd") & "_12.jpg")
+                If Not NFil.FileExt(Imgname) Then
+                    If Not Ope.PocketKarteImage(gr, BS, pj, Imgname, MakePocket.ModeEnum.Pocket) Then
                         MessageBox.Show("検査画像の作成に失敗しました")
                         Return ""
                     End If
@@ -813,8 +821,10 @@ Public Class WinPrint
     End Sub
 
     Private Sub CmdClear_Click(sender As Object, e As RoutedEventArgs) Handles CmdClear.Click
-        ' Uses the first row's exam date, so pj1 must be set.
-        PocketImageDelete.Delete(gr, KI.KaruteNo, pj1.Kensabi, False)
+        ' The cached images of every exam on the page go, so the next preview draws them again.
+        For Each pj In {pj1, pj2, pj3, pj4}
+            If pj IsNot Nothing Then PocketImageDelete.Delete(gr, KI.KaruteNo, pj.Kensabi, False)
+        Next
         Refresh()
     End Sub
 
@@ -847,10 +857,10 @@ Public Class WinPrint
             Dim IM As New ImageInfomation
             IM.ExeID = ExeIDEnum.Pocket
             IM.ID = FileName
-            ' The record is dated by the first row's exam, so pj1 must be set when saving.
-            IM.ImageDate = pj1.Kensabi.ToString("yyyy/MM/dd")
+            ' The record is dated by the first exam on the page (a row may be left empty).
+            IM.ImageDate = If(pj1, If(pj2, If(pj3, pj4))).Kensabi.ToString("yyyy/MM/dd")
             IM.PDFType = PDFTypeEnum.Pocket
-            IM.ImageType = ImageTypeEnum.PocketPDF
+            IM.ImageType = ImageTypeEnum.PDF
             IM.SourceFile = FileName
             IM.KNo = KI.KaruteNo
             ' A failed copy or render is swallowed here; the XML record below is still written and

@@ -226,11 +226,11 @@ Partial Public Class WinPrint2
             End If
 
             Dim II As New ImageInfomation
-            II.ExeID = ExeIDEnum.外貼帳票
+            II.ExeID = ExeIDEnum.PDF
             II.ID = FN
             ' Formatting and re-parsing drops the time of day.
             II.ImageDate = CDate(pj1.Kensabi.ToString("yyyy/MM/dd"))
-            II.ImageType = ImageTypeEnum.帳票
+            II.ImageType = ImageTypeEnum.PDF
             II.SourceFile = FN
             II.KNo = KI.KaruteNo
             ' Copy or thumbnail errors are ignored, and the XML record below is still written and

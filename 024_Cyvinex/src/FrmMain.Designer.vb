@@ -29,6 +29,7 @@ Partial Class FrmMain
         Me.tStart = New System.Windows.Forms.TextBox()
         Me.PB = New System.Windows.Forms.ProgressBar()
         Me.Chk = New System.Windows.Forms.CheckBox()
+        Me.DUCyvinexAPI1 = New MIC.API.DUCyvinexAPI()
         Me.SuspendLayout()
         '
         'CmdOK
@@ -118,5 +119,6 @@ Partial Class FrmMain
     Friend WithEvents tStart As System.Windows.Forms.TextBox
     Friend WithEvents PB As System.Windows.Forms.ProgressBar
     Friend WithEvents Chk As System.Windows.Forms.CheckBox
+    Friend WithEvents DUCyvinexAPI1 As MIC.API.DUCyvinexAPI
 
 End Class

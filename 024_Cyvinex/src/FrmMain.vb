@@ -38,8 +38,10 @@ Public Class FrmMain
         For index As Long = CLng(tStart.Text) To CLng(tEnd.Text)
             Dim KI As KanjyaItem = gr.GetKanjya(index, False)
 
-            ' Skipping here also skips PB.Value += 1. The bar is filled at the end instead.
-            If KI Is Nothing Then Continue For
+            ' A number with no registered patient (a record without a name) is skipped: no exam
+            ' folders are made and the server is not asked. Skipping here also skips
+            ' PB.Value += 1. The bar is filled at the end instead.
+            If KI.KanjyaMei = "" Then Continue For
 
             '患者フォルダに必要なフォルダがない場合生成する
             If System.IO.Directory.Exists(NFil.GetFullPath(gr.GetPatientFolder(KI.KaruteNo), ("CP"))) = False Then System.IO.Directory.CreateDirectory(NFil.GetFullPath(gr.GetPatientFolder(KI.KaruteNo), ("CP")))
@@ -93,7 +95,7 @@ Public Class FrmMain
                                 Next
                             Next
 
-                            PT.BMode = PocketBloodModeEnum.ModePalette
+                            PT.BMode = PocketBloodModeEnum.PocketBloodBui
                             For Each D As PocketAndMobility In PTArray
                                 Dim FDI As Integer = D.FDI
                                 ' Device numbers above 48 are shifted down by 40 and flagged 2.
@@ -252,7 +254,7 @@ Public Class FrmMain
                                     ' Quick keeps only site 1 and Palette only sites 1–4; the
                                     ' remaining sites are written blank whatever the arrays hold.
                                     ' KTZ writes all six sites.
-                                    If (PT.PMode = PocketModeEnum.ModeQuick And j > 1) Or (PT.PMode = PocketModeEnum.ModePalette And j > 4) Then
+                                    If (PT.PMode = PocketModeEnum.Mode1 And j > 1) Or (PT.PMode = PocketModeEnum.Mode4 And j > 4) Then
                                         'FCBなしの場合のポケットデフォルトは」00（未記入）
                                         PT.PocketSave(j) &= "00"
                                         PT.AlSave(j) &= "00"
@@ -447,11 +449,10 @@ Public Class FrmMain
                                     IF1.KNo = gr.GetPatientNo(KI.KaruteNo)
                                     GlobalRegistry.NXmlClass.SaveXmlClass(System.IO.Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "CP\PLAQUE" & PT.Kensabi.ToString("yyyyMMdd") & "_1.xml"), IF1, GetType(ImageInfomation), False, gr)
                                 End If
+                                ' Logged only when the plaque XML saved. The date uses the default
+                                ' date format, not yyyyMMdd.
+                                gr.SetLog("Plaque", KI.KaruteNo, KI.KanjyaMei, PT.Kensabi & "のデータをPaletteインポート保存しました", 0, Date.MinValue, "")
                             End If
-                            ' This sits outside the save check, so it is logged even when the
-                            ' plaque XML did not save. The date uses the default date format, not
-                            ' yyyyMMdd.
-                            gr.SetLog("Plaque", KI.KaruteNo, KI.KanjyaMei, PT.Kensabi & "のデータをPaletteインポート保存しました", 0, Date.MinValue, "")
                         End If
                     End If
                 End If
@@ -463,7 +464,8 @@ Public Class FrmMain
         Next
         PB.Value = PB.Maximum
         MessageBox.Show("終了しました")
-        ' The form closes after one run.
+        ' The form closes after one run. Mono does not close a disabled form.
+        Me.Enabled = True
         Me.Close()
     End Sub
 
@@ -620,36 +622,36 @@ Public Class FrmMain
     Private Function SetPocketNewData(ByVal D As DateTime, KI As KanjyaItem, Optional Mode As Integer = 0) As PocketItem
         Dim pj As New PocketItem
         pj.Kensabi = D
-        pj.BMode = PocketBloodModeEnum.ModePalette
+        pj.BMode = PocketBloodModeEnum.PocketBloodBui
         Select Case Mode
             Case 0
-                pj.PMode = BS.PocketMode()
+                pj.PMode = BS.PocketMode
             Case 1
-                pj.PMode = PocketModeEnum.ModeQuick
+                pj.PMode = PocketModeEnum.Mode1
             Case 4
-                pj.PMode = PocketModeEnum.ModePalette
+                pj.PMode = PocketModeEnum.Mode4
             Case 6
-                pj.PMode = PocketModeEnum.ModeKTZ
+                pj.PMode = PocketModeEnum.Mode6
         End Select
         pj.PocketSave(0) = ""
 
         For i2 As Integer = 1 To 50
             '\r\n状態にならないよう注意
 
-            pj.PocketSave(1) &= String.Format("{0:D2}", BS.PocketDefaultDepth())
-            If pj.PMode = PocketModeEnum.ModePalette Or pj.PMode = PocketModeEnum.ModeKTZ Then
-                pj.PocketSave(2) &= String.Format("{0:D2}", BS.PocketDefaultDepth())
-                pj.PocketSave(3) &= String.Format("{0:D2}", BS.PocketDefaultDepth())
-                pj.PocketSave(4) &= String.Format("{0:D2}", BS.PocketDefaultDepth())
+            pj.PocketSave(1) &= String.Format("{0:D2}", BS.PocketDefaultDepth)
+            If pj.PMode = PocketModeEnum.Mode4 Or pj.PMode = PocketModeEnum.Mode6 Then
+                pj.PocketSave(2) &= String.Format("{0:D2}", BS.PocketDefaultDepth)
+                pj.PocketSave(3) &= String.Format("{0:D2}", BS.PocketDefaultDepth)
+                pj.PocketSave(4) &= String.Format("{0:D2}", BS.PocketDefaultDepth)
 
             Else
                 pj.PocketSave(2) &= "00"
                 pj.PocketSave(3) &= "00"
                 pj.PocketSave(4) &= "00"
             End If
-            If pj.PMode = PocketModeEnum.ModeKTZ Then
-                pj.PocketSave(5) &= String.Format("{0:D2}", BS.PocketDefaultDepth())
-                pj.PocketSave(6) &= String.Format("{0:D2}", BS.PocketDefaultDepth())
+            If pj.PMode = PocketModeEnum.Mode6 Then
+                pj.PocketSave(5) &= String.Format("{0:D2}", BS.PocketDefaultDepth)
+                pj.PocketSave(6) &= String.Format("{0:D2}", BS.PocketDefaultDepth)
             Else
                 pj.PocketSave(5) &= "00"
                 pj.PocketSave(6) &= "00"

@@ -12,7 +12,7 @@ Public Class DeLight
     Dim IInfo As IINInfo
     Public MessageTask As New Stack(Of MessageClass)
     Dim AppPath As String
-    Public WithEvents Tim As New Windows.Threading.DispatcherTimer
+    Public WithEvents Tim As New System.Windows.Threading.DispatcherTimer
     Public KI As KanjyaItem
 
     Public Sub New()
@@ -224,24 +224,24 @@ Public Class DeLight
             w.gr = gr
             w.Title = M.Title
             If M.DontShowBox = True Then
-                w.GridHyoji.Visibility = Windows.Visibility.Visible
+                w.GridHyoji.Visibility = System.Windows.Visibility.Visible
             Else
-                w.GridHyoji.Visibility = Windows.Visibility.Hidden
+                w.GridHyoji.Visibility = System.Windows.Visibility.Hidden
             End If
 
             If M.Upgrade = True Or M.YukokigenEncyoFlg = True Then
-                w.CmdYes.Visibility = Windows.Visibility.Visible
-                w.CmdNo.Visibility = Windows.Visibility.Visible
-                w.CmdClose.Visibility = Windows.Visibility.Hidden
+                w.CmdYes.Visibility = System.Windows.Visibility.Visible
+                w.CmdNo.Visibility = System.Windows.Visibility.Visible
+                w.CmdClose.Visibility = System.Windows.Visibility.Hidden
             Else
-                w.CmdYes.Visibility = Windows.Visibility.Hidden
-                w.CmdNo.Visibility = Windows.Visibility.Hidden
-                w.CmdClose.Visibility = Windows.Visibility.Visible
+                w.CmdYes.Visibility = System.Windows.Visibility.Hidden
+                w.CmdNo.Visibility = System.Windows.Visibility.Hidden
+                w.CmdClose.Visibility = System.Windows.Visibility.Visible
             End If
 
             If M.URLFlg = True Then
-                w.WB.Visibility = Windows.Visibility.Visible
-                w.tMessage.Visibility = Windows.Visibility.Hidden
+                w.WB.Visibility = System.Windows.Visibility.Visible
+                w.tMessage.Visibility = System.Windows.Visibility.Hidden
                 w.URL = M.URL
                 w.Navigate()
             End If

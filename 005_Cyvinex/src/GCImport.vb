@@ -149,17 +149,17 @@ Public Class GCImport
 
                 Dim inf As New ImageInfomation
                 inf.ImageDate = Satsueibi
-                inf.ExeID = ExeIDEnum.GCImport
+                inf.ExeID = ExeIDEnum.GC
                 ' Image types other than 1 to 4 are not imported.
                 Select Case iParam(1)
                     Case 1
-                        inf.ImageType = ImageTypeEnum.Satsuei
+                        inf.ImageType = ImageTypeEnum.IntraOral
                     Case 2
-                        inf.ImageType = ImageTypeEnum.DicomUtsushi
+                        inf.ImageType = ImageTypeEnum.Dental
                     Case 3
-                        inf.ImageType = ImageTypeEnum.Shouraikei
+                        inf.ImageType = ImageTypeEnum.Other
                     Case 4
-                        inf.ImageType = ImageTypeEnum.SonotaSatsuei
+                        inf.ImageType = ImageTypeEnum.Other
                     Case Else
                         Continue For
                 End Select

@@ -10,22 +10,6 @@ Partial Public Class MainWindow
     Inherits System.Windows.Window
 
 
-    Friend WithEvents ImgShowImageList As System.Windows.Controls.Image
-    Friend WithEvents ImgShowSummaryList As System.Windows.Controls.Image
-    Friend WithEvents CmdOptPano As System.Windows.Controls.Button
-    Friend WithEvents CmdOptCT As System.Windows.Controls.Button
-    Friend WithEvents CmdOptDental As System.Windows.Controls.Button
-    Friend WithEvents CmdOptOral As System.Windows.Controls.Button
-    Friend WithEvents CmdOptSetPicture As System.Windows.Controls.Button
-    Friend WithEvents CmdOptVideo As System.Windows.Controls.Button
-    Friend WithEvents CmdOptClinical As System.Windows.Controls.Button
-    Friend WithEvents CmdOptEtc As System.Windows.Controls.Button
-    Friend WithEvents tDate As System.Windows.Controls.TextBox
-    Friend WithEvents CmdDateAll As System.Windows.Controls.Button
-    Friend WithEvents bToolbar As System.Windows.Controls.Border
-    Friend WithEvents SL As NSummaryList
-    Friend WithEvents IL As NImageList
-    Friend WithEvents FIL As NImageList2
 
 #Region "Drag and Drop"
     Private Sub Image_DragEnter(sender As Object, e As DragEventArgs)

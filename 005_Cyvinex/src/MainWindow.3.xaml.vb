@@ -12,7 +12,6 @@ Imports Microsoft.WindowsAPICodePack.Dialogs
 Partial Public Class MainWindow
     Inherits System.Windows.Window
 
-    Friend WithEvents DropArea As System.Windows.Controls.Canvas
 
 #Region "Functions"
 
@@ -21,7 +20,7 @@ Partial Public Class MainWindow
     ''' </summary>
     Public Sub OpenEdit(ByVal item As NImageList.ImageListItem)
 
-        If DropArea.Visibility = Windows.Visibility.Visible Then Return
+        If DropArea.Visibility = System.Windows.Visibility.Visible Then Return
 
         If AGMode Then
             If item.ImageInfo.ExeID = ExeIDEnum.TW3D Then
@@ -80,7 +79,7 @@ Partial Public Class MainWindow
                 End If
                 psi.FileName = NFil.GetFullPath(AGBS.GetYTWPath, "YTW29.exe")
                 Process.Start(psi)
-            ElseIf item.ImageInfo.ExeID = ExeIDEnum.YTW And item.ImageInfo.ImageType = ImageTypeEnum.D3 Then
+            ElseIf item.ImageInfo.ExeID = ExeIDEnum.TW And item.ImageInfo.ImageType = ImageTypeEnum.CT Then
                 Dim psi As New ProcessStartInfo
                 psi.Arguments = "-CV1012OD3D" & AGBS.GetXPatientNo(KI.KaruteNo)
                 psi.Arguments &= " " & ControlChars.Quote & "-CURRDIR" & AGBS.GetYTWPath & ControlChars.Quote
@@ -90,7 +89,7 @@ Partial Public Class MainWindow
                 End If
                 psi.FileName = NFil.GetFullPath(AGBS.GetYTWPath, "YTW29.exe")
                 Process.Start(psi)
-            ElseIf item.ImageInfo.ExeID = ExeIDEnum.YTW And item.ImageInfo.ImageType = ImageTypeEnum.ClinicalAttachment Then
+            ElseIf item.ImageInfo.ExeID = ExeIDEnum.TW And item.ImageInfo.ImageType = ImageTypeEnum.Clinical Then
                 Dim psi As New ProcessStartInfo
                 psi.Arguments = "-CVSTART" & AGBS.GetXPatientNo(KI.KaruteNo) & " " & ControlChars.Quote & "-F" & KI.KanjyaMei & ControlChars.Quote
                 psi.Arguments &= " " & ControlChars.Quote & "-CURRDIR" & AGBS.GetYTWPath & ControlChars.Quote
@@ -115,9 +114,9 @@ Partial Public Class MainWindow
             ImgDate = item.ImageInfo.ImageDate.ToString("yyyy/MM/dd")
         End If
 
-        If item.ImageInfo.ExeID = ExeIDEnum.PlaqueControl And DblClickOpe = DblClickOpeEnum.Source Then
+        If item.ImageInfo.ExeID = ExeIDEnum.Plaque And DblClickOpe = DblClickOpeEnum.Source Then
             Process.Start(NFil.GetFullPath(AppPath, "Plaque.exe"), "/p /c " & gr.GetPatientNo(KI.KaruteNo) & " /d " & ImgDate)
-        ElseIf item.ImageInfo.ExeID = ExeIDEnum.PocketPerio And DblClickOpe = DblClickOpeEnum.Source Then
+        ElseIf item.ImageInfo.ExeID = ExeIDEnum.Pocket And DblClickOpe = DblClickOpeEnum.Source Then
             Process.Start(NFil.GetFullPath(AppPath, "Pocket.exe"), "/p /c " & gr.GetPatientNo(KI.KaruteNo) & " /d " & ImgDate)
         ElseIf item.ImageInfo.ExeID = ExeIDEnum.RC And DblClickOpe = DblClickOpeEnum.Source Then
             Process.Start(NFil.GetFullPath(AppPath, "RC.exe"), "/p /c " & gr.GetPatientNo(KI.KaruteNo) & " /d " & ImgDate)
@@ -129,13 +128,13 @@ Partial Public Class MainWindow
             Process.Start(NFil.GetFullPath(AppPath, "EuroPerio.exe"), "/p /c " & gr.GetPatientNo(KI.KaruteNo) & " /d " & ImgDate)
         ElseIf item.ImageInfo.ExeID = ExeIDEnum.Quotation Then
             Process.Start(NFil.GetFullPath(AppPath, "Quotation.exe"), "/p /c " & gr.GetPatientNo(KI.KaruteNo) & " /d " & ImgDate & " /i " & item.ImageInfo.ID)
-        ElseIf item.ImageInfo.ExeID = ExeIDEnum.FALKEntol Then
+        ElseIf item.ImageInfo.ExeID = ExeIDEnum.PDF Then
             If NFil.FileExt(IO.Path.Combine(IO.Path.GetDirectoryName(item.FileName), IO.Path.GetFileNameWithoutExtension(item.FileName) & ".pdf")) Then
                 Process.Start(IO.Path.Combine(IO.Path.GetDirectoryName(item.FileName), IO.Path.GetFileNameWithoutExtension(item.FileName) & ".pdf"))
             Else
                 MessageBox.Show("PDFファイルがありません", "ファイルエラー", MessageBoxButton.OK, MessageBoxImage.Information)
             End If
-        ElseIf item.ImageInfo.ExeID = ExeIDEnum.Doc Then
+        ElseIf item.ImageInfo.ExeID = ExeIDEnum.InformDocument Then
             Dim di As New IO.FileInfo(item.FileName)
             If di.Directory.Name.ToLower = "insurance" Then
                 Dim sb As New StringBuilder
@@ -158,7 +157,7 @@ Partial Public Class MainWindow
                 Dim src As String = GetPathInFolder(System.IO.Path.GetDirectoryName(item.FileName), item.ImageInfo.SourceFile)
                 If src IsNot Nothing Then Process.Start(src)
             End If
-        ElseIf item.ImageInfo.ExeID = ExeIDEnum.VCapture Or item.ImageInfo.ExeID = ExeIDEnum.VCaptureDefault Then
+        ElseIf item.ImageInfo.ExeID = ExeIDEnum.Video Or item.ImageInfo.ExeID = ExeIDEnum.VideoOld Then
             If (BS.VideoUnLock = False) Then
                 MessageBox.Show("ビデオの許可申請を行ってください" & vbCrLf & "詳しくはサポートセンターまでお問い合わせ下さい")
                 Return
@@ -249,11 +248,11 @@ Partial Public Class MainWindow
                     End If
                     If meta.Type = RasterCommentMetadataType.HostComputer Then
                         Select Case meta.ToAscii
-                            Case "0" : Info.ImageType = ImageTypeEnum.Document
-                            Case "1" : Info.ImageType = ImageTypeEnum.Bitewing
-                            Case "2" : Info.ImageType = ImageTypeEnum.Occulusal
-                            Case "3" : Info.ImageType = ImageTypeEnum.Pix
-                            Case "4" : Info.ImageType = ImageTypeEnum.D3
+                            Case "0" : Info.ImageType = ImageTypeEnum.Other
+                            Case "1" : Info.ImageType = ImageTypeEnum.Dental
+                            Case "2" : Info.ImageType = ImageTypeEnum.Dental
+                            Case "3" : Info.ImageType = ImageTypeEnum.IntraOral
+                            Case "4" : Info.ImageType = ImageTypeEnum.CT
                             Case "5" : Info.ImageType = ImageTypeEnum.Other
                             Case Else : Info.ImageType = ImageTypeEnum.Other
                         End Select
@@ -266,7 +265,7 @@ Partial Public Class MainWindow
 
                     If meta.Type = RasterCommentMetadataType.Software Then
                         Select Case meta.ToAscii
-                            Case "TW6" : Info.ExeID = ExeIDEnum.TW6
+                            Case "TW6" : Info.ExeID = ExeIDEnum.TW
                             Case "XERA" : Info.ExeID = ExeIDEnum.Xera
                             Case "FINECUBE" : Info.ExeID = ExeIDEnum.FINECUBE
                             Case "FINECUBEE2" : Info.ExeID = ExeIDEnum.FINECUBE
@@ -282,7 +281,7 @@ Partial Public Class MainWindow
             Catch ex As Exception
             End Try
             If Info.ID = "" Then Info.ID = System.IO.Path.GetFileNameWithoutExtension(f.Name)
-            If Info.ExeID = ExeIDEnum.TW6 And Info.ImageType = ImageTypeEnum.D3 Then Info.ExeID = ExeIDEnum.TW3D
+            If Info.ExeID = ExeIDEnum.TW And Info.ImageType = ImageTypeEnum.CT Then Info.ExeID = ExeIDEnum.TW3D
             GlobalRegistry.NXmlClass.SaveXmlClass(NFil.GetFullPath(f.Directory.FullName, IO.Path.GetFileNameWithoutExtension(f.Name) & ".xml"), Info, GetType(ImageInfomation), False)
             If NFil.FileExt(NFil.GetFullPath(f.Directory.FullName, IO.Path.GetFileNameWithoutExtension(f.Name) & ".xml")) Then
                 Info.XmlFile = NFil.GetFullPath(f.Directory.FullName, IO.Path.GetFileNameWithoutExtension(f.Name) & ".xml")
@@ -323,19 +322,19 @@ Partial Public Class MainWindow
                     fcnt += 1
                     Dim bi As New System.Windows.Media.Imaging.BitmapImage
                     Dim Info As New ImageInfomation
-                    Info.ExeID = ExeIDEnum.TW6
+                    Info.ExeID = ExeIDEnum.TW
 
                     Dim it As String = dxa.GetIniString(n.ToString, "ImgType", Nothing)
                     If it = "V" Then
-                        Info.ImageType = ImageTypeEnum.Pix
+                        Info.ImageType = ImageTypeEnum.IntraOral
                     ElseIf it = "O" Then
-                        Info.ImageType = ImageTypeEnum.Pix
+                        Info.ImageType = ImageTypeEnum.IntraOral
                     ElseIf it = "P" Then
-                        Info.ImageType = ImageTypeEnum.Bitewing
+                        Info.ImageType = ImageTypeEnum.Dental
                     ElseIf it = "D" Then
-                        Info.ImageType = ImageTypeEnum.Document
+                        Info.ImageType = ImageTypeEnum.Other
                     ElseIf it = "3D" Then
-                        Info.ImageType = ImageTypeEnum.D3
+                        Info.ImageType = ImageTypeEnum.CT
                     End If
 
                     Dim d As String = dxa.GetIniString(n.ToString, "ImgDate", "")

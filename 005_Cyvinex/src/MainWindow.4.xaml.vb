@@ -16,12 +16,6 @@ Partial Public Class MainWindow
 
   '画像保存時のコマンド
 
-  Friend WithEvents CmdLayoutClose As System.Windows.Controls.Button
-  Friend WithEvents CmdLayoutSave As System.Windows.Controls.Button
-  Friend WithEvents CmdLayoutPrint As System.Windows.Controls.Button
-  Friend WithEvents CmdLayoutKanjya As System.Windows.Controls.RadioButton
-  Friend WithEvents CmdLayoutFolder As System.Windows.Controls.RadioButton
-  Friend WithEvents CmdFolderClose As System.Windows.Controls.Button
 
 #Region "ファイル、フォルダを作成する"
   Private Function PictureSave(ByVal jfn As String, Optional ByVal original As String = "", Optional ByVal SetFlg As Boolean = False,
@@ -174,10 +168,10 @@ Partial Public Class MainWindow
         Select Case StrConv(Path.GetExtension(original), VbStrConv.Lowercase)
           Case ".pdf"
             ii.ImageType = ImageTypeEnum.PDF
-            ii.ExeID = ExeIDEnum.Scan
+            ii.ExeID = ExeIDEnum.PDF
           Case ".mp4", ".mpg", ".wmv", ".avi"
-            ii.ImageType = ImageTypeEnum.Movie
-            ii.ExeID = ExeIDEnum.Movie
+            ii.ImageType = ImageTypeEnum.Video
+            ii.ExeID = ExeIDEnum.VideoOther
           Case ".tw"
             ii.ImageType = ImageTypeEnum.Dental
             ii.ExeID = ExeIDEnum.KenPhoto
@@ -185,32 +179,32 @@ Partial Public Class MainWindow
             ii.ImageType = ImageTypeEnum.Panorama
             ii.ExeID = ExeIDEnum.KenPhoto
           Case ".crio"
-            ii.ImageType = ImageTypeEnum.Photo
+            ii.ImageType = ImageTypeEnum.IntraOral
             ii.ExeID = ExeIDEnum.KenPhoto
           Case ".crpano"
             ii.ImageType = ImageTypeEnum.Panorama
             ii.ExeID = ExeIDEnum.KenPhoto
           Case ".pptx", ".ppt", ".doc", ".docx", ".xls", ".xlsx"
             ii.ImageType = ImageTypeEnum.PDF
-            ii.ExeID = ExeIDEnum.Word
+            ii.ExeID = ExeIDEnum.InformDocument
           Case ".ceph"
-            ii.ImageType = ImageTypeEnum.CephloKen
+            ii.ImageType = ImageTypeEnum.Cephalo
             ii.ExeID = ExeIDEnum.KenPhoto
           Case Else
             ii.ImageType = ImageTypeEnum.PDF
-            ii.ExeID = ExeIDEnum.Word
+            ii.ExeID = ExeIDEnum.InformDocument
         End Select
       Else
         If SetFlg Then
-          ii.ImageType = ImageTypeEnum.Set
-          ii.ExeID = ExeIDEnum.Layout
+          ii.ImageType = ImageTypeEnum.SetPicture
+          ii.ExeID = ExeIDEnum.SetPicture
           ' Keeps exactly 31 entries, matching the slot array built in the layout save.
           ReDim Preserve sp(30)
           ii.SetInfomation = sp
         Else
           Select Case SavePictureMode
             Case SavePictureEnum.Cephlo
-              ii.ImageType = ImageTypeEnum.CephloKen
+              ii.ImageType = ImageTypeEnum.Cephalo
             Case SavePictureEnum.CT
               ii.ImageType = ImageTypeEnum.CT
             Case SavePictureEnum.Dental
@@ -220,9 +214,9 @@ Partial Public Class MainWindow
             Case SavePictureEnum.Panorama
               ii.ImageType = ImageTypeEnum.Panorama
             Case SavePictureEnum.Photo
-              ii.ImageType = ImageTypeEnum.Photo
+              ii.ImageType = ImageTypeEnum.IntraOral
           End Select
-          ii.ExeID = ExeIDEnum.Layout
+          ii.ExeID = ExeIDEnum.SetPicture
         End If
       End If
       ii.KNo = KI.KaruteNo   '(2019.02.13)
@@ -546,7 +540,7 @@ Partial Public Class MainWindow
             Dim fnp As String = Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "Clinical", li.ImageInfo.SourceFile)
 
             Select Case li.ImageInfo.ExeID
-              Case ExeIDEnum.CameraPhoto
+              Case ExeIDEnum.Plaque
                 xn = Path.Combine(Path.GetDirectoryName(fnp), Path.GetFileNameWithoutExtension(li.ImageInfo.SourceFile) & ".xml")
               Case ExeIDEnum.Pocket
                 xn2 = Path.Combine(Path.GetDirectoryName(fnp), Path.GetFileNameWithoutExtension(li.ImageInfo.SourceFile) & ".xml")

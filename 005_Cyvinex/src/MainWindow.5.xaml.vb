@@ -62,21 +62,21 @@ Partial Public Class MainWindow
         ' positions keep r.Y. Fractions are rounded on assignment to the integer fields.
         If (ImgW / ImgH > r.W / r.H) Then
             '画像のほうが横長
-            If (bp = LayoutPosition.中央下 Or bp = LayoutPosition.左下 Or bp = LayoutPosition.右下) Then
+            If (bp = LayoutPosition.BottomCenter Or bp = LayoutPosition.BottomLeft Or bp = LayoutPosition.BottomRight) Then
                 rtn.Y = r.Y + r.H - (r.W / ImgW * ImgH)
                 rtn.Height = (r.W / ImgW * ImgH)
-            ElseIf (bp = LayoutPosition.中央 Or bp = LayoutPosition.中央左 Or bp = LayoutPosition.中央右) Then
+            ElseIf (bp = LayoutPosition.MiddleCenter Or bp = LayoutPosition.MiddleLeft Or bp = LayoutPosition.MiddleRight) Then
                 rtn.Y = r.Y + ((r.H - (r.W / ImgW * ImgH)) / 2)
                 rtn.Height = (r.W / ImgW * ImgH)
             End If
         ElseIf (ImgW / ImgH < r.W / r.H) Then
             '画像のほうが縦長
-            If (bp = LayoutPosition.中央下 Or bp = LayoutPosition.中央 Or bp = LayoutPosition.中央上) Then
+            If (bp = LayoutPosition.BottomCenter Or bp = LayoutPosition.MiddleCenter Or bp = LayoutPosition.TopCenter) Then
                 ' Width must be set before X, because X is computed from rtn.Width. Left positions
                 ' keep X at r.X.
                 rtn.Width = (r.H / ImgH * ImgW)
                 rtn.X = r.X + ((r.W - rtn.Width) / 2)
-            ElseIf (bp = LayoutPosition.右下 Or bp = LayoutPosition.中央右 Or bp = LayoutPosition.右上) Then
+            ElseIf (bp = LayoutPosition.BottomRight Or bp = LayoutPosition.MiddleRight Or bp = LayoutPosition.TopRight) Then
                 rtn.Width = (r.H / ImgH * ImgW)
                 rtn.X = r.X + r.W - rtn.Width
             End If
@@ -119,13 +119,13 @@ Partial Public Class MainWindow
         ' multi-select; the bottom list is a single-select drag source.
         If TopIL = False And BottomIL = False Then
             'ILを表示しない
-            IL.Visibility = Windows.Visibility.Hidden
+            IL.Visibility = System.Windows.Visibility.Hidden
         ElseIf TopIL = True Then
             '上のイメージリストを表示
-            IL.Visibility = Windows.Visibility.Visible
+            IL.Visibility = System.Windows.Visibility.Visible
             IL.HorizonalMode = False
             IL.DragMode = False
-            IL.Margin = New Windows.Thickness(12, 0, 0, 0)
+            IL.Margin = New System.Windows.Thickness(12, 0, 0, 0)
             IL.AllowDrop = True
             IL.SelectedMode = NImageList.SelectedModeENum.Multi
             IL.ScrollMode = False
@@ -139,12 +139,12 @@ Partial Public Class MainWindow
             Grid.SetRow(IL, 0)
             Panel.SetZIndex(IL, 1)
             For Each item As NImageList.ImageListItem In IL.Items
-                item.MainBorder.Margin = New Windows.Thickness(0, 0, 8, 20)
+                item.MainBorder.Margin = New System.Windows.Thickness(0, 0, 8, 20)
             Next
         ElseIf BottomIL = True Then
-            IL.Visibility = Windows.Visibility.Visible
+            IL.Visibility = System.Windows.Visibility.Visible
             IL.IsManipulationEnabled = False
-            IL.Margin = New Windows.Thickness(0)
+            IL.Margin = New System.Windows.Thickness(0)
             IL.HorizonalMode = True
             IL.DragMode = True
             IL.AllowDrop = False
@@ -158,19 +158,19 @@ Partial Public Class MainWindow
             Panel.SetZIndex(IL, 1)
             Panel.SetZIndex(CmdFolderClose, 2)
             For Each item As NImageList.ImageListItem In IL.Items
-                item.MainBorder.Margin = New Windows.Thickness(0, 5, 8, 0)
+                item.MainBorder.Margin = New System.Windows.Thickness(0, 5, 8, 0)
             Next
 
         End If
 
         If TopLayout = True Then
-            DropArea.Visibility = Windows.Visibility.Visible
+            DropArea.Visibility = System.Windows.Visibility.Visible
             OperationButtonVisibleChange(2)
-            CmdLayoutClose.Visibility = Windows.Visibility.Visible
+            CmdLayoutClose.Visibility = System.Windows.Visibility.Visible
         Else
-            DropArea.Visibility = Windows.Visibility.Hidden
+            DropArea.Visibility = System.Windows.Visibility.Hidden
             OperationButtonVisibleChange(1)
-            CmdLayoutClose.Visibility = Windows.Visibility.Hidden
+            CmdLayoutClose.Visibility = System.Windows.Visibility.Hidden
             ' Closing the layout discards everything placed on it, including the layout held in
             ' DropArea.Tag.
             DropArea.Children.Clear()
@@ -178,9 +178,9 @@ Partial Public Class MainWindow
         End If
 
         If BottomFIL = True Then
-            FIL.Visibility = Windows.Visibility.Visible
+            FIL.Visibility = System.Windows.Visibility.Visible
         Else
-            FIL.Visibility = Windows.Visibility.Hidden
+            FIL.Visibility = System.Windows.Visibility.Hidden
         End If
 
         If LayoutDrop Then
@@ -190,9 +190,9 @@ Partial Public Class MainWindow
         End If
 
         If FolderClose Then
-            CmdFolderClose.Visibility = Windows.Visibility.Visible
+            CmdFolderClose.Visibility = System.Windows.Visibility.Visible
         Else
-            CmdFolderClose.Visibility = Windows.Visibility.Hidden
+            CmdFolderClose.Visibility = System.Windows.Visibility.Hidden
         End If
 
         ' This must stay after the TopLayout block, because mode 3 overrides the button set chosen
@@ -209,69 +209,69 @@ Partial Public Class MainWindow
 
         If Mode = 1 Then
             '通常モード
-            CmdPExport.Visibility = Windows.Visibility.Visible
-            CmdPFileCopy.Visibility = Windows.Visibility.Visible
-            CmdPImageCopy.Visibility = Windows.Visibility.Visible
-            CmdPAll.Visibility = Windows.Visibility.Visible
-            CmdPDelete.Visibility = Windows.Visibility.Visible
+            CmdPExport.Visibility = System.Windows.Visibility.Visible
+            CmdPFileCopy.Visibility = System.Windows.Visibility.Visible
+            CmdPImageCopy.Visibility = System.Windows.Visibility.Visible
+            CmdPAll.Visibility = System.Windows.Visibility.Visible
+            CmdPDelete.Visibility = System.Windows.Visibility.Visible
 
-            CmdPLRHanten.Visibility = Windows.Visibility.Visible
-            CmdPUDHanten.Visibility = Windows.Visibility.Visible
-            CmdPHanten.Visibility = Windows.Visibility.Visible
-            CmdKaitenR90.Visibility = Windows.Visibility.Visible
-            CmdKaitenL90.Visibility = Windows.Visibility.Visible
-            CmdKaiten180.Visibility = Windows.Visibility.Visible
-            CmdPFusen.Visibility = Windows.Visibility.Visible
+            CmdPLRHanten.Visibility = System.Windows.Visibility.Visible
+            CmdPUDHanten.Visibility = System.Windows.Visibility.Visible
+            CmdPHanten.Visibility = System.Windows.Visibility.Visible
+            CmdKaitenR90.Visibility = System.Windows.Visibility.Visible
+            CmdKaitenL90.Visibility = System.Windows.Visibility.Visible
+            CmdKaiten180.Visibility = System.Windows.Visibility.Visible
+            CmdPFusen.Visibility = System.Windows.Visibility.Visible
 
-            CmdLayoutSave.Visibility = Windows.Visibility.Hidden
-            CmdLayoutPrint.Visibility = Windows.Visibility.Hidden
+            CmdLayoutSave.Visibility = System.Windows.Visibility.Hidden
+            CmdLayoutPrint.Visibility = System.Windows.Visibility.Hidden
 
-            CmdLayoutKanjya.Visibility = Windows.Visibility.Hidden
-            CmdLayoutFolder.Visibility = Windows.Visibility.Hidden
-            CmdLayoutAuto.Visibility = Windows.Visibility.Hidden
+            CmdLayoutKanjya.Visibility = System.Windows.Visibility.Hidden
+            CmdLayoutFolder.Visibility = System.Windows.Visibility.Hidden
+            CmdLayoutAuto.Visibility = System.Windows.Visibility.Hidden
         ElseIf Mode = 2 Then
-            CmdPExport.Visibility = Windows.Visibility.Hidden
-            CmdPFileCopy.Visibility = Windows.Visibility.Hidden
-            CmdPImageCopy.Visibility = Windows.Visibility.Hidden
-            CmdPAll.Visibility = Windows.Visibility.Hidden
-            CmdPDelete.Visibility = Windows.Visibility.Hidden
+            CmdPExport.Visibility = System.Windows.Visibility.Hidden
+            CmdPFileCopy.Visibility = System.Windows.Visibility.Hidden
+            CmdPImageCopy.Visibility = System.Windows.Visibility.Hidden
+            CmdPAll.Visibility = System.Windows.Visibility.Hidden
+            CmdPDelete.Visibility = System.Windows.Visibility.Hidden
 
-            CmdPLRHanten.Visibility = Windows.Visibility.Hidden
-            CmdPUDHanten.Visibility = Windows.Visibility.Hidden
-            CmdPHanten.Visibility = Windows.Visibility.Hidden
-            CmdKaitenR90.Visibility = Windows.Visibility.Hidden
-            CmdKaitenL90.Visibility = Windows.Visibility.Hidden
-            CmdKaiten180.Visibility = Windows.Visibility.Hidden
-            CmdPFusen.Visibility = Windows.Visibility.Hidden
+            CmdPLRHanten.Visibility = System.Windows.Visibility.Hidden
+            CmdPUDHanten.Visibility = System.Windows.Visibility.Hidden
+            CmdPHanten.Visibility = System.Windows.Visibility.Hidden
+            CmdKaitenR90.Visibility = System.Windows.Visibility.Hidden
+            CmdKaitenL90.Visibility = System.Windows.Visibility.Hidden
+            CmdKaiten180.Visibility = System.Windows.Visibility.Hidden
+            CmdPFusen.Visibility = System.Windows.Visibility.Hidden
 
-            CmdLayoutSave.Visibility = Windows.Visibility.Visible
-            CmdLayoutPrint.Visibility = Windows.Visibility.Visible
+            CmdLayoutSave.Visibility = System.Windows.Visibility.Visible
+            CmdLayoutPrint.Visibility = System.Windows.Visibility.Visible
 
-            CmdLayoutKanjya.Visibility = Windows.Visibility.Visible
-            CmdLayoutFolder.Visibility = Windows.Visibility.Visible
-            CmdLayoutAuto.Visibility = Windows.Visibility.Visible
+            CmdLayoutKanjya.Visibility = System.Windows.Visibility.Visible
+            CmdLayoutFolder.Visibility = System.Windows.Visibility.Visible
+            CmdLayoutAuto.Visibility = System.Windows.Visibility.Visible
 
         ElseIf Mode = 3 Then
-            CmdPExport.Visibility = Windows.Visibility.Hidden
-            CmdPFileCopy.Visibility = Windows.Visibility.Hidden
-            CmdPImageCopy.Visibility = Windows.Visibility.Hidden
-            CmdPAll.Visibility = Windows.Visibility.Hidden
-            CmdPDelete.Visibility = Windows.Visibility.Hidden
+            CmdPExport.Visibility = System.Windows.Visibility.Hidden
+            CmdPFileCopy.Visibility = System.Windows.Visibility.Hidden
+            CmdPImageCopy.Visibility = System.Windows.Visibility.Hidden
+            CmdPAll.Visibility = System.Windows.Visibility.Hidden
+            CmdPDelete.Visibility = System.Windows.Visibility.Hidden
 
-            CmdPLRHanten.Visibility = Windows.Visibility.Hidden
-            CmdPUDHanten.Visibility = Windows.Visibility.Hidden
-            CmdPHanten.Visibility = Windows.Visibility.Hidden
-            CmdKaitenR90.Visibility = Windows.Visibility.Hidden
-            CmdKaitenL90.Visibility = Windows.Visibility.Hidden
-            CmdKaiten180.Visibility = Windows.Visibility.Hidden
-            CmdPFusen.Visibility = Windows.Visibility.Hidden
+            CmdPLRHanten.Visibility = System.Windows.Visibility.Hidden
+            CmdPUDHanten.Visibility = System.Windows.Visibility.Hidden
+            CmdPHanten.Visibility = System.Windows.Visibility.Hidden
+            CmdKaitenR90.Visibility = System.Windows.Visibility.Hidden
+            CmdKaitenL90.Visibility = System.Windows.Visibility.Hidden
+            CmdKaiten180.Visibility = System.Windows.Visibility.Hidden
+            CmdPFusen.Visibility = System.Windows.Visibility.Hidden
 
-            CmdLayoutSave.Visibility = Windows.Visibility.Visible
-            CmdLayoutPrint.Visibility = Windows.Visibility.Visible
+            CmdLayoutSave.Visibility = System.Windows.Visibility.Visible
+            CmdLayoutPrint.Visibility = System.Windows.Visibility.Visible
 
-            CmdLayoutKanjya.Visibility = Windows.Visibility.Hidden
-            CmdLayoutFolder.Visibility = Windows.Visibility.Hidden
-            CmdLayoutAuto.Visibility = Windows.Visibility.Visible
+            CmdLayoutKanjya.Visibility = System.Windows.Visibility.Hidden
+            CmdLayoutFolder.Visibility = System.Windows.Visibility.Hidden
+            CmdLayoutAuto.Visibility = System.Windows.Visibility.Visible
 
         End If
 
@@ -366,7 +366,7 @@ Partial Public Class MainWindow
             d.KI = gr.GetKanjya(KI.KaruteNo, True)
         End If
 
-        d.WindowStartupLocation = Windows.WindowStartupLocation.CenterOwner
+        d.WindowStartupLocation = System.Windows.WindowStartupLocation.CenterOwner
         d.Owner = Me
         d.WindowMode = True
         If d.ShowDialog = True Then
@@ -392,13 +392,13 @@ Partial Public Class MainWindow
 
     End Sub
 
-    Private Sub MainWindow_SizeChanged(sender As Object, e As SizeChangedEventArgs)
+    Private Sub MainWindow_SizeChanged(sender As Object, e As SizeChangedEventArgs) Handles Me.SizeChanged
 
         WindowSizeChange()
 
     End Sub
 
-    Private Sub MainWindow_StateChanged(sender As Object, e As EventArgs)
+    Private Sub MainWindow_StateChanged(sender As Object, e As EventArgs) Handles Me.StateChanged
         WindowSizeChange()
     End Sub
 
@@ -407,19 +407,19 @@ Partial Public Class MainWindow
         ' full MenuHeight.
         If LeftPanel.Width = 300 Then
             If LeftGrid.ActualHeight < (MenuHeight / 2) Then
-                CmdSCDown.Visibility = Windows.Visibility.Visible
-                CmdSCUp.Visibility = Windows.Visibility.Visible
+                CmdSCDown.Visibility = System.Windows.Visibility.Visible
+                CmdSCUp.Visibility = System.Windows.Visibility.Visible
             Else
-                CmdSCDown.Visibility = Windows.Visibility.Hidden
-                CmdSCUp.Visibility = Windows.Visibility.Hidden
+                CmdSCDown.Visibility = System.Windows.Visibility.Hidden
+                CmdSCUp.Visibility = System.Windows.Visibility.Hidden
             End If
         Else
             If LeftGrid.ActualHeight < MenuHeight Then
-                CmdSCDown.Visibility = Windows.Visibility.Visible
-                CmdSCUp.Visibility = Windows.Visibility.Visible
+                CmdSCDown.Visibility = System.Windows.Visibility.Visible
+                CmdSCUp.Visibility = System.Windows.Visibility.Visible
             Else
-                CmdSCDown.Visibility = Windows.Visibility.Hidden
-                CmdSCUp.Visibility = Windows.Visibility.Hidden
+                CmdSCDown.Visibility = System.Windows.Visibility.Hidden
+                CmdSCUp.Visibility = System.Windows.Visibility.Hidden
             End If
 
         End If
@@ -450,7 +450,7 @@ Partial Public Class MainWindow
     ''' </summary>
     Private Sub LayoutSizeChange(ByVal Bigflg As Boolean)
         '横幅変更中のサイズ変更
-        If DropArea.Visibility = Windows.Visibility.Visible Then
+        If DropArea.Visibility = System.Windows.Visibility.Visible Then
             For Each imgarea As Border In LayoutBorderList
                 Dim ppi As PicturePositionItem = imgarea.Tag
                 If Bigflg Then

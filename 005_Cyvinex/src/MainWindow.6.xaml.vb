@@ -42,7 +42,7 @@ Partial Public Class MainWindow
 
         ' Url.xml is read from the executable's folder, not the working directory. If it cannot be
         ' loaded, a default UrlItem is used.
-        Dim UrlItem As UrlItem = CType(GlobalRegistry.NXmlClass.LoadXmlClass(IO.Path.Combine(IO.Path.GetDirectoryName(Diagnostics.Process.GetCurrentProcess.MainModule.FileName), "Url.xml"), GetType(UrlItem)), UrlItem)
+        Dim UrlItem As UrlItem = CType(GlobalRegistry.NXmlClass.LoadXmlClass(IO.Path.Combine(IO.Path.GetDirectoryName(System.Diagnostics.Process.GetCurrentProcess.MainModule.FileName), "Url.xml"), GetType(UrlItem)), UrlItem)
         If UrlItem Is Nothing = True Then
             UrlItem = New UrlItem
         End If
@@ -89,7 +89,7 @@ Partial Public Class MainWindow
         SHyoji.Visibility = System.Windows.Visibility.Visible
     End Sub
 
-    Private Sub FIL_VisibleChanged()
+    Private Sub FIL_VisibleChanged() Handles FIL.IsVisibleChanged
 
 
         If Me.FIL.Visibility = System.Windows.Visibility.Visible Then
@@ -98,9 +98,9 @@ Partial Public Class MainWindow
             ' while that button is shown and on. Otherwise it allows several.
             If Me.CmdLayoutAuto.Visibility = System.Windows.Visibility.Visible AndAlso
                 Me.CmdLayoutAuto.Tag = "1" Then
-                Me.FIL.SelectedMode = CyvinexLib.NImageList2.SelectedModeENum.Single
+                Me.FIL.SelectedMode = NImageList2.SelectedModeENum.Single
             Else
-                Me.FIL.SelectedMode = CyvinexLib.NImageList2.SelectedModeENum.Multi
+                Me.FIL.SelectedMode = NImageList2.SelectedModeENum.Multi
             End If
 
         End If
@@ -195,52 +195,5 @@ Partial Public Class MainWindow
         End If
     End Sub
 
-    Friend WithEvents TopGrid As System.Windows.Controls.Grid
-    Friend WithEvents tKarute As System.Windows.Controls.TextBox
-    Friend WithEvents CmdKarute As System.Windows.Controls.Button
-    Friend WithEvents tKanjyaMei As System.Windows.Controls.TextBlock
-    Friend WithEvents CmdKanjya As System.Windows.Controls.Button
-    Friend WithEvents tTanto As System.Windows.Controls.TextBlock
-    Friend WithEvents CmdManual As System.Windows.Controls.Button
-    Friend WithEvents CmdWeb As System.Windows.Controls.Button
-    Friend WithEvents CmdRefresh As System.Windows.Controls.Button
-    Friend WithEvents CmdClear As System.Windows.Controls.Button
-    Friend WithEvents CmdClose As System.Windows.Controls.Button
-    Friend WithEvents LeftGrid As System.Windows.Controls.Grid
-    Friend WithEvents LeftSC As System.Windows.Controls.ScrollViewer
-    Friend WithEvents LeftPanel As System.Windows.Controls.WrapPanel
-    Friend WithEvents CmdPlaque As System.Windows.Controls.Button
-    Friend WithEvents CmdPocket As System.Windows.Controls.Button
-    Friend WithEvents CmdKokuJyoho As System.Windows.Controls.Button
-    Friend WithEvents CmdEuro As System.Windows.Controls.Button
-    Friend WithEvents CmdChiryoKeikaku As System.Windows.Controls.Button
-    Friend WithEvents CmdRC As System.Windows.Controls.Button
-    Friend WithEvents CmdDiagnodent As System.Windows.Controls.Button
-    Friend WithEvents CmdFolder As System.Windows.Controls.Button
-    Friend WithEvents CmdCamera As System.Windows.Controls.Button
-    Friend WithEvents CmdImportX As System.Windows.Controls.Button
-    Friend WithEvents CmdTwain As System.Windows.Controls.Button
-    Friend WithEvents CmdEdit As System.Windows.Controls.Button
-    Friend WithEvents CmdMovie As System.Windows.Controls.Button
-    Friend WithEvents CmdMovie3 As System.Windows.Controls.Button
-    Friend WithEvents CmdMovie2 As System.Windows.Controls.Button
-    Friend WithEvents CmdPictureSearch As System.Windows.Controls.Button
-    Friend WithEvents CmdLayout As System.Windows.Controls.Button
-    Friend WithEvents CmdPrint As System.Windows.Controls.Button
-    Friend WithEvents CmdQuotation As System.Windows.Controls.Button
-    Friend WithEvents CmdImplant As System.Windows.Controls.Button
-    Friend WithEvents CmdKanjyaKarte As System.Windows.Controls.Button
-    Friend WithEvents CmdYakujyo As System.Windows.Controls.Button
-    Friend WithEvents CmdLetter As System.Windows.Controls.Button
-    Friend WithEvents CmdOptionalData As System.Windows.Controls.Button
-    Friend WithEvents CmdApodent As System.Windows.Controls.Button
-    Friend WithEvents CmdApodentWeb As System.Windows.Controls.Button
-    Friend WithEvents CmdDentalCulture As System.Windows.Controls.Button
-    Friend WithEvents CmdOther1 As System.Windows.Controls.Button
-    Friend WithEvents CmdOther2 As System.Windows.Controls.Button
-    Friend WithEvents CmdOther3 As System.Windows.Controls.Button
-    Friend WithEvents CmdOther4 As System.Windows.Controls.Button
-    Friend WithEvents CmdOther5 As System.Windows.Controls.Button
-    Friend WithEvents CmdSCUp As System.Windows.Controls.Button
 
 End Class

@@ -122,7 +122,7 @@ Partial Public Class MainWindow
 
             For Each n As IO.FileInfo In FIs2
                 Try
-                    If FIL.Visibility = Windows.Visibility.Visible Then
+                    If FIL.Visibility = System.Windows.Visibility.Visible Then
 
                         If CheckPictureExtension(n.FullName, n) Then
                             ' Pictures are shown directly and carry no source path.

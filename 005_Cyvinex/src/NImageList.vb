@@ -404,7 +404,7 @@ Partial Public Class NImageList
         Me.DisplayedItems.Clear()
         Me.LastSelectedID = -1
         Me.Offset = 0
-        Dim s1 = From s In Me.Items Where s.ImageInfo.ImageType = ImageTypeEnum.Kokeizokusho And s.ImageInfo.ImageDate <= Kijyunbi
+        Dim s1 = From s In Me.Items Where s.ImageInfo.ImageType = ImageTypeEnum.Karte And s.ImageInfo.ImageDate <= Kijyunbi
                  Order By s.ImageInfo.ImageDate Descending
 
         For Each item In s1
@@ -414,7 +414,7 @@ Partial Public Class NImageList
             Exit For
         Next
 
-        Dim s2r = From s In Me.Items Where s.ImageInfo.ImageDate = Kijyunbi And Not s.ImageInfo.ImageType = ImageTypeEnum.Kokeizokusho
+        Dim s2r = From s In Me.Items Where s.ImageInfo.ImageDate = Kijyunbi And Not s.ImageInfo.ImageType = ImageTypeEnum.Karte
                   Order By s.ImageInfo.ImageType
 
         For Each item In s2r
@@ -436,7 +436,7 @@ Partial Public Class NImageList
         Dim VisibleF As Boolean = True
 
         ' Starts collapsed; only an item that passes every check below is shown again.
-        i.MainBorder.Visibility = Windows.Visibility.Collapsed
+        i.MainBorder.Visibility = System.Windows.Visibility.Collapsed
 
         If DateAll = False Then
             If i.ImageInfo.ImageDate <> _Hyojibi Then
@@ -455,7 +455,7 @@ Partial Public Class NImageList
 
 
         Select Case i.ImageInfo.ImageType
-            Case ImageTypeEnum.Pano
+            Case ImageTypeEnum.Panorama
                 If Me._PanoVisible = False Then
                     VisibleF = False
                 End If
@@ -472,7 +472,7 @@ Partial Public Class NImageList
                     VisibleF = False
                 End If
             ' Kokeizokusho follows the panorama flag.
-            Case ImageTypeEnum.Kokeizokusho
+            Case ImageTypeEnum.Karte
                 If Me._PanoVisible = False Then
                     VisibleF = False
                 End If
@@ -497,9 +497,9 @@ Partial Public Class NImageList
         End Select
 
         If VisibleF = True Then
-            i.MainBorder.Visibility = Windows.Visibility.Visible
+            i.MainBorder.Visibility = System.Windows.Visibility.Visible
         Else
-            i.MainBorder.Visibility = Windows.Visibility.Collapsed
+            i.MainBorder.Visibility = System.Windows.Visibility.Collapsed
             ' A hidden item is deselected so that actions on SelectedItems leave it out.
             If i.Selected = True Then
                 i.Selected = False
@@ -638,7 +638,7 @@ Partial Public Class NImageList
 
         ' Print is offered only for the three launcher ExeIDs and for SetPicture items with a
         ' print XML file. These are the same cases MnuPrint_Click handles.
-        If II.ExeID = ExeIDEnum.Podo Or II.ExeID = ExeIDEnum.Flash Or II.ExeID = ExeIDEnum.KokeiPodo Or (II.ImageType = ImageTypeEnum.SetPicture And II.PrintXMLFile <> "") Then
+        If II.ExeID = ExeIDEnum.Plaque Or II.ExeID = ExeIDEnum.Pocket Or II.ExeID = ExeIDEnum.KokuJyoho Or (II.ImageType = ImageTypeEnum.SetPicture And II.PrintXMLFile <> "") Then
             Dim mnu4 As New MenuItem
             mnu4.Header = "印刷"
             cm.Items.Add(mnu4)
@@ -1067,7 +1067,7 @@ Partial Public Class NImageList
 
     End Sub
 
-    Private Sub MnuProperty_Click(sender As Object, e As RoutedEventArgs)
+    Friend Sub MnuProperty_Click(sender As Object, e As RoutedEventArgs)
 
         If Me.SelectedItems.Count > 0 Then
 
@@ -1128,7 +1128,7 @@ Partial Public Class NImageList
 
     End Sub
 
-    Private Sub MnuExport_Click(sender As Object, e As RoutedEventArgs)
+    Friend Sub MnuExport_Click(sender As Object, e As RoutedEventArgs)
         If Me.SelectedItems.Count > 0 Then
             Using fbd As New Forms.FolderBrowserDialog
                 fbd.SelectedPath = System.Environment.GetFolderPath(System.Environment.SpecialFolder.Desktop)
@@ -1168,14 +1168,14 @@ Partial Public Class NImageList
     End Sub
 
 
-    Private Sub MnuPrint_Click(sender As Object, e As RoutedEventArgs)
+    Friend Sub MnuPrint_Click(sender As Object, e As RoutedEventArgs)
         If Me.SelectedItems.Count = 1 Then
             Dim item As ImageListItem
 
             item = Me.SelectedItems(0)
 
             'プラークチャレンジなら
-            If item.ImageInfo.ExeID = ExeIDEnum.Podo Then
+            If item.ImageInfo.ExeID = ExeIDEnum.Plaque Then
 
                 ' The "/" in the format is the current culture's date separator, so the argument
                 ' passed to the program follows the culture. All three launchers get /c patient
@@ -1188,7 +1188,7 @@ Partial Public Class NImageList
                 System.Diagnostics.Process.Start(fn, "/c " + gr.GetPatientNo(KaruteNo) + " /d " + NengappiStr2 + " /b")
 
                 'なおナヴィ君なら
-            ElseIf item.ImageInfo.ExeID = ExeIDEnum.Flash Then
+            ElseIf item.ImageInfo.ExeID = ExeIDEnum.Pocket Then
 
                 Dim NengappiStr2 As String = item.ImageInfo.ImageDate.ToString("yyyy/MM/dd")
 
@@ -1196,7 +1196,7 @@ Partial Public Class NImageList
 
                 System.Diagnostics.Process.Start(fn, "/c " + gr.GetPatientNo(KaruteNo) + " /d " + NengappiStr2 + " /b")
 
-            ElseIf item.ImageInfo.ExeID = ExeIDEnum.KokeiPodo Then
+            ElseIf item.ImageInfo.ExeID = ExeIDEnum.KokuJyoho Then
 
                 Dim NengappiStr2 As String = item.ImageInfo.ImageDate.ToString("yyyy/MM/dd")
 
@@ -1240,7 +1240,7 @@ Partial Public Class NImageList
                         Continue For
                     End If
 
-                    i.B.Visibility = Windows.Visibility.Collapsed
+                    i.B.Visibility = System.Windows.Visibility.Collapsed
                     Me.Items.Remove(i)
                     i.ImageInfo.KNo = KI.KaruteNo
 
@@ -1310,7 +1310,7 @@ Partial Public Class NImageList
 
     End Sub
 
-    Private Sub MnuDelete_Click(sender As Object, e As RoutedEventArgs)
+    Friend Sub MnuDelete_Click(sender As Object, e As RoutedEventArgs)
 
 
         If Me.SelectedItems.Count > 0 Then
@@ -1320,7 +1320,7 @@ Partial Public Class NImageList
 
             For Each item As ImageListItem In Me.SelectedItems
 
-                item.B.Visibility = Windows.Visibility.Collapsed
+                item.B.Visibility = System.Windows.Visibility.Collapsed
                 Me.Items.Remove(item)
                 ' Visible = False is saved to the XML before the trash copy. Even if the copy
                 ' below fails, Add(FileName, II) skips the image on the next load.
@@ -1598,7 +1598,7 @@ Partial Public Class NImageList
                                                        ' Only visible items with no image yet are loaded.
                                                        ' Hidden ones wait until VisibleChange shows them
                                                        ' and calls SetThumbnail again.
-                                                       If item.Image.Source Is Nothing AndAlso item.MainBorder.Visibility = Windows.Visibility.Visible Then
+                                                       If item.Image.Source Is Nothing AndAlso item.MainBorder.Visibility = System.Windows.Visibility.Visible Then
                                                            ' Heights above 200 use the Thumbnail500 image,
                                                            ' otherwise the small one. Only items whose Source
                                                            ' is still Nothing are touched, so crossing 200
@@ -1725,7 +1725,7 @@ Partial Public Class NImageList
                                                        ' Only visible items with a loaded big thumbnail are
                                                        ' swapped; any failure leaves the current image in
                                                        ' place.
-                                                       If item.BigThumbnailImage IsNot Nothing And item.MainBorder.Visibility = Windows.Visibility.Visible Then
+                                                       If item.BigThumbnailImage IsNot Nothing And item.MainBorder.Visibility = System.Windows.Visibility.Visible Then
                                                            Try
                                                                item.Image.Source = item.BigThumbnailImage
                                                                item.MainBorder.Width = Me.ItemHeight / item.BigThumbnailImage.PixelHeight * item.BigThumbnailImage.PixelWidth + 16

@@ -187,18 +187,18 @@ Public Class NSummaryList
     ''' </summary>
     Public Function GetSumKbnName(ByVal imageType As ImageTypeEnum, ByVal exeId As ExeIDEnum, Optional ByRef IsNeedThum As Boolean = True) As String
         Select Case imageType
-            Case ImageTypeEnum.セファロ : Return "セファロ"
-            Case ImageTypeEnum.その他
+            Case ImageTypeEnum.Cephalo : Return "セファロ"
+            Case ImageTypeEnum.Clinical
                 Select Case exeId
-                    Case ExeIDEnum.プラーク : Return "プラーク"
-                    Case ExeIDEnum.ポケット : Return "ポケット"
-                    Case ExeIDEnum.見積書
+                    Case ExeIDEnum.Plaque : Return "プラーク"
+                    Case ExeIDEnum.Pocket : Return "ポケット"
+                    Case ExeIDEnum.Quotation
                         IsNeedThum = False
                         Return "見積書"
-                    Case ExeIDEnum.口腔内情報 : Return "口腔内情報"
-                    Case ExeIDEnum.リスク管理 : Return "リスク管理"
-                    Case ExeIDEnum.ダイアグノデント : Return "ダイアグノデント"
-                    Case ExeIDEnum.ユーロペリオ
+                    Case ExeIDEnum.KokuJyoho : Return "口腔内情報"
+                    Case ExeIDEnum.RC : Return "リスク管理"
+                    Case ExeIDEnum.Diagnodent : Return "ダイアグノデント"
+                    Case ExeIDEnum.EuroPerio
                         IsNeedThum = False
                         Return "ユーロペリオ"
                     Case Else
@@ -207,16 +207,16 @@ Public Class NSummaryList
                 End Select
             Case ImageTypeEnum.CT : Return "CT"
             Case ImageTypeEnum.Dental : Return "デンタル"
-            Case ImageTypeEnum.Electro : Return "組レントゲン"
+            Case ImageTypeEnum.FMS : Return "組レントゲン"
             Case ImageTypeEnum.IntraOral : Return "口腔内写真"
-            Case ImageTypeEnum.OtherData
+            Case ImageTypeEnum.PDF
                 If exeId = ExeIDEnum.PDF Then
                     Return "PDF"
                 Else
                     IsNeedThum = False
                     Return "その他"
                 End If
-            Case ImageTypeEnum.Pano : Return "パノラマ"
+            Case ImageTypeEnum.Panorama : Return "パノラマ"
             Case ImageTypeEnum.SetPicture : Return "組写真"
             Case ImageTypeEnum.Video : Return "動画"
             Case Else
@@ -247,20 +247,20 @@ Public Class NSummaryList
         ' In a custom format "/" is the culture's date separator, so the "/d" argument uses "/"
         ' only when the current culture does. It is passed as "/p /c <KNo> /d yyyy/MM/dd".
         Dim imgDate As String = vd.ImageInfo.ImageDate.ToString("yyyy/MM/dd")
-        If vd.ImageInfo.ImageType = ImageTypeEnum.その他 And vd.ImageInfo.ExeID = ExeIDEnum.プラーク Then
+        If vd.ImageInfo.ImageType = ImageTypeEnum.Clinical And vd.ImageInfo.ExeID = ExeIDEnum.Plaque Then
             ' Process.Start throws if the executable is missing, and nothing here catches it.
             System.Diagnostics.Process.Start(NFil.GetFullPath(exePath, "Plaque.exe"), "/p /c " & KNo & " /d " & imgDate)
-        ElseIf vd.ImageInfo.ImageType = ImageTypeEnum.その他 And vd.ImageInfo.ExeID = ExeIDEnum.ポケット Then
+        ElseIf vd.ImageInfo.ImageType = ImageTypeEnum.Clinical And vd.ImageInfo.ExeID = ExeIDEnum.Pocket Then
             System.Diagnostics.Process.Start(NFil.GetFullPath(exePath, "Pocket.exe"), "/p /c " & KNo & " /d " & imgDate)
-        ElseIf vd.ImageInfo.ImageType = ImageTypeEnum.その他 And vd.ImageInfo.ExeID = ExeIDEnum.見積書 Then
+        ElseIf vd.ImageInfo.ImageType = ImageTypeEnum.Clinical And vd.ImageInfo.ExeID = ExeIDEnum.Quotation Then
             System.Diagnostics.Process.Start(NFil.GetFullPath(exePath, "Quotation.exe"), "/p /c " & KNo & " /d " & imgDate)
-        ElseIf vd.ImageInfo.ImageType = ImageTypeEnum.その他 And vd.ImageInfo.ExeID = ExeIDEnum.口腔内情報 Then
+        ElseIf vd.ImageInfo.ImageType = ImageTypeEnum.Clinical And vd.ImageInfo.ExeID = ExeIDEnum.KokuJyoho Then
             System.Diagnostics.Process.Start(NFil.GetFullPath(exePath, "KokuJyoho.exe"), "/p /c " & KNo & " /d " & imgDate)
-        ElseIf vd.ImageInfo.ImageType = ImageTypeEnum.その他 And vd.ImageInfo.ExeID = ExeIDEnum.リスク管理 Then
+        ElseIf vd.ImageInfo.ImageType = ImageTypeEnum.Clinical And vd.ImageInfo.ExeID = ExeIDEnum.RC Then
             System.Diagnostics.Process.Start(NFil.GetFullPath(exePath, "RC.exe"), "/p /c " & KNo & " /d " & imgDate)
-        ElseIf vd.ImageInfo.ImageType = ImageTypeEnum.その他 And vd.ImageInfo.ExeID = ExeIDEnum.ダイアグノデント Then
+        ElseIf vd.ImageInfo.ImageType = ImageTypeEnum.Clinical And vd.ImageInfo.ExeID = ExeIDEnum.Diagnodent Then
             System.Diagnostics.Process.Start(NFil.GetFullPath(exePath, "Diagnodent.exe"), "/p /c " & KNo & " /d " & imgDate)
-        ElseIf vd.ImageInfo.ImageType = ImageTypeEnum.その他 And vd.ImageInfo.ExeID = ExeIDEnum.ユーロペリオ Then
+        ElseIf vd.ImageInfo.ImageType = ImageTypeEnum.Clinical And vd.ImageInfo.ExeID = ExeIDEnum.EuroPerio Then
             System.Diagnostics.Process.Start(NFil.GetFullPath(exePath, "EuroPerio.exe"), "/p /c " & KNo & " /d " & imgDate)
         Else
             Me.CmdDateAll.Tag = "0"
@@ -345,15 +345,15 @@ Public Class NSummaryList
     Private Sub VisibleChangeSolo(ByVal i As SummaryListItem)
         Dim IsVisible = True
         Select Case i.ImageListItem(0).ImageInfo.ImageType
-            Case ImageTypeEnum.Pano : If Not _PanoVisible Then IsVisible = False
-            Case ImageTypeEnum.セファロ : If Not _PanoVisible Then IsVisible = False
+            Case ImageTypeEnum.Panorama : If Not _PanoVisible Then IsVisible = False
+            Case ImageTypeEnum.Cephalo : If Not _PanoVisible Then IsVisible = False
             Case ImageTypeEnum.CT : If Not _CTVisible Then IsVisible = False
             Case ImageTypeEnum.Dental : If Not _DentalVisible Then IsVisible = False
             Case ImageTypeEnum.IntraOral : If Not _IntraOralVisible Then IsVisible = False
-            Case ImageTypeEnum.その他 : If Not _ClinicalVisible Then IsVisible = False
+            Case ImageTypeEnum.Clinical : If Not _ClinicalVisible Then IsVisible = False
             Case ImageTypeEnum.SetPicture : If Not _SetPictureVisible Then IsVisible = False
-            Case ImageTypeEnum.OtherData : If Not _EtcVisible Then IsVisible = False
-            Case ImageTypeEnum.Electro : If Not _EtcVisible Then IsVisible = False
+            Case ImageTypeEnum.PDF : If Not _EtcVisible Then IsVisible = False
+            Case ImageTypeEnum.FMS : If Not _EtcVisible Then IsVisible = False
             Case ImageTypeEnum.Video : If Not _VideoVisible Then IsVisible = False
             Case Else : If Not _EtcVisible Then IsVisible = False
         End Select

@@ -48,23 +48,23 @@ Partial Public Class WinPrint
         ' across all text fields, the previous field's alignment carries over.
         Select Case bp
 
-            Case LayoutPosition.CenterBottom
+            Case LayoutPosition.BottomCenter
                 tfo.Align = PDFTextAlign.BottomCenter
-            Case LayoutPosition.LeftBottom
+            Case LayoutPosition.BottomLeft
                 tfo.Align = PDFTextAlign.BottomLeft
-            Case LayoutPosition.RightBottom
+            Case LayoutPosition.BottomRight
                 tfo.Align = PDFTextAlign.BottomRight
-            Case LayoutPosition.LeftMiddle
+            Case LayoutPosition.MiddleLeft
                 tfo.Align = PDFTextAlign.MiddleLeft
-            Case LayoutPosition.CenterMiddle
+            Case LayoutPosition.MiddleCenter
                 tfo.Align = PDFTextAlign.MiddleCenter
-            Case LayoutPosition.RightMiddle
+            Case LayoutPosition.MiddleRight
                 tfo.Align = PDFTextAlign.MiddleRight
-            Case LayoutPosition.CenterTop
+            Case LayoutPosition.TopCenter
                 tfo.Align = PDFTextAlign.TopCenter
-            Case LayoutPosition.LeftTop
+            Case LayoutPosition.TopLeft
                 tfo.Align = PDFTextAlign.TopLeft
-            Case LayoutPosition.RightTop
+            Case LayoutPosition.TopRight
                 tfo.Align = PDFTextAlign.TopRight
         End Select
 
@@ -88,18 +88,18 @@ Partial Public Class WinPrint
         ' 50. Bottom alignment then sets Y = r.Y + 50, middle sets Y = r.Y + 25, and top keeps
         ' r.Y.
         If (ImgW / ImgH) > (r.W / r.H) Then
-            If bp = LayoutPosition.CenterBottom Or bp = LayoutPosition.LeftBottom Or bp = LayoutPosition.RightBottom Then
+            If bp = LayoutPosition.BottomCenter Or bp = LayoutPosition.BottomLeft Or bp = LayoutPosition.BottomRight Then
                 rr.Y = r.Y + r.H - (r.W / ImgW) * ImgH
                 rr.Height = (r.W / ImgW) * ImgH
-            ElseIf bp = LayoutPosition.CenterMiddle Or bp = LayoutPosition.LeftMiddle Or bp = LayoutPosition.RightMiddle Then
+            ElseIf bp = LayoutPosition.MiddleCenter Or bp = LayoutPosition.MiddleLeft Or bp = LayoutPosition.MiddleRight Then
                 rr.Y = r.Y + ((r.H - (r.W / ImgW) * ImgH) / 2)
                 rr.Height = (r.W / ImgW) * ImgH
             End If
         ElseIf (ImgW / ImgH) < (r.W / r.H) Then
-            If bp = LayoutPosition.CenterBottom Or bp = LayoutPosition.CenterMiddle Or bp = LayoutPosition.CenterTop Then
+            If bp = LayoutPosition.BottomCenter Or bp = LayoutPosition.MiddleCenter Or bp = LayoutPosition.TopCenter Then
                 rr.Width = (r.H / ImgH) * ImgW
                 rr.X = r.X + ((r.W - rr.Width) / 2)
-            ElseIf bp = LayoutPosition.RightBottom Or bp = LayoutPosition.RightMiddle Or bp = LayoutPosition.RightTop Then
+            ElseIf bp = LayoutPosition.BottomRight Or bp = LayoutPosition.MiddleRight Or bp = LayoutPosition.TopRight Then
                 rr.Width = (r.H / ImgH) * ImgW
                 rr.X = r.X + r.W - rr.Width
             End If
@@ -471,7 +471,7 @@ Partial Public Class WinPrint
             iinfo.ID = bfnm
             ' Only the date part is stored.
             iinfo.ImageDate = CDate(Today().ToString("yyyy/MM/dd"))
-            iinfo.ImageType = ImageTypeEnum.その他PDF
+            iinfo.ImageType = ImageTypeEnum.PDF
             iinfo.SourceFile = bfnm
             iinfo.KNo = KI.KaruteNo
             Try

@@ -149,7 +149,7 @@ Public Class WinProperty
 
 
             ' The standard video option applies only to TW3D and VR images.
-            If ii.ExeID = ExeIDEnum.TW3D Or ii.ExeID = ExeIDEnum.VR Then
+            If ii.ExeID = ExeIDEnum.TW3D Or ii.ExeID = ExeIDEnum.Video Then
 
                 CmdVideo.Visibility = Windows.Visibility.Visible
                 If ii.StdVideo = True Then CmdVideo.Tag = "1" 'この流れだとTagを使わなくてもいいような気がする…

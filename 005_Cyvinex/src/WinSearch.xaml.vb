@@ -635,22 +635,22 @@ Public Class WinSearch
                             If IInfo.ImageType = ImageTypeEnum.CT And CTVisible = False Then
                                 AddP = False
                             End If
-                            If IInfo.ImageType = ImageTypeEnum.Pano And PanoVisible = False Then
+                            If IInfo.ImageType = ImageTypeEnum.Panorama And PanoVisible = False Then
                                 AddP = False
                             End If
                             If IInfo.ImageType = ImageTypeEnum.Dental And DentalVisible = False Then
                                 AddP = False
                             End If
-                            If IInfo.ImageType = ImageTypeEnum.Oral And IntraOralVisible = False Then
+                            If IInfo.ImageType = ImageTypeEnum.IntraOral And IntraOralVisible = False Then
                                 AddP = False
                             End If
                             If IInfo.ImageType = ImageTypeEnum.Clinical And ClinicalVisible = False Then
                                 AddP = False
                             End If
-                            If IInfo.ImageType = ImageTypeEnum.Layout And LayoutVisible = False Then
+                            If IInfo.ImageType = ImageTypeEnum.SetPicture And LayoutVisible = False Then
                                 AddP = False
                             End If
-                            If IInfo.ImageType = ImageTypeEnum.Etc And EtcVisible = False Then
+                            If IInfo.ImageType = ImageTypeEnum.Other And EtcVisible = False Then
                                 AddP = False
                             End If
                             If UseShishiki Then

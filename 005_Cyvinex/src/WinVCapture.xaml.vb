@@ -265,8 +265,8 @@ Partial Public Class WinVCapture
             ' y=442.
             Using can As New RasterImageGdiPlusGraphicsContainer(PicImg)
                 Dim Fpen As New System.Drawing.Pen(System.Drawing.Brushes.Black, CType((PicImg.ImageHeight / 10), Single))
-                can.Graphics.DrawLine(Fpen, 0, PicImg.Height * 0.05, PicImg.Width, PicImg.Height * 0.05)
-                can.Graphics.DrawLine(Fpen, 0, PicImg.Height * 0.95, PicImg.Width, PicImg.Height * 0.95)
+                can.Graphics.DrawLine(Fpen, 0, CSng(PicImg.Height * 0.05), PicImg.Width, CSng(PicImg.Height * 0.05))
+                can.Graphics.DrawLine(Fpen, 0, CSng(PicImg.Height * 0.95), PicImg.Width, CSng(PicImg.Height * 0.95))
                 For i = 0 To 9
                     Dim pb As New System.Drawing.Rectangle
                     pb.Width = PicImg.Width * 0.05
@@ -284,7 +284,7 @@ Partial Public Class WinVCapture
 
             Dim I9 As New ImageInfomation
 
-            I9.ExeID = ExeIDEnum.VideoCapture 'データ区分
+            I9.ExeID = ExeIDEnum.Video 'データ区分
             I9.ID = ID    'ファイル名（数字）
             I9.ImageDate = Today   '画像日付
             I9.ImageType = ImageTypeEnum.Video    '画像区分
@@ -453,9 +453,9 @@ Partial Public Class WinVCapture
                 I9.ImageDate = Today   '撮影日、動画が静止画の場合は、画像に従う
             End If
 
-            I9.ExeID = ExeIDEnum.StillCapture 'データ区分
+            I9.ExeID = ExeIDEnum.Picture 'データ区分
             I9.ID = ID    'ファイル名（数字）
-            I9.ImageType = ImageTypeEnum.Still    '画像区分
+            I9.ImageType = ImageTypeEnum.IntraOral    '画像区分
             I9.KNo = KI.KaruteNo        'カルテ番号（検索結果クリックで移動）
             GlobalRegistry.NXmlClass.SaveXmlClass(xName, I9, GetType(ImageInfomation), False)  'ＸＭＬ保存
             MakeThumbnail.GetThumImage(sName, tName)

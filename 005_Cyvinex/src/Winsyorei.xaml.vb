@@ -31,11 +31,11 @@ Public Class WinSyorei
 
     Private Sub Button_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
         Dim r As RadioButton = CType(sender, RadioButton)
-        Dim bm As New BitmapImage
+        Dim bm As New Media.Imaging.BitmapImage
         Dim d As SyoreiItem = CType(r.DataContext, SyoreiItem)
         Functions.ReadBitmapImageFromStream(bm, NFil.GetFullPath(gr.GetBaseFolder, "Master\Syorei\" & d.ID & ".jpg"))
         Img.Source = bm
-        Img.Stretch = Stretch.Uniform
+        Img.Stretch = Media.Stretch.Uniform
         Try
             CmbTKbn.SelectedItem = d.Kbn
         Catch ex As Exception
@@ -80,12 +80,12 @@ Public Class WinSyorei
         ' Me.ml and its Items list have been set.
         CmbKbn.SelectedIndex = 0
         CmbTKbn.SelectedIndex = 0
-        Dim bm As New BitmapImage
+        Dim bm As New Media.Imaging.BitmapImage
         ' Until a listed case is clicked, the supplied ImageFile is shown. Save copies this file
         ' for a new case.
         Functions.ReadBitmapImageFromStream(bm, ImageFile)
         Img.Source = bm
-        Img.Stretch = Stretch.Uniform
+        Img.Stretch = Media.Stretch.Uniform
     End Sub
 
     Private Sub CmdSave_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles CmdSave.Click

@@ -49,4 +49,8 @@ Public Enum ExeIDEnum
     RayScan
     Osada
     XOther
+    ''' <summary>Pictures with an original of the Ken imaging tools (.tw, .pano, .crio, .crpano, .ceph), stored by DE</summary>
+    KenPhoto
+    ''' <summary>Printouts kept as an image with their printed file as SourceFile</summary>
+    Printer
 End Enum

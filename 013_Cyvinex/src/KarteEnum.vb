@@ -32,4 +32,6 @@ Public Enum KarteEnum
     CSV10
     Santemed
     DentalHeart
+    Profit
+    Profit3
 End Enum

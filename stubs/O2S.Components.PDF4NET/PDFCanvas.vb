@@ -212,6 +212,22 @@ Namespace Graphics.Shapes
             Data = Png(img)
         End Sub
 
+        ''' <summary>Size of the picture in pixels.</summary>
+        Public ReadOnly Property Width As Integer
+            Get
+                Using img = System.Drawing.Image.FromStream(New IO.MemoryStream(Data))
+                    Return img.Width
+                End Using
+            End Get
+        End Property
+        Public ReadOnly Property Height As Integer
+            Get
+                Using img = System.Drawing.Image.FromStream(New IO.MemoryStream(Data))
+                    Return img.Height
+                End Using
+            End Get
+        End Property
+
         Private Shared Function Png(img As System.Drawing.Image) As Byte()
             Using ms As New IO.MemoryStream
                 img.Save(ms, System.Drawing.Imaging.ImageFormat.Png)

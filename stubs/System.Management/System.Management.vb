@@ -11,10 +11,15 @@ Namespace System.Management
         Public Property Value As Object
     End Class
 
+    Public MustInherit Class ManagementBaseObject
+        Default Public MustOverride ReadOnly Property Item(ByVal Name As String) As Object
+    End Class
+
     Public Class ManagementObject
+        Inherits ManagementBaseObject
         Private ReadOnly Values As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
 
-        Default Public ReadOnly Property Item(ByVal Name As String) As Object
+        Default Public Overrides ReadOnly Property Item(ByVal Name As String) As Object
             Get
                 Return If(Values.ContainsKey(Name), Values(Name), Nothing)
             End Get
@@ -76,7 +81,18 @@ Namespace System.Management
     End Class
 
     Public Class ManagementObjectSearcher
+        Implements IDisposable
         Public Property Query As New ObjectQuery
+
+        Public Sub New()
+        End Sub
+
+        Public Sub New(ByVal QueryString As String)
+            Query.QueryString = QueryString
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
 
         ''' <summary>Runs "SELECT * FROM class [WHERE ...]" for the class alone.</summary>
         Public Function [Get]() As ManagementObjectCollection

@@ -68,7 +68,6 @@ Namespace My
         ''' a strongly typed instance of the requested form.
         ''' </summary>
         <ComponentModel.EditorBrowsable(ComponentModel.EditorBrowsableState.Never)> _
-            <Global.Microsoft.VisualBasic.MyGroupCollection("System.Windows.Window", "Create__Instance__", "Dispose__Instance__", "My.MyWpfExtenstionModule.Windows")> _
         Friend NotInheritable Class MyWindows
             <ThreadStatic()> Shared s_WindowBeingCreated As Hashtable
 

@@ -120,7 +120,7 @@ Public Class GCImport
                 '画像情報を取得する
                 Dim iParam As Integer() = New Integer(GCImportFunction.DX_MAX_INDEX) {}
                 Dim bToothMask As Short() = New Short(GCImportFunction.DX_MAX_TOOTH) {}
-                ret = CInt(0 = GCImportFunction.DxInquireImage(0, iParam, bToothMask))
+                ret = GCImportFunction.DxInquireImage(CShort(i), iParam, bToothMask)
                 If ret > 0 Then
                     LastError = "画像情報取得中にエラーが発生しています(ECODE =  " & CStr(ret) & ")"
                     Continue For
@@ -243,7 +243,7 @@ Public Class GCImport
                 'テンポラリフォルダに保存
                 Dim SrcFilePath As String = System.IO.Path.Combine(TmpFolder, String.Format("{0:D5}", iParam(10)) & ".bmp")
                 'bmpで取得する
-                If GCImportFunction.DxGetImage(0, 0, 1, 2, SrcFilePath) = 0 Then
+                If GCImportFunction.DxGetImage(CShort(i), 0, 1, 2, SrcFilePath) = 0 Then
                     Dim img As Leadtools.RasterImage = Codec.Load(SrcFilePath)
                     Codec.Save(img, DstImgPath, Leadtools.RasterImageFormat.Jpeg, 24)
                     ' The XML is written only after the JPEG save succeeds.

@@ -13,8 +13,8 @@ Partial Public Class MainWindow
 
 #Region "Drag and Drop"
     Private Sub Image_DragEnter(sender As Object, e As DragEventArgs)
-        ' ButtonItemが渡されない時はイベントを中止する
-        If Not (e.Data.GetDataPresent("ButtonItem")) Then
+        ' 画像リストの項目が渡されない時はイベントを中止する
+        If Not (e.Data.GetDataPresent("ImageItem") Or e.Data.GetDataPresent("ImageItem2")) Then
             e.Effects = DragDropEffects.None
         Else
             e.Effects = DragDropEffects.Copy
@@ -258,6 +258,15 @@ Partial Public Class MainWindow
                         Case "r"
                             ''表示されているカルテで再開
                             If KI IsNot Nothing Then SetPatient(KI, True)
+                        Case "k"
+                            ' The patient that the closing program worked on, shown if another is.
+                            If n < CmdArgs.Length - 1 AndAlso (KI Is Nothing OrElse gr.GetPatientNo(KI.KaruteNo) <> gr.GetPatientNo(CmdArgs(n + 1))) Then
+                                Dim patient As KanjyaItem = gr.GetKanjya(CmdArgs(n + 1), False)
+                                If patient.KanjyaMei <> "" Then SetPatient(patient, True)
+                            End If
+                        Case "x"
+                            ' A record that the closing program saved: its picture joins the list.
+                            If n < CmdArgs.Length - 1 Then AddRecord(CmdArgs(n + 1))
                     End Select
 
                 ElseIf Mid(CmdArgs(n), 1, 1) = "-" Then

@@ -45,6 +45,7 @@ Partial Public Class MainWindow
                     psi.Arguments = ControlChars.Quote & IO.Path.Combine(AGBS.GetTWData(KI.KaruteNo), AGBS.GetXPatientNo(KI.KaruteNo), Dir, item.ImageInfo.SourceFile) & ControlChars.Quote
                 End If
                 Process.Start(psi)
+                Exit Sub
             ElseIf item.ImageInfo.ExeID = ExeIDEnum.Xera Then
                 If KI Is Nothing Then
                     MessageBox.Show("患者を選択してください。", "", MessageBoxButton.OK, MessageBoxImage.Information)
@@ -66,6 +67,7 @@ Partial Public Class MainWindow
                 Catch ex As Exception
                     MessageBox.Show(ex.Message.ToString)
                 End Try
+                Exit Sub
             ElseIf IO.Path.GetExtension(item.ImageInfo.SourceFile) = ".fms" Then
                 Dim psi As New ProcessStartInfo
                 psi.Arguments &= " " & ControlChars.Quote & "-TWOWNH" & WinHandle & ControlChars.Quote
@@ -79,6 +81,7 @@ Partial Public Class MainWindow
                 End If
                 psi.FileName = NFil.GetFullPath(AGBS.GetYTWPath, "YTW29.exe")
                 Process.Start(psi)
+                Exit Sub
             ElseIf item.ImageInfo.ExeID = ExeIDEnum.TW And item.ImageInfo.ImageType = ImageTypeEnum.CT Then
                 Dim psi As New ProcessStartInfo
                 psi.Arguments = "-CV1012OD3D" & AGBS.GetXPatientNo(KI.KaruteNo)
@@ -89,6 +92,7 @@ Partial Public Class MainWindow
                 End If
                 psi.FileName = NFil.GetFullPath(AGBS.GetYTWPath, "YTW29.exe")
                 Process.Start(psi)
+                Exit Sub
             ElseIf item.ImageInfo.ExeID = ExeIDEnum.TW And item.ImageInfo.ImageType = ImageTypeEnum.Clinical Then
                 Dim psi As New ProcessStartInfo
                 psi.Arguments = "-CVSTART" & AGBS.GetXPatientNo(KI.KaruteNo) & " " & ControlChars.Quote & "-F" & KI.KanjyaMei & ControlChars.Quote
@@ -106,6 +110,7 @@ Partial Public Class MainWindow
                 End If
                 psi.FileName = NFil.GetFullPath(AGBS.GetYTWPath, "YTW29.exe")
                 Process.Start(psi)
+                Exit Sub
             End If
         End If
 

@@ -162,6 +162,20 @@ Partial Public Class MainWindow
         End If
     End Sub
 
+    ''' <summary>
+    ''' Lists the picture of a record (the .jpg beside the .xml) that another program saved for
+    ''' the shown patient, unless it is listed already.
+    ''' </summary>
+    Private Sub AddRecord(ByVal XmlFile As String)
+        Dim jpg As String = Path.ChangeExtension(XmlFile, ".jpg")
+        If KI Is Nothing OrElse NFil.FileExt(jpg) = False Then Exit Sub
+        If Not jpg.StartsWith(gr.GetPatientFolder(KI.KaruteNo), StringComparison.OrdinalIgnoreCase) Then Exit Sub
+        If IL.Items.Exists(Function(i) String.Equals(i.FileName, jpg, StringComparison.OrdinalIgnoreCase)) Then Exit Sub
+        LoadFile(New FileInfo(jpg))
+        IL.Sort()
+        IL.SetThumbnail()
+    End Sub
+
     ''' <summary>Leaves a layout or folder view for the patient's picture list.</summary>
     Private Sub SwitchView()
         If DropArea.Visibility = Visibility.Visible OrElse FIL.Visibility = Visibility.Visible Then

@@ -206,7 +206,7 @@ Partial Public Class WinPrint
                     Dim brushf As PDFBrush = New PDFBrush(colorrgbf)
                     canv.DrawRectangle(brushf, pl.Print.X, pl.Print.Y, pl.Print.W, pl.Print.H)
                 End If
-                canv.DrawLine(pen, pl.Print.X, pl.Print.Y, pl.Print.X + pl.Print.W, pl.Print.Y + pl.Print.H)
+                canv.DrawRectangle(pen, pl.Print.X, pl.Print.Y, pl.Print.W, pl.Print.H)
             Next
         End If
         If PP.Others IsNot Nothing Then

@@ -161,7 +161,7 @@ Partial Public Class WinVCapture
         Dim Port As Integer
         Dim Ret = False
 
-        If Device = 1 Then
+        If Mode = 1 Then
             Camera = Functions.GetRegData("VIDEO_CAMERA1", "-1")
             SubType = Functions.GetRegData("VIDEO_SUBTYPE1", "-1")
             Size = Functions.GetRegData("VIDEO_SIZE1", "-1")

@@ -58,6 +58,8 @@ Partial Public Class MainWindow
         IL.MWindow = Me
         IL.ItemHeight = 200
         FIL.MWindow = Me
+        FIL.DragMode = True
+        FIL.HorizonalMode = True
         SL.Owner = Me
 
         CmdLayoutAuto.Tag = "0"
@@ -93,6 +95,12 @@ Partial Public Class MainWindow
             twainAvailable = False
         End Try
 
+        ' With HKLM TOUCH_MODE 1 the lists get scroll bars wide enough for a finger.
+        TouchMode = gr.regkey.GetValue("TOUCH_MODE", 0) = 1
+        If TouchMode Then
+            IL.TouchModeChange()
+            FIL.TouchModeChange()
+        End If
         LeftPanel.UpdateLayout()
         MenuHeight = CInt(LeftPanel.ActualHeight)
         WindowSizeChange()
@@ -220,6 +228,10 @@ Partial Public Class MainWindow
     Private Sub CmdChart_Click(sender As Object, e As RoutedEventArgs) Handles CmdPlaque.Click, CmdPocket.Click, CmdKokuJyoho.Click, CmdEuro.Click,
         CmdRC.Click, CmdDiagnodent.Click, CmdQuotation.Click, CmdChiryoKeikaku.Click, CmdKanjyaKarte.Click, CmdYakujyo.Click, CmdLetter.Click,
         CmdOptionalData.Click, CmdImplant.Click, CmdApodent.Click, CmdDentalCulture.Click, CmdMovie3.Click
+        If KI Is Nothing AndAlso sender Is CmdYakujyo Then
+            StartProgram("Medicine.exe", "/d " & tDate.Text)
+            Exit Sub
+        End If
         If CheckKanjya() = False Then Exit Sub
         Select Case CType(sender, Button).Name
             Case "CmdPlaque" : StartProgram("Plaque.exe", PatientArgs())
@@ -355,11 +367,13 @@ Partial Public Class MainWindow
             MessageBox.Show("スキャナ(TWAIN)を使用できません")
             Exit Sub
         End If
+        SavePictureMode = SavePictureEnum.Other
         Try
             twainSession.Acquire(TwainUserInterfaceFlags.Show)
         Catch ex As Exception
             MessageBox.Show("スキャナから取り込めませんでした" & vbCrLf & ex.Message)
         End Try
+        SavePictureMode = SavePictureEnum.Photo
         IL.Sort()
     End Sub
 

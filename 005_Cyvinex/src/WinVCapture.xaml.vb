@@ -150,7 +150,7 @@ Partial Public Class WinVCapture
     End Sub
 
     ''' <summary>
-    ''' Uses the per-camera registry indices for the current Device; -1 means not configured.
+    ''' Uses the per-camera registry indices for camera Mode (1 or 2); -1 means not configured.
     ''' Returns True once preview is running in still mode. On failure it hides the capture buttons,
     ''' shows Live, and clears the device selection.
     ''' </summary>

@@ -463,6 +463,8 @@ Partial Public Class MainWindow
         Dim v As Double = SliThumSize.Value
         IL.ItemHeight = If(v <= 50, 100 + v * 2, 200 + (v - 50) * 6)
         tThumSize.Text = CInt(v).ToString
+        ' Above 200 the large thumbnails (Thumbnail500) take the place of the small ones.
+        If IL.ItemHeight > 200 Then IL.ChangeThumbnail()
         IL.SetThumbnail()
     End Sub
 #End Region

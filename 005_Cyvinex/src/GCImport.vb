@@ -120,7 +120,7 @@ Public Class GCImport
                 '画像情報を取得する
                 Dim iParam As Integer() = New Integer(GCImportFunction.DX_MAX_INDEX) {}
                 Dim bToothMask As Short() = New Short(GCImportFunction.DX_MAX_TOOTH) {}
-                ret = CInt(0 = GCImportFunction.DxInquireImage(0, iParam, bToothMask))
+                ret = GCImportFunction.DxInquireImage(CShort(i), iParam, bToothMask)
                 If ret > 0 Then
                     LastError = "画像情報取得中にエラーが発生しています(ECODE =  " & CStr(ret) & ")"
                     Continue For
@@ -149,17 +149,17 @@ Public Class GCImport
 
                 Dim inf As New ImageInfomation
                 inf.ImageDate = Satsueibi
-                inf.ExeID = ExeIDEnum.GCImport
+                inf.ExeID = ExeIDEnum.GC
                 ' Image types other than 1 to 4 are not imported.
                 Select Case iParam(1)
                     Case 1
-                        inf.ImageType = ImageTypeEnum.Satsuei
+                        inf.ImageType = ImageTypeEnum.IntraOral
                     Case 2
-                        inf.ImageType = ImageTypeEnum.DicomUtsushi
+                        inf.ImageType = ImageTypeEnum.Dental
                     Case 3
-                        inf.ImageType = ImageTypeEnum.Shouraikei
+                        inf.ImageType = ImageTypeEnum.Other
                     Case 4
-                        inf.ImageType = ImageTypeEnum.SonotaSatsuei
+                        inf.ImageType = ImageTypeEnum.Other
                     Case Else
                         Continue For
                 End Select
@@ -243,7 +243,7 @@ Public Class GCImport
                 'テンポラリフォルダに保存
                 Dim SrcFilePath As String = System.IO.Path.Combine(TmpFolder, String.Format("{0:D5}", iParam(10)) & ".bmp")
                 'bmpで取得する
-                If GCImportFunction.DxGetImage(0, 0, 1, 2, SrcFilePath) = 0 Then
+                If GCImportFunction.DxGetImage(CShort(i), 0, 1, 2, SrcFilePath) = 0 Then
                     Dim img As Leadtools.RasterImage = Codec.Load(SrcFilePath)
                     Codec.Save(img, DstImgPath, Leadtools.RasterImageFormat.Jpeg, 24)
                     ' The XML is written only after the JPEG save succeeds.

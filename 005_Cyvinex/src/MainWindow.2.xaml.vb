@@ -10,27 +10,11 @@ Partial Public Class MainWindow
     Inherits System.Windows.Window
 
 
-    Friend WithEvents ImgShowImageList As System.Windows.Controls.Image
-    Friend WithEvents ImgShowSummaryList As System.Windows.Controls.Image
-    Friend WithEvents CmdOptPano As System.Windows.Controls.Button
-    Friend WithEvents CmdOptCT As System.Windows.Controls.Button
-    Friend WithEvents CmdOptDental As System.Windows.Controls.Button
-    Friend WithEvents CmdOptOral As System.Windows.Controls.Button
-    Friend WithEvents CmdOptSetPicture As System.Windows.Controls.Button
-    Friend WithEvents CmdOptVideo As System.Windows.Controls.Button
-    Friend WithEvents CmdOptClinical As System.Windows.Controls.Button
-    Friend WithEvents CmdOptEtc As System.Windows.Controls.Button
-    Friend WithEvents tDate As System.Windows.Controls.TextBox
-    Friend WithEvents CmdDateAll As System.Windows.Controls.Button
-    Friend WithEvents bToolbar As System.Windows.Controls.Border
-    Friend WithEvents SL As NSummaryList
-    Friend WithEvents IL As NImageList
-    Friend WithEvents FIL As NImageList2
 
 #Region "Drag and Drop"
     Private Sub Image_DragEnter(sender As Object, e As DragEventArgs)
-        ' ButtonItemが渡されない時はイベントを中止する
-        If Not (e.Data.GetDataPresent("ButtonItem")) Then
+        ' 画像リストの項目が渡されない時はイベントを中止する
+        If Not (e.Data.GetDataPresent("ImageItem") Or e.Data.GetDataPresent("ImageItem2")) Then
             e.Effects = DragDropEffects.None
         Else
             e.Effects = DragDropEffects.Copy
@@ -274,6 +258,15 @@ Partial Public Class MainWindow
                         Case "r"
                             ''表示されているカルテで再開
                             If KI IsNot Nothing Then SetPatient(KI, True)
+                        Case "k"
+                            ' The patient that the closing program worked on, shown if another is.
+                            If n < CmdArgs.Length - 1 AndAlso (KI Is Nothing OrElse gr.GetPatientNo(KI.KaruteNo) <> gr.GetPatientNo(CmdArgs(n + 1))) Then
+                                Dim patient As KanjyaItem = gr.GetKanjya(CmdArgs(n + 1), False)
+                                If patient.KanjyaMei <> "" Then SetPatient(patient, True)
+                            End If
+                        Case "x"
+                            ' A record that the closing program saved: its picture joins the list.
+                            If n < CmdArgs.Length - 1 Then AddRecord(CmdArgs(n + 1))
                     End Select
 
                 ElseIf Mid(CmdArgs(n), 1, 1) = "-" Then

@@ -56,4 +56,8 @@ Public Enum ExeIDEnum
     ''' <summary>The medicine handout (026, Medicine.exe), its PDFs in the patient's PDF folder</summary>
     Medicine
     Letter
+    ''' <summary>Pictures with an original of the Ken imaging tools (.tw, .pano, .crio, .crpano, .ceph), stored by DE</summary>
+    KenPhoto
+    ''' <summary>Printouts kept as an image with their printed file as SourceFile</summary>
+    Printer
 End Enum

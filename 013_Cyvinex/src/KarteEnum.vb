@@ -34,4 +34,6 @@ Public Enum KarteEnum
     DentalHeart
     ''' <summary>An electronic chart that hands its prescriptions to Medicine.exe in an INI file</summary>
     電子
+    Profit
+    Profit3
 End Enum

@@ -1,9 +1,9 @@
 ' Stand-in for the LEADTOOLS multimedia assembly (Leadtools.Multimedia), which no package registry
 ' serves. Capture and playback talk to cameras and video decoders, which are not rebuilt here:
-' these are plain stand-ins that let the callers run. The capture control finds one stand-in
-' camera whose frames are plain grey pictures, the player opens a file and keeps its play state
-' but shows no frames, and the converter copies the file unchanged. Only the members that the
-' callers call.
+' these are plain stand-ins that let the callers run. The capture control finds no device, the
+' player opens a file and keeps its play state and position but shows no frames (a still taken
+' from it is the file's real frame at that position, which Debian's ffmpeg decodes), and the
+' converter copies the file unchanged. Only the members that the callers call.
 Imports System.Drawing
 Imports System.IO
 Imports System.Windows.Forms
@@ -86,20 +86,15 @@ Public Class Compressors
 End Class
 
 ''' <summary>
-''' A capture window with one stand-in camera (640×480, no inputs or formats to choose). Once it
-''' is selected capture starts; a still is a plain grey frame, and a recording is a video of such
-''' frames that Debian's ffmpeg writes to TargetFile until capture stops.
+''' A capture window. No capture device is found, so its lists stay empty and capture cannot start.
 ''' </summary>
 Public Class CaptureCtrl
     Inherits Control
 
-    Private Capturing As Boolean
-    Private Recorder As Process
-
-    Public ReadOnly Property VideoDevices As New DeviceList(Of Device) From {New Device With {.FriendlyName = "Stand-in camera"}}
+    Public ReadOnly Property VideoDevices As New DeviceList(Of Device)
     Public ReadOnly Property VideoInputs As New DeviceList(Of Device)
     Public ReadOnly Property VideoCaptureSubTypes As New DeviceList(Of Device)
-    Public ReadOnly Property VideoCaptureSizes As New DeviceList(Of VideoCaptureSize) From {New VideoCaptureSize With {.Width = 640, .Height = 480}}
+    Public ReadOnly Property VideoCaptureSizes As New DeviceList(Of VideoCaptureSize)
     Public ReadOnly Property VideoCompressors As New Compressors
     Public Property VideoWindowSizeMode As SizeMode
     Public Property Preview As Boolean
@@ -107,49 +102,24 @@ Public Class CaptureCtrl
     Public Property TargetFormat As TargetFormatType
 
     Public Sub StartCapture(mode As CaptureMode)
-        If VideoDevices.Selection < 0 Then Throw New InvalidOperationException("No capture device is selected.")
-        If mode = CaptureMode.RecordToFile Then
-            Recorder = Process.Start(New ProcessStartInfo("ffmpeg", "-y -loglevel error -re -f lavfi -i color=c=gray:s=640x480:r=15 -c:v mjpeg -f avi """ & TargetFile & """") With {.UseShellExecute = False, .RedirectStandardInput = True})
-        End If
-        Capturing = True
+        Throw New InvalidOperationException("No capture device is selected.")
     End Sub
 
-    ''' <summary>
-    ''' Ends a recording: ffmpeg finishes the file when it reads q.
-    ''' </summary>
     Public Sub StopCapture()
-        If Recorder IsNot Nothing Then
-            Recorder.StandardInput.Write("q")
-            Recorder.StandardInput.Close()
-            Recorder.WaitForExit()
-            Recorder = Nothing
-        End If
-        Capturing = False
-    End Sub
-
-    Protected Overrides Sub Dispose(disposing As Boolean)
-        StopCapture()
-        MyBase.Dispose(disposing)
     End Sub
 
     Public Sub SaveStillBitmap(fileName As String, format As StillFormatType, quality As Integer, flags As Integer, timeout As Integer)
-        Using frame = GetStillImage(timeout), fs = File.Create(fileName)
-            frame.Save(fs, Imaging.ImageFormat.Jpeg)
-        End Using
+        Throw New InvalidOperationException("No capture is running.")
     End Sub
 
     Public Function GetStillImage(timeout As Integer) As Image
-        If Not Capturing Then Throw New InvalidOperationException("No capture is running.")
-        Dim frame As New Bitmap(640, 480)
-        Using g = Graphics.FromImage(frame)
-            g.Clear(Color.Gray)
-        End Using
-        Return frame
+        Throw New InvalidOperationException("No capture is running.")
     End Function
 End Class
 
 ''' <summary>
-''' A player window. It opens a file and keeps its play state and position, but decodes no frames.
+''' A player window. It opens a file and keeps its play state and position, but shows no frames;
+''' GetStillImage decodes the one at the position.
 ''' </summary>
 Public Class PlayCtrl
     Inherits Control
@@ -188,8 +158,28 @@ Public Class PlayCtrl
         If State <> PlayState.NotReady Then _State = PlayState.Stopped
     End Sub
 
+    ''' <summary>
+    ''' The frame shown at the tracking position, which runs from 0 to 10000 over the file's length
+    ''' (read by Debian's ffprobe): Debian's ffmpeg decodes from a second before it and hands on the
+    ''' last frame that has started by then. Throws when no file is open or no frame comes.
+    ''' </summary>
     Public Function GetStillImage(timeout As Integer) As Image
-        Throw New NotSupportedException("The player decodes no frames.")
+        If State = PlayState.NotReady Then Throw New InvalidOperationException("No video file is open.")
+        Dim Length As Double = Double.Parse(New StreamReader(Output("ffprobe", "-v error -show_entries format=duration -of csv=p=0 """ & Source & """")).ReadToEnd, Globalization.CultureInfo.InvariantCulture)
+        Dim At As Double = Length * CurrentTrackingPosition / 10000
+        Dim Frame As MemoryStream = Output("ffmpeg", String.Format(Globalization.CultureInfo.InvariantCulture, "-v error -copyts -ss {0} -t 2 -i ""{1}"" -vf ""select=lte(t\,{2}),reverse"" -frames:v 1 -f image2pipe -c:v bmp -", Math.Max(0, At - 1), Source, At + 0.0001))
+        If Frame.Length = 0 Then Throw New InvalidOperationException("No frame at this position.")
+        Return New Bitmap(Frame)
+    End Function
+
+    Private Shared Function Output(Program As String, Arguments As String) As MemoryStream
+        Dim Result As New MemoryStream
+        Using p = Process.Start(New ProcessStartInfo(Program, Arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            p.StandardOutput.BaseStream.CopyTo(Result)
+            p.WaitForExit()
+        End Using
+        Result.Position = 0
+        Return Result
     End Function
 End Class
 

@@ -460,6 +460,9 @@ Public Class WinPrint
             ' With no layout items, PrintProfile keeps the value the caller set.
             PrintProfile = PL.FirstItem
         End If
+        If NFil.FileExt(Registry.GetBaseFolder, "Master\IIN.png") Then
+            IinLogo = New PDFImage(NFil.GetFullPath(Registry.GetBaseFolder, "Master\IIN.png"))
+        End If
         Try
             Prepare()
         Catch ex As Exception

@@ -13,6 +13,10 @@ Namespace System.Management
 
     Public MustInherit Class ManagementBaseObject
         Default Public MustOverride ReadOnly Property Item(ByVal Name As String) As Object
+
+        Public Function GetPropertyValue(ByVal Name As String) As Object
+            Return Item(Name)
+        End Function
     End Class
 
     Public Class ManagementObject

@@ -14,4 +14,10 @@ Public Class PamTests
     Public Sub ReadingsFollowTheCurveOfTheMode(Mode As Pam.PamMode, RealValue As Integer, Value As Integer)
         Assert.Equal(Value, Pam.GetValue(Mode, RealValue))
     End Sub
+
+    ''' <summary>With no Pam device listed the port is "".</summary>
+    <Fact>
+    Public Sub NoDeviceGivesNoPort()
+        Assert.Equal("", Pam.GetPamPortName())
+    End Sub
 End Class

@@ -1,5 +1,5 @@
 ' Stand-in for WMI (System.Management), which Mono leaves unimplemented: the few classes and
-' properties that part 038's PC report asks for, read from this Linux machine (/proc, /sys,
+' properties that part 038's PC report and 025's port lookup ask for, read from this Linux machine (/proc, /sys,
 ' /etc/os-release). A class it does not know has no instances.
 Namespace System.Management
 

@@ -1,5 +1,7 @@
 Imports System.Drawing
 Imports System.IO
+Imports Docnet.Core
+Imports Docnet.Core.Models
 Imports Microsoft.Win32
 Imports Xunit
 
@@ -177,6 +179,81 @@ Public Class UIHelperTests
             Assert.True(MP.MakePDF(""), MP.LastError)
             Assert.StartsWith("%PDF", File.ReadAllText(MP.Filename).Substring(0, 4))
             Assert.Equal("5 山田 報告 2024/03/01 佐藤", MP.FillText("#KNO# #KMEI# #TITLE# #DATE1# #TANTO1#"))
+        End Using
+    End Sub
+
+    ''' <summary>How many painted pixels of the box x, y, w, h (points) of the PDF's first page match the colour.</summary>
+    Private Shared Function Count(pdf As String, x As Integer, y As Integer, w As Integer, h As Integer, Match As Func(Of Integer, Integer, Integer, Boolean)) As Integer
+        Using doc = DocLib.Instance.GetDocReader(pdf, New PageDimensions(2.0)), page = doc.GetPageReader(0)
+            Dim px = page.GetImage(), pw = page.GetPageWidth(), n = 0
+            For yy = y * 2 To (y + h) * 2 - 1
+                For xx = x * 2 To (x + w) * 2 - 1
+                    Dim i = (yy * pw + xx) * 4
+                    If px(i + 3) > 0 AndAlso Match(px(i + 2), px(i + 1), px(i)) Then n += 1
+                Next
+            Next
+            Return n
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub ComparisonLayoutCarriesTheComparisonOfTheTwoExams()
+        Using base As New TestBase()
+            Dim gr As New GlobalRegistry(False, True)
+            Dim pj1 = Exam(PocketBloodModeEnum.PocketBloodBui), pj2 = Exam(PocketBloodModeEnum.PocketBloodBui)
+            pj1.Kensabi = #6/1/2024# : pj2.Kensabi = #3/1/2024#
+            ' Tooth 12 was 5 deep at each site in the earlier exam, 2 now: shallower by 3.
+            For j = 1 To 6
+                pj2.PocketSave(j) = pj2.PocketSave(j).Remove(22, 2).Insert(22, "05")
+            Next
+            Dim MP As New MakePDF(gr, New BaseSettingInfo With {.ColorInfo = New ColorItem}) With {.KI = New KanjyaItem With {.KaruteNo = "5"},
+                .Pok1 = pj1, .Pok2 = pj2, .PocketMode = True, .PocketList = New List(Of PocketItem) From {pj1, pj2},
+                .PP = New PPPrint With {.Pocket1 = New PictureRectange(20, 20, 555, 400), .Pocket2 = New PictureRectange(20, 440, 555, 150)}}
+            MP.Filename = Path.Combine(base.Folder, "hikaku.pdf")
+            Dim Blue = Function(r As Integer, g As Integer, b As Integer) r < 170 And g > 190 And b > 190
+            Dim Ink = Function(r As Integer, g As Integer, b As Integer) r + g + b < 600
+            ' No chart is saved: Pocket1 shows the drawn comparison chart. A change of 3 reaches the
+            ' threshold 3, so tooth 12 shows blue (shallower) in Pocket2; a threshold of 4 it does not.
+            For Each Kbn In {3, 4}
+                MP.PocketHikakuKbn = Kbn
+                Assert.True(MP.MakePDF(""), MP.LastError)
+                Assert.True(Count(MP.Filename, 20, 20, 555, 400, Ink) > 1000)
+                Assert.Equal(Kbn = 3, Count(MP.Filename, 20, 440, 555, 150, Blue) > 100)
+            Next
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PlaqueLayoutCarriesTheListedExamsWithTheirBrushes()
+        Using base As New TestBase()
+            Dim gr As New GlobalRegistry(False, True)
+            Dim Brush = New List(Of ShikanBurashiItem) From {New ShikanBurashiItem With {.ID = 7, .DesignKbn = "SA", .Color = "#00FF00"},
+                New ShikanBurashiItem With {.ID = 8, .DesignKbn = "SA", .Color = "#0000FF"}}
+            Dim List As New List(Of PlaqueItem)
+            ' Each exam has a green brush in space 14, the even months also a blue one in space 21.
+            For m = 1 To 5
+                Dim pj As New PlaqueItem With {.Kensabi = New Date(2024, m, 1), .KensashiSave = New String("1"c, 50),
+                    .ShikanBurashi = New String("0"c, 26) & "07" & New String("0"c, 12) & If(m Mod 2 = 0, "08", "00") & New String("0"c, 58)}
+                For r = 1 To 5
+                    pj.PlaqueSave(r) = New String("0"c, 50)
+                Next
+                List.Add(pj)
+            Next
+            ' Printed for the April exam: the other boxes take the three exams before it, newest first
+            ' (March, February, January), not May's.
+            Dim Boxes = {New PictureRectange(20, 20, 270, 390), New PictureRectange(300, 20, 270, 390), New PictureRectange(20, 430, 270, 390), New PictureRectange(300, 430, 270, 390)}
+            Dim MP As New MakePDF(gr, New BaseSettingInfo With {.ColorInfo = New ColorItem}) With {.KI = New KanjyaItem With {.KaruteNo = "5"},
+                .Pla1 = List(3), .PlaqueMode = True, .PlaqueList = List, .ShikanBurashiData = Brush,
+                .PP = New PPPrint With {.ShikanBurashiMode = True, .Plaque1 = Boxes(0), .Plaque2 = Boxes(1), .Plaque3 = Boxes(2), .Plaque4 = Boxes(3)}}
+            MP.Filename = Path.Combine(base.Folder, "plaque.pdf")
+            Assert.True(MP.MakePDF(""), MP.LastError)
+            Dim Lime = Function(r As Integer, g As Integer, b As Integer) r < 90 And g > 200 And b < 90
+            Dim Blue = Function(r As Integer, g As Integer, b As Integer) r < 90 And g < 90 And b > 200
+            For i = 0 To 3
+                Dim box = Boxes(i)
+                Assert.True(Count(MP.Filename, box.X, box.Y, box.W, box.H, Lime) > 5)
+                Assert.Equal(i Mod 2 = 0, Count(MP.Filename, box.X, box.Y, box.W, box.H, Blue) > 5)
+            Next
         End Using
     End Sub
 End Class

@@ -33,7 +33,7 @@ Public Class Form1
     Private Sub TextBox_TextChanged(sender As Object, e As EventArgs) Handles t1.TextChanged, t2.TextChanged, t3.TextChanged, t4.TextChanged
 
         Dim TB1 As TextBox = CType(sender, TextBox)
-        TB1.Text = Replace(TB1.Text, "-", "")
+        TB1.Text = TB1.Text.Replace("-", "")
 
         If TB1.TextLength = 4 Then
 

@@ -122,6 +122,8 @@ Public Class FrmMain
         Dim MFont14 As New Font("ＭＳ ゴシック", 16, FontStyle.Regular, GraphicsUnit.Point)
         Dim MFont16 As New Font("ＭＳ ゴシック", 14, FontStyle.Regular, GraphicsUnit.Point)
         Dim canvas As Graphics = e.Graphics
+        ' Under Mono (libgdiplus) text on the printed page goes in points, lines and MeasureString in the page's 1/100 inch; in points scaled by 0.72 all go in 1/100 inch
+        If Type.GetType("Mono.Runtime") IsNot Nothing Then canvas.PageUnit = GraphicsUnit.Point : canvas.ScaleTransform(0.72F, 0.72F)
         Dim string1 As String
         Dim startX As Single
         Dim startY As Single
@@ -519,7 +521,7 @@ Public Class FrmMain
     Private Sub TextBox1_TextChanged(sender As System.Object, e As System.EventArgs) Handles t1.TextChanged, t2.TextChanged, t3.TextChanged, t4.TextChanged
         Dim t As TextBox
         t = CType(sender, TextBox)
-        t.Text = Replace(t.Text, "-", "")
+        t.Text = t.Text.Replace("-", "")
         If t.TextLength = 4 Then
             Select Case t.Name
                 Case "t1"

@@ -50,6 +50,22 @@ Public Class CodeEntryTests
         Assert.Equal({"このコードはご利用になれません(E=11)"}, Enter(code, "AB0001101391", "03-1234-5678"))
     End Sub
 
+    ''' <summary>Typed as the window shows it, with dashes: each box passes on after four characters.</summary>
+    <Fact>
+    Public Sub ADashIsDroppedAndAnEmptiedBoxStaysEmpty()
+        Assert.True(New GlobalRegistry(False).SetIinInfo(New IINInfo With {.Name = "Sakura Dental", .PID = "AB0000001234", .TEL = "03-1234-5678", .YukoKigen = #2020/01/01#}))
+        Using f As New Form1
+            f.Show()
+            f.t1.Focus()
+            For Each c In "0105-3000"
+                CType(f.ActiveControl, TextBox).Text &= c
+            Next
+            Assert.Equal({"0105", "3000", ""}, {f.t1.Text, f.t2.Text, f.t3.Text})
+            f.t2.Text = ""
+            Assert.Equal("", f.t2.Text)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub CodesThatAreNotSixteenHexDigitsAreRejectedBeforeDecoding()
         Assert.Equal({"コードが正しくありません"}, Enter({"1234", "5678", "90AB", "CDEZ"}, "AB0000001234", "03-1234-5678"))

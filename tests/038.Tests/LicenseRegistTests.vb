@@ -157,6 +157,20 @@ Public Class LicenseRegistTests
         Next
     End Sub
 
+    ''' <summary>Typed as the window shows it, with dashes: each box passes on after four characters.</summary>
+    <Fact>
+    Public Sub ADashIsDroppedAndAnEmptiedBoxStaysEmpty()
+        Job(Sub(f)
+                f.t1.Focus()
+                For Each c In "0105-3000"
+                    CType(f.ActiveControl, TextBox).Text &= c
+                Next
+                Assert.Equal({"0105", "3000", ""}, {f.t1.Text, f.t2.Text, f.t3.Text})
+                f.t2.Text = ""
+                Assert.Equal("", f.t2.Text)
+            End Sub)
+    End Sub
+
     <Fact>
     Public Sub TheFaxFormIsPrintedWithThePcAndTheQrCodeCarriesTheKeys()
         Dim ps As String = Path.Combine(Base.Folder, "fax.ps")
@@ -179,6 +193,8 @@ Public Class LicenseRegistTests
         End Using
         text = String.Join(" ", text.Split({" "c, vbLf(0), vbCr(0)}, StringSplitOptions.RemoveEmptyEntries))
         Assert.Contains("Sakura Dental", text)
+        ' The date (yyyy年M月d日), whose kanji may come out apart from its digits.
+        Assert.Matches(Today.Year & "\D+" & Today.Month & "\D+" & Today.Day & "\D", text)
         Assert.Contains("AB00-0000-1234", text)
         Dim cpu As String = File.ReadLines("/proc/cpuinfo").First(Function(l) l.StartsWith("model name")).Split(":"c)(1)
         Assert.Contains(String.Join(" ", cpu.Split({" "c}, StringSplitOptions.RemoveEmptyEntries)), text)

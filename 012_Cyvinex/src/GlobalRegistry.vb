@@ -727,7 +727,7 @@ Public Class GlobalRegistry
 
                                 ImgInfo.RelativeXMLFileName = Replace(FileName, sBaseFolder, "", Compare:=CompareMethod.Text)
 
-                                Dim IndexInfo = iList.Where(Function(c) String.Equals(c.RelativeXMLFileName, ImgInfo.RelativeXMLFileName, StringComparison.OrdinalIgnoreCase)).FirstOrDefault
+                                Dim IndexInfo = iList.Where(Function(c) String.Equals(Replace(c.RelativeXMLFileName, "\", "/"), Replace(ImgInfo.RelativeXMLFileName, "\", "/"), StringComparison.OrdinalIgnoreCase)).FirstOrDefault
                                 If Not IndexInfo Is Nothing Then
                                     'すでにインデックス登録されている場合
                                     'インデックス情報を差し替える

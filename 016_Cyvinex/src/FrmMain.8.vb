@@ -123,6 +123,7 @@ Partial Public Class FrmMain
                                 If NFil.FileExt(SrcFN) Then
                                     Try
                                         Dim ras As Leadtools.RasterImage = codec.Load(SrcFN)
+                                        Directory.CreateDirectory(Path.GetDirectoryName(DstFN))
                                         ' 24 is the bits per pixel of the saved JPEG.
                                         codec.Save(ras, DstFN, RasterImageFormat.Jpeg, 24)
                                         Sy.Items.Add(Item)

@@ -3,13 +3,17 @@
  * GetShortPathName (NFil, parts 002 and 004) and GetPrivateProfileString /
  * WritePrivateProfileString (NIni in BaseSetting). Built by BaseSetting's project as
  * libkernel32.so beside every program, where Mono finds it for DllImport "kernel32.dll".
- * Strings arrive as UTF-8; INI files are read and written as text, lines ending in CRLF.
+ * Mono hands strings over as UTF-8 (CharSet Ansi and Auto alike); INI files are read and written
+ * as text in cp932 (Shift_JIS), the ANSI code page of Japanese Windows, lines ending in CRLF.
  */
+#define _GNU_SOURCE
 #include <stdio.h>
 #include <stdlib.h>
 #include <string.h>
 #include <strings.h>
 #include <ctype.h>
+#include <stdarg.h>
+#include <iconv.h>
 #include <sys/stat.h>
 
 /* Linux has no 8.3 names: an existing path is its own short form; 0 when it does not exist. */
@@ -24,7 +28,40 @@ int GetShortPathName(const char *lpszLongPath, char *lpszShortPath, int cchBuffe
     return len;
 }
 
-/* The whole file as an array of lines (without line ends); returns the count, -1 if unreadable. */
+/* s converted between code pages (iconv names) into a new string; a character that the other
+   code page lacks becomes '?', as on Windows. */
+static char *convert(const char *s, const char *to, const char *from)
+{
+    size_t inlen = strlen(s), outlen = 3 * inlen;
+    char *in = (char *)s, *out = malloc(outlen + 1), *o = out;
+    int utf8 = strcmp(from, "UTF-8") == 0;
+    iconv_t cd = iconv_open(to, from);
+    while (iconv(cd, &in, &inlen, &o, &outlen) == (size_t)-1 && inlen > 0) {
+        /* one '?' for the character: its byte, and its UTF-8 continuation bytes, are skipped */
+        *o++ = '?'; outlen--;
+        do { in++; inlen--; } while (inlen > 0 && utf8 && (*in & 0xC0) == 0x80);
+    }
+    iconv_close(cd);
+    *o = '\0';
+    return out;
+}
+
+/* Writes a formatted line to the file in cp932. */
+static void put(FILE *f, const char *format, ...)
+{
+    char *line, *text;
+    va_list ap;
+    va_start(ap, format);
+    if (vasprintf(&line, format, ap) >= 0) {
+        text = convert(line, "CP932", "UTF-8");
+        fputs(text, f);
+        free(text);
+        free(line);
+    }
+    va_end(ap);
+}
+
+/* The whole file as an array of lines (without line ends, in UTF-8); returns the count, -1 if unreadable. */
 static int read_lines(const char *file, char ***lines)
 {
     FILE *f = fopen(file, "rb");
@@ -35,7 +72,7 @@ static int read_lines(const char *file, char ***lines)
     while (fgets(buf, sizeof buf, f) != NULL) {
         buf[strcspn(buf, "\r\n")] = '\0';
         if (n == cap) *lines = realloc(*lines, (cap *= 2) * sizeof(char *));
-        (*lines)[n++] = strdup(buf);
+        (*lines)[n++] = convert(buf, "UTF-8", "CP932");
     }
     fclose(f);
     return n;
@@ -124,7 +161,7 @@ int WritePrivateProfileString(const char *lpAppName, const char *lpKeyName, cons
     for (i = 0; i < n; i++) {
         if (is_section(lines[i], name, sizeof name)) {
             /* a new key goes at the end of its section */
-            if (in && !done && lpKeyName != NULL && lpString != NULL) fprintf(f, "%s=%s\r\n", lpKeyName, lpString);
+            if (in && !done && lpKeyName != NULL && lpString != NULL) put(f, "%s=%s\r\n", lpKeyName, lpString);
             if (in) done = 1;
             in = strcasecmp(name, lpAppName) == 0;
             seen |= in;
@@ -132,15 +169,15 @@ int WritePrivateProfileString(const char *lpAppName, const char *lpKeyName, cons
         } else if (in && lpKeyName == NULL) {
             continue;
         } else if (in && is_key(lines[i], lpKeyName, &v)) {
-            if (lpString != NULL && !done) fprintf(f, "%s=%s\r\n", lpKeyName, lpString);
+            if (lpString != NULL && !done) put(f, "%s=%s\r\n", lpKeyName, lpString);
             done = 1;
             continue;
         }
-        fprintf(f, "%s\r\n", lines[i]);
+        put(f, "%s\r\n", lines[i]);
     }
     if (lpKeyName != NULL && lpString != NULL && !done) {
-        if (!seen) fprintf(f, "[%s]\r\n", lpAppName);
-        fprintf(f, "%s=%s\r\n", lpKeyName, lpString);
+        if (!seen) put(f, "[%s]\r\n", lpAppName);
+        put(f, "%s=%s\r\n", lpKeyName, lpString);
     }
     free_lines(lines, n);
     return fclose(f) == 0;

@@ -61,6 +61,9 @@ Public Class GlobalRegistryTests
             Registry.LocalMachine.CreateSubKey("Software\Cyvinex\DE").SetValue("PICTURE_INDEX_FLG", 1)
             Dim gr As New GlobalRegistry(False, True)
             Dim FileName As String = Path.Combine(base.Folder, "7", "DE", "a.xml")
+            ' The entry as a Windows data folder's PL.xml has it, with "\".
+            Dim Windows As New List(Of ImageInfomation) From {New ImageInfomation With {.KNo = "7", .RelativeXMLFileName = "7\DE\a.xml"}}
+            Assert.True(GlobalRegistry.NXmlClass.SaveXmlClass(Path.Combine(base.Folder, "7", "PL.xml"), Windows, GetType(List(Of ImageInfomation))))
             For Each Biko As String In {"first", "second"}
                 Dim II As New ImageInfomation With {.KNo = "7", .Biko = Biko}
                 Assert.True(GlobalRegistry.NXmlClass.SaveXmlClass(FileName, II, GetType(ImageInfomation), False, gr))

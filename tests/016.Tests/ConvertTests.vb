@@ -18,7 +18,6 @@ Public Class ConvertTests
 
     Public Sub New()
         OldData.Make(Old)
-        Directory.CreateDirectory(Path.Combine(Base.Folder, "Master", "Syorei"))
         Using k As RegistryKey = Registry.LocalMachine.CreateSubKey("Software\Cyvinex\DE")
             ' MDB.exe, the old system's program that each job runs first, is the stand-in beside the tests.
             k.SetValue("InstallDir", AppDomain.CurrentDomain.BaseDirectory)

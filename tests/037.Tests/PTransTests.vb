@@ -85,6 +85,7 @@ Public Class PTransTests
         Assert.Equal(New String("0"c, 20) & New String("1"c, 20) & New String("2"c, 10), Ini.GetIniString("PLAQUE", "SHISHIKI"))
         Assert.Equal(New String("3"c, 50), Ini.GetIniString("PLAQUE", "P3"))
         Assert.Equal({"1", "09:30", "00:00", "歯科 医師"}, {Ini.GetIniString("PLAQUE", "SOKUTEIHO"), Ini.GetIniString("PLAQUE", "S_TIME"), Ini.GetIniString("PLAQUE", "E_TIME"), Ini.GetIniString("PLAQUE", "DR_NAME")})
+        Assert.Contains("DR_NAME=歯科 医師" & vbCrLf, File.ReadAllText(Path.Combine(Install, "PTrans.ini"), Text.Encoding.GetEncoding(932)))
     End Sub
 
     <Fact>

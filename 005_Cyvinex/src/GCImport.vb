@@ -114,7 +114,9 @@ Public Class GCImport
             Return False
         End If
 
-
+        If Not Directory.Exists(Path.Combine(DirectoryPath, "Import")) Then
+            Directory.CreateDirectory(Path.Combine(DirectoryPath, "Import"))
+        End If
         For i As Integer = 0 To ImgCount - 1
             Try
                 '画像情報を取得する

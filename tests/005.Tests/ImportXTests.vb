@@ -38,6 +38,15 @@ Public Class ImportXTests
             Assert.Equal(ImageTypeEnum.Dental, dental.ImageType)
             Assert.Empty(Enumerable.Range(0, 91).Where(Function(i) dental.D(i) = "1"))
 
+            ' A chart starts with no Import folder; the import makes it.
+            Directory.CreateDirectory(Path.Combine(xray, "13"))
+            Directory.CreateDirectory(Path.Combine(base.Folder, "13"))
+            SavePicture(Path.Combine(xray, "13", "20240305_2_46.bmp"), Imaging.ImageFormat.Bmp)
+            gc.KNo = gr.GetPatientNo("13")
+            Assert.True(gc.Import())
+            Assert.Equal("", gc.LastError)
+            Assert.Equal({"00046.jpg", "00046.xml"}, Directory.GetFiles(Path.Combine(base.Folder, "13", "Import")).Select(Function(p) Path.GetFileName(p)).OrderBy(Function(p) p))
+
             gc.KNo = "99"
             Assert.False(gc.Import())
             Assert.Equal("Romexisにカルテ番号99は登録されていません(ECODE=3)", gc.LastError)

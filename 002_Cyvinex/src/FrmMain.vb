@@ -172,14 +172,15 @@ Public Class FrmMain
     Private Sub CmdAll_Click(sender As System.Object, e As System.EventArgs) Handles CmdAll.Click
         Dim st As String, AddFlg As Boolean, KekkanIDFlg As Boolean, ExtFlg As Boolean
         Dim tmpExt() As String
-        ' Entries are lowercased but not trimmed. ".XML, .jpg" gives ".xml" and " .jpg", so ".jpg"
-        ' counts as missing and is appended again.
+        ' Entries are lowercased and trimmed, so ".XML, .jpg" gives ".xml" and ".jpg", and ".jpg"
+        ' counts as present.
         tmpExt = StrConv(tExtention.Text, VbStrConv.Lowercase).Split(",")
         KekkanIDFlg = False
         ExtFlg = False
         AddFlg = False
         Dim AllPicFlg As Boolean = False
         For Each st In tmpExt
+            st = st.Trim()
             '動画ファイル
             If st = ".avi" Then
                 AddFlg = True
@@ -240,6 +241,7 @@ Public Class FrmMain
         KekkanIDFlg = False
         ' Here KekkanIDFlg tracks ".avi", AddFlg ".jpg" and ExtFlg ".xml", unlike in CmdAll_Click.
         For Each st In tmpExt
+            st = st.Trim()
             '動画ファイル
             If st = ".avi" Then
                 KekkanIDFlg = True

@@ -57,9 +57,9 @@ Module ModMain
             SetLog(8)
             Environment.Exit(8)
         End If
-        ' Entries are compared with FileInfo.Extension as they are, so they need the leading dot,
-        ' the same letter case and no spaces around the commas, e.g. ".jpg,.pdf".
-        extlist = extlst.Split(",")
+        ' Entries are trimmed and compared with FileInfo.Extension, so they need the leading dot
+        ' and the same letter case, e.g. ".jpg, .pdf".
+        extlist = Array.ConvertAll(extlst.Split(","), Function(x) x.Trim())
 
 
         'サムネフラグ取得

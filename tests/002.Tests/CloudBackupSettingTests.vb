@@ -116,6 +116,16 @@ Public Class CloudBackupSettingTests
     End Sub
 
     <Fact>
+    Public Sub ExtensionsAfterACommaAndSpaceAreNotAddedAgain()
+        Using base As New TestBase(), f As FrmMain = Behind()
+            f.Show()
+            f.tExtention.Text = ".xml, .csv, .jpg, .avi"
+            f.CmdAll.PerformClick()
+            Assert.Equal(".xml, .csv, .jpg, .avi", f.tExtention.Text)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ScheduleRegistersTheDailyTaskAndCanAskForAFullBackup()
         Using base As New TestBase()
             SetValues(Registry.LocalMachine, "InstallDir", Bin)

@@ -137,6 +137,16 @@ Public Class CloudBackupTests
     End Sub
 
     <Fact>
+    Public Sub ExtensionsListedWithASpaceAfterTheCommaAreTaken()
+        Using key As RegistryKey = Registry.LocalMachine.CreateSubKey("Software\Cyvinex\DE")
+            key.SetValue("CLOUD_BACKUP_EXT", ".xml, .jpg")
+        End Using
+        Assert.Equal(0, Run("12"))
+
+        Assert.Equal("one", Blob("data12", "IMG1.jpg"))
+    End Sub
+
+    <Fact>
     Public Sub MasterFilesDeletedHereArePurgedFromTheCloud()
         Assert.Equal(0, Run("12"))
         File.Delete(Path.Combine(Base.Folder, "Master", "sub", "b.xml"))

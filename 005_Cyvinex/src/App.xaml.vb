@@ -64,10 +64,10 @@ Class Application
                         If IO.Path.GetFileName(gaiji) = "EUDC.TTE" Then
                             Dim dir As String = IO.Path.GetDirectoryName(gaiji)
                             Dim filePath = System.IO.Path.Combine(dir, "#EUDC")
-                            filePath.Replace("\", "/")
+                            filePath = filePath.Replace("\", "/")
                             ' The family list falls back in order, so characters missing from
                             ' Meiryo come from the font file. Example: "C:\F\EUDC.TTE" gives
-                            ' "Meiryo,C:\F\#EUDC".
+                            ' "Meiryo,C:/F/#EUDC".
                             list.Add("Meiryo")
                             list.Add(filePath)
                             '外字フォルダの設定

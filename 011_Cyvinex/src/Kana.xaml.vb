@@ -68,7 +68,7 @@ Public Class Kana
                             ' Meiryo lacks.
                             If System.IO.Path.GetFileName(gaiji) = "EUDC.TTE" Then
                                 Dim f = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(gaiji), "#EUDC")
-                                f.Replace("\", "/")
+                                f = f.Replace("\", "/")
                                 pl.Add("Meiryo")
                                 pl2.Add("Meiryo")
                                 pl.Add(f)

@@ -84,12 +84,12 @@ Public Class WinKanjya
                     If GaijiPath <> "" Then
                         If System.IO.File.Exists(GaijiPath) Then
                             ' Only a file named EUDC.TTE is used. The family string becomes
-                            ' "Meiryo,<folder>\#EUDC", so characters Meiryo lacks fall back to the
+                            ' "Meiryo,<folder>/#EUDC", so characters Meiryo lacks fall back to the
                             ' EUDC family in that folder.
                             If Path.GetFileName(GaijiPath) = "EUDC.TTE" Then
                                 Dim EUDCPath = System.IO.Path.Combine(Path.GetDirectoryName(GaijiPath),
                             "#EUDC")
-                                EUDCPath.Replace("\", "/")
+                                EUDCPath = EUDCPath.Replace("\", "/")
                                 FontTheme.Add("Meiryo")
                                 FontTheme.Add(EUDCPath)
                                 Me.Resources("GlobalFont") = New FontFamily(String.Join(",",

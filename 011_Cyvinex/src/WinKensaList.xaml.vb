@@ -49,7 +49,7 @@ Public Class WinKensaList
                             If IO.Path.GetFileName(EU) = "EUDC.TTE" Then
 
                                 Dim gaijifolder As String = IO.Path.Combine(IO.Path.GetDirectoryName(EU), "#EUDC")
-                                gaijifolder.Replace("\", "/")
+                                gaijifolder = gaijifolder.Replace("\", "/")
                                 _fonts.Add("Meiryo")
                                 _fonts.Add(gaijifolder)
                                 Me.Resources("GlobalFont") = New FontFamily(String.Join(",", _fonts.ToArray))

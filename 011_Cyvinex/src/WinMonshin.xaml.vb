@@ -122,7 +122,7 @@ Public Class WinMonshin
                         If IO.File.Exists(regtext) Then
                             If IO.Path.GetFileName(regtext) = "EUDC.TTE" Then
                                 Dim regeudc As String = IO.Path.Combine(IO.Path.GetDirectoryName(regtext), "#EUDC")
-                                regeudc.Replace("\", "/")
+                                regeudc = regeudc.Replace("\", "/")
                                 sl.Add("Meiryo")
                                 sl.Add(regeudc)
                                 Me.Resources("GlobalFont") = New System.Windows.Media.FontFamily(String.Join(",", sl.ToArray))

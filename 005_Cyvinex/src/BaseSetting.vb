@@ -102,7 +102,7 @@ Public Class BaseSetting
             CommonSetting = New CommonSettingItem
             Status = False
         Else
-            Me.LoadCommonSetting()
+            If Not Me.LoadCommonSetting() Then Status = False
         End If
         ' Both branches leave CommonSetting set. These copies are taken only once, and
         ' SetPatientrool and SetXPatientrool change only CommonSetting.
@@ -118,10 +118,11 @@ Public Class BaseSetting
         If Me.BaseFolder = "" Then Return False
         Try
             Dim serializer As New Xml.Serialization.XmlSerializer(GetType(CommonSettingItem))
-            Dim fs As New System.IO.FileStream(System.IO.Path.Combine(Me.BaseFolder, "Common.xml"), System.IO.FileMode.Create)
-            serializer.Serialize(fs, CommonSetting)
-            fs.Close()
-            fs.Dispose()
+            Using fs As New System.IO.FileStream(System.IO.Path.Combine(Me.BaseFolder, "Common.xml"), System.IO.FileMode.Create)
+                serializer.Serialize(fs, CommonSetting)
+                fs.Close()
+                fs.Dispose()
+            End Using
             Return True
         Catch ex As Exception
             Return False

@@ -54,4 +54,12 @@ Public Class YViewTests
             Assert.Equal(TW, AG.GetTWData(250))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub AnUnreadableCommonXmlLeavesTheSettingsNotReady()
+        Common("<Xrool>eight</Xrool>")
+        Using AG As New BaseSetting(True)
+            Assert.False(AG.Status)
+        End Using
+    End Sub
 End Class

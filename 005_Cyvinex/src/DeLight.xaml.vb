@@ -215,8 +215,11 @@ Public Class DeLight
             End If
         End If
 
-        If MessageTask.Count > 0 Then
-            Dim M As MessageClass = MessageTask.Pop
+        Dim M As MessageClass = Nothing
+        SyncLock MessageTask
+            If MessageTask.Count > 0 Then M = MessageTask.Pop
+        End SyncLock
+        If M IsNot Nothing Then
             Dim w As New WinMessage
             w.tMessage.Text = M.Message
             w.ID = M.DontShowID
@@ -416,7 +419,7 @@ Public Class DeLight
                     MC.URL = ""
                     MC.DontShowBox = False
                     MC.NoSaveFlg = True
-                    MessageTask.Push(MC)
+                    PushMessage(MC)
                     Exit Sub
                 End If
 
@@ -440,7 +443,7 @@ Public Class DeLight
                     MC.Title = "データ量警告"
                     MC.URL = ""
                     MC.DontShowBox = False
-                    MessageTask.Push(MC)
+                    PushMessage(MC)
                 End If
             Catch ex As Exception
 
@@ -462,7 +465,7 @@ Public Class DeLight
             sb.Append(vbCrLf)
             sb.Append("起動するとこのメッセージは表示されなくなります。")
             MC.Message = sb.ToString()
-            MessageTask.Push(MC)
+            PushMessage(MC)
 
         End If
     End Sub
@@ -491,7 +494,7 @@ Public Class DeLight
             MC.URL = ""
             MC.DontShowBox = True
             MC.AutoBackUpErrorFlg = True
-            MessageTask.Push(MC)
+            PushMessage(MC)
         End If
     End Sub
 
@@ -531,7 +534,7 @@ Public Class DeLight
                 MC.URL = ""
                 MC.Message = Msg
                 MC.DontShowBox = False
-                MessageTask.Push(MC)
+                PushMessage(MC)
             End If
         End If
     End Sub
@@ -558,7 +561,7 @@ Public Class DeLight
                     MC.DontShowBox = False
                     MC.AutoBackUpErrorFlg = False
                     MC.AppEndFlg = True
-                    MessageTask.Push(MC)
+                    PushMessage(MC)
                 End If
             End If
         Next
@@ -617,7 +620,7 @@ Public Class DeLight
             MC.Title = "クラウドバックアップエラー"
             MC.DontShowBox = True
             MC.CloudBackUpErrorFlg = True
-            MessageTask.Push(MC)
+            PushMessage(MC)
         End If
     End Sub
 
@@ -638,7 +641,7 @@ Public Class DeLight
                         MC.Title = "お知らせ"
                         MC.URL = UC.MessageUrl & MessageID & ".html"
                         MC.DontShowBox = True
-                        MessageTask.Push(MC)
+                        PushMessage(MC)
                     End If
                 End If
                 client.Close()
@@ -764,7 +767,14 @@ Public Class DeLight
             Dim MC As New MessageClass
             MC.Message = "新しいアップデートを確認できませんでした" & vbCrLf & "インターネット接続を確認して下さい"
             MC.DontShowBox = False
+            PushMessage(MC)
         End If
+    End Sub
+
+    Private Sub PushMessage(ByVal MC As MessageClass)
+        SyncLock MessageTask
+            MessageTask.Push(MC)
+        End SyncLock
     End Sub
 
     Private Sub CheckWebUpdate()
@@ -863,6 +873,7 @@ Public Class DeLight
                         Catch ex As Exception
                             ZipCheck = False
                         End Try
+                        zip.Dispose()
                         If ZipCheck = True Then
                             Functions.SetRegData("INTERNET_UP_CHECK_ERROR", 0, Microsoft.Win32.RegistryValueKind.DWord)  '更新チェックエラーをクリア
                             Dim VL As List(Of VersionItem)
@@ -927,7 +938,7 @@ Public Class DeLight
                 M.Title = "バージョンアップ"
                 M.URL = ""
                 M.DontShowBox = False
-                MessageTask.Push(M)
+                PushMessage(M)
             End If
         Next
 

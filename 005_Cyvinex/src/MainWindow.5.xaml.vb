@@ -68,6 +68,8 @@ Partial Public Class MainWindow
             ElseIf (bp = LayoutPosition.MiddleCenter Or bp = LayoutPosition.MiddleLeft Or bp = LayoutPosition.MiddleRight) Then
                 rtn.Y = r.Y + ((r.H - (r.W / ImgW * ImgH)) / 2)
                 rtn.Height = (r.W / ImgW * ImgH)
+            Else
+                rtn.Height = (r.W / ImgW * ImgH)
             End If
         ElseIf (ImgW / ImgH < r.W / r.H) Then
             '画像のほうが縦長
@@ -79,6 +81,8 @@ Partial Public Class MainWindow
             ElseIf (bp = LayoutPosition.BottomRight Or bp = LayoutPosition.MiddleRight Or bp = LayoutPosition.TopRight) Then
                 rtn.Width = (r.H / ImgH * ImgW)
                 rtn.X = r.X + r.W - rtn.Width
+            Else
+                rtn.Width = (r.H / ImgH * ImgW)
             End If
 
         End If

@@ -42,19 +42,22 @@ Partial Public Class MainWindow
 
     ''' <summary>
     ''' Saves the shell's extra-large thumbnail as a JPEG in TempPictureFolder, e.g. report.pdf
-    ''' becomes report.jpg.
+    ''' becomes report.pdf.jpg.
     ''' </summary>
     Private Function SetTempFile(ByVal fn As String) As String
         Dim FI As New System.IO.FileInfo(fn)
 
         Try
             Dim BMP As System.Drawing.Bitmap
-            Dim SF As ShellFile = ShellFile.FromFilePath(FI.FullName)
-            BMP = SF.Thumbnail.ExtraLargeBitmap
+            Using SF As ShellFile = ShellFile.FromFilePath(FI.FullName)
+                BMP = SF.Thumbnail.ExtraLargeBitmap
+            End Using
             Dim Img As String = NFil.GetFullPath(TempPictureFolder, _
-                                                     Replace(FI.Name, FI.Extension, "") & ".jpg")
+                                                     FI.Name & ".jpg")
 
-            BMP.Save(Img, System.Drawing.Imaging.ImageFormat.Jpeg)
+            Using BMP
+                BMP.Save(Img, System.Drawing.Imaging.ImageFormat.Jpeg)
+            End Using
 
             Return Img
         Catch ex As Exception
@@ -143,6 +146,7 @@ Partial Public Class MainWindow
                         Exit For
                     End If
                 Catch ex2 As Exception
+                    MessageBox.Show(n.FullName & vbCrLf & ex2.Message)
                 End Try
             Next
 
@@ -286,7 +290,7 @@ Partial Public Class MainWindow
                 Return ""
             End If
 
-            Return CStr(DT("X線システム患者No"))
+            Return NGetSqlObject.SetString(DT("X線システム患者No"))
 
         End Using
     End Function

@@ -9,12 +9,17 @@ Imports Docnet.Core.Converters
 Imports Docnet.Core.Models
 
 Public Class ShellObject
+    Implements IDisposable
     Public ReadOnly Property Path As String
     Public ReadOnly Property Thumbnail As ShellThumbnail
 
     Protected Sub New(Path As String)
         Me.Path = Path
         Thumbnail = New ShellThumbnail(Path)
+    End Sub
+
+    ''' <summary>The stand-in holds no shell item to release.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
     End Sub
 End Class
 

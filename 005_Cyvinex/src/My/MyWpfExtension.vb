@@ -239,7 +239,11 @@ Namespace My
                         MyWindows.s_WindowBeingCreated = New Hashtable
                     End If
                     MyWindows.s_WindowBeingCreated.Add(GetType(T), Nothing)
-                    Return New T()
+                    Try
+                        Return New T()
+                    Finally
+                        MyWindows.s_WindowBeingCreated.Remove(GetType(T))
+                    End Try
                 Else
                     Return Instance
                 End If

@@ -1047,11 +1047,11 @@ Partial Public Class NImageList
         Dim myButtonItem As ImageListItem
 
 
-        ' Both the horizontal and the vertical movement must exceed the system drag distance
+        ' Either the horizontal or the vertical movement must exceed the system drag distance
         ' before a drag starts.
         If e.LeftButton = MouseButtonState.Pressed _
-        AndAlso Math.Abs(diff.X) > SystemParameters.MinimumHorizontalDragDistance _
-        AndAlso Math.Abs(diff.Y) > SystemParameters.MinimumVerticalDragDistance Then
+        AndAlso (Math.Abs(diff.X) > SystemParameters.MinimumHorizontalDragDistance _
+        OrElse Math.Abs(diff.Y) > SystemParameters.MinimumVerticalDragDistance) Then
 
             myButtonItem = myButton.Tag
             If myButtonItem.Selected = False Then

@@ -229,10 +229,10 @@ Public Class NImageList2
 
         Dim diff As Vector = startpoint - mpos
 
-        ' A drag starts only after the pointer passes the system threshold on both axes.
+        ' A drag starts only after the pointer passes the system threshold on either axis.
         If e.LeftButton = MouseButtonState.Pressed AndAlso _
-           Math.Abs(diff.X) > SystemParameters.MinimumHorizontalDragDistance AndAlso _
-           Math.Abs(diff.Y) > SystemParameters.MinimumVerticalDragDistance Then
+           (Math.Abs(diff.X) > SystemParameters.MinimumHorizontalDragDistance OrElse _
+           Math.Abs(diff.Y) > SystemParameters.MinimumVerticalDragDistance) Then
 
             Dim ILI As ImageListItem = Btn.Tag
 
@@ -280,6 +280,10 @@ Public Class NImageList2
                     NFil.FileDelete(Item.FileName)
                 Next
                 SelectedAll(False)
+                For i As Integer = 0 To Items.Count - 1
+                    Items(i).ID = i
+                Next
+                LastSelectedID = -1
             End If
 
         Else
@@ -413,7 +417,8 @@ Public Class NImageList2
     End Sub
 
     Public Sub Clear()
-        ' With Items empty, IDs start again from 0. LastSelectedID is not reset here.
+        ' With Items empty, IDs start again from 0. LastSelectedID is reset to no anchor.
+        LastSelectedID = -1
         IL.Children.Clear()
         Items.Clear()
         SelectedItems.Clear()

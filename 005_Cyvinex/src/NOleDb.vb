@@ -35,11 +35,14 @@ Public Class NOleDb
     End Sub
 
     ''' <summary>
-    ''' Only sets the flag, so CloseConnection must still be called to release the connection.
+    ''' Sets the flag and, when called from Dispose, closes the connection.
     ''' </summary>
     Private Sub Dispose(ByVal disposing As Boolean)
 
         If Not Me.disposed Then
+            If disposing Then
+                CloseConnection()
+            End If
             Me.disposed = True
         End If
 
@@ -188,7 +191,7 @@ Public Class NOleDb
             If TypeOf Retval Is DBNull Then
                 Return ""
             End If
-            If Retval = " " Then
+            If TypeOf Retval Is String AndAlso CStr(Retval) = " " Then
                 Return ""
             End If
             Return CType(Retval, String)

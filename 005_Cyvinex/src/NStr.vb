@@ -22,6 +22,7 @@ Public Class NStr
             WGyo = Replace(WGyo, "|", "｜")
             WGyo = Replace(WGyo, "<", "＜")
             WGyo = Replace(WGyo, ">", "＞")
+            WGyo = Replace(WGyo, """", ChrW(&HFF02))
 
             ReplaceFileName = WGyo
 
@@ -170,7 +171,7 @@ Public Class NStr
                 Wsize = Wsize + 1
             End While
 
-            Wsize = Wsize - 2
+            Wsize = Wsize - 1
             Buf = Mid(StrData, 1, Wsize)
         Else
             Buf = StrData
@@ -189,7 +190,7 @@ Public Class NStr
                 Wsize = Wsize + 1
             End While
 
-            Wsize = Wsize - 2
+            Wsize = Wsize - 1
             Buf = Mid(StrData, 1, Wsize)
         Else
             Buf = StrData
@@ -278,7 +279,7 @@ Public Class NStr
             End If
         Next
 
-        StrCutByCrlf = Mid(Str, 1, Buf)
+        StrCutByCrlf = Mid(Str, 1, Math.Max(Buf - 1, 0))
 
     End Function
 

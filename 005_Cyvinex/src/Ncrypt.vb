@@ -27,7 +27,7 @@ Public Class Ncrypt
             des.Key = ResizeBytesArray(keyStr, des.Key.Length)
             des.IV = ResizeBytesArray(keyStr, des.IV.Length)
             '出力ストリームを作成
-            Dim outStream As FileStream = New FileStream(OutputFileName, FileMode.Create, FileAccess.Write)
+            Using outStream As FileStream = New FileStream(OutputFileName, FileMode.Create, FileAccess.Write)
             'ICryptoTransformオブジェクト
             Dim encryptor As ICryptoTransform = des.CreateEncryptor()
             'CryptoStreamオブジェクトの作成
@@ -36,6 +36,7 @@ Public Class Ncrypt
             cs.Write(data, 0, data.Length)
             cs.Close()
             outStream.Close()
+            End Using
             If NFil.FileExt(OutputFileName) And DeleteFlg Then
                 File.Delete(InputFileName)
             End If
@@ -61,7 +62,7 @@ Public Class Ncrypt
             des.Key = ResizeBytesArray(keyStr, des.Key.Length)
             des.IV = ResizeBytesArray(keyStr, des.IV.Length)
             '入力ストリームを開く
-            Dim inStream As FileStream = New FileStream(CryptoFileName, FileMode.Open, FileAccess.Read)
+            Using inStream As FileStream = New FileStream(CryptoFileName, FileMode.Open, FileAccess.Read)
             'ICryptoTransformオブジェクト
             Dim decryptor As ICryptoTransform = des.CreateDecryptor()
             'CryptoStreamオブジェクトの作成
@@ -69,7 +70,7 @@ Public Class Ncrypt
             Dim data As Byte()
             Dim readSize As Integer
             '出力するファイルを開く
-            Dim outStream As FileStream = New FileStream(OutputFileName, FileMode.Create, FileAccess.Write)
+            Using outStream As FileStream = New FileStream(OutputFileName, FileMode.Create, FileAccess.Write)
             '複号化されたデータをすべて読み込み、書き込む
             Dim sr As StreamReader = New StreamReader(cs)
             data = New Byte(255) {}
@@ -84,8 +85,10 @@ Public Class Ncrypt
             '閉じる
             sr.Close()
             outStream.Close()
+            End Using
             cs.Close()
             inStream.Close()
+            End Using
             DecryptFile = True
         Catch ex As Exception
             DecryptFile = False

@@ -47,7 +47,7 @@ Public Class Ncrypt
             '追加
             des.IV = IV
             '暗号化されたファイルを書き込むためのFileStream作成
-            Dim outFs As New FileStream(OutputFileName, FileMode.Create, FileAccess.Write)
+            Using outFs As New FileStream(OutputFileName, FileMode.Create, FileAccess.Write)
             '対称暗号化オブジェクトの作成
             Dim encStream As ICryptoTransform = des.CreateEncryptor
             'CryptoStreamの作成
@@ -59,6 +59,7 @@ Public Class Ncrypt
             ' cs.Close must come first, because it writes the final padded block. An empty input
             ' still produces one 8-byte block.
             outFs.Close()
+            End Using
             ' The input is removed only after the output has been written and closed.
             If File.Exists(OutputFileName) And DeleteFlg Then
                 File.Delete(InputFileName)

@@ -60,9 +60,11 @@ Public Class WinConvert
                                System.IO.Path.GetFileNameWithoutExtension(i.FileName) & ").avi")
         '変換元
         fn2 = NFil.GetFullPath(System.IO.Path.GetDirectoryName(i.FileName), System.IO.Path.GetFileNameWithoutExtension(i.FileName) & ".avi")
-        ' If the source .avi is missing, the conversion never starts, so Complete never fires and
-        ' the window stays open.
-        If NFil.FileExt(fn2) = False Then Exit Sub
+        ' If the source .avi is missing, the conversion cannot start, so the window closes here.
+        If NFil.FileExt(fn2) = False Then
+            Me.Close()
+            Exit Sub
+        End If
         cvt.SourceFile = fn2
         cvt.TargetFile = fn1
         cvt.AllowedStreams = CType(2, Leadtools.Multimedia.StreamFormatType)

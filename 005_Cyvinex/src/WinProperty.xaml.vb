@@ -160,6 +160,7 @@ Public Class WinProperty
             ' This records the starting state so OK can tell whether the StdMovie master needs
             ' updating.
             OldStdVideo = ii.StdVideo
+            NewStdVideo = ii.StdVideo
 
             Me.Title = ii.ImageDate.ToString("yyyy/MM/dd") & "  " & ii.ID & "のプロパティ"
         Else
@@ -184,6 +185,7 @@ Public Class WinProperty
     ''' </summary>
     Private Shishiki(50) As Integer
     Private OldStdVideo As Boolean = False
+    Private NewStdVideo As Boolean = False
 
     Private Sub SetButton()
 
@@ -439,6 +441,7 @@ Public Class WinProperty
             ' The StdMovie master is written only when the flag changed while the dialog was open.
             ' Each toggle then adds or removes exactly one entry. If the file is missing or cannot
             ' be loaded, an empty list is used.
+            ii.StdVideo = NewStdVideo
             If OldStdVideo <> ii.StdVideo Then
                 Dim ff As List(Of StdMovie)
                 Dim sm As StdMovie
@@ -541,13 +544,13 @@ Public Class WinProperty
 
     Private Sub CmdVideo_Click(sender As Object, e As RoutedEventArgs) Handles CmdVideo.Click
 
-        ' Only ii.StdVideo changes here. Nothing is saved until OK is pressed, and Cancel discards
-        ' the change.
+        ' Only the selection changes here. ii.StdVideo is set and saved when OK is pressed, and
+        ' Cancel discards the change.
         If CmdVideo.Tag = "1" Then
-            ii.StdVideo = False
+            NewStdVideo = False
             CmdVideo.Tag = "0"
         Else
-            ii.StdVideo = True
+            NewStdVideo = True
             CmdVideo.Tag = "1"
         End If
 

@@ -520,6 +520,7 @@ Public Class WinSearch
             Select Case MessageBox.Show("検索結果が" & CStr(PictureList.Count) & "件です。表示に時間がかかったり、ハングアップする可能性があります。" & vbNewLine & "直接エクスポートしますか", "確認", MessageBoxButton.YesNoCancel, MessageBoxImage.Question)
                 Case MessageBoxResult.Yes
                     Using f As New System.Windows.Forms.FolderBrowserDialog
+                        Dim M As WinMater = Nothing
                         Try
                             ' The last chosen export folder is remembered in the registry and
                             ' preselected.
@@ -533,7 +534,7 @@ Public Class WinSearch
                                 ' The window is disabled while exporting so the result list cannot
                                 ' change mid-loop.
                                 Me.IsEnabled = False
-                                Dim M As New WinMater
+                                M = New WinMater
                                 M.PB.Maximum = PictureList.Count + 1
                                 M.Owner = Me
                                 M.Show()
@@ -548,6 +549,8 @@ Public Class WinSearch
                                 MessageBox.Show("エクスポートが完了しました")
                             End If
                         Catch ex As Exception
+                            If M IsNot Nothing Then M.Close()
+                            Me.IsEnabled = True
                             MessageBox.Show("エラーが発生し、処理を中止しました")
                         End Try
                         ' Every Yes path reaches this line, including a cancelled folder dialog,
@@ -620,6 +623,8 @@ Public Class WinSearch
                                             Exit For
                                         End If
                                     Next
+                                Else
+                                    AddF = False
                                 End If
                             End If
                         Else
@@ -763,6 +768,7 @@ Public Class WinSearch
     Private Sub CmdExport_Click(sender As Object, e As RoutedEventArgs) Handles CmdExport.Click
 
         Using f As New System.Windows.Forms.FolderBrowserDialog
+            Dim M As WinMater = Nothing
             Try
                 Dim strPath = CStr(Functions.GetRegData("LAST_EXPORT_FOLDER", ""))
                 If strPath <> "" Then
@@ -772,7 +778,7 @@ Public Class WinSearch
                     Functions.SetRegData("LAST_EXPORT_FOLDER", f.SelectedPath, Microsoft.Win32.RegistryValueKind.String)
                     Dim PE As New Functions.PictureExport(gr, BS, Nothing, f.SelectedPath)
                     Me.IsEnabled = False
-                    Dim M As New WinMater
+                    M = New WinMater
                     M.PB.Maximum = IL.Children.Count + 1
                     M.Owner = Me
                     M.Show()
@@ -792,6 +798,8 @@ Public Class WinSearch
                     Me.IsEnabled = True
                 End If
             Catch ex As Exception
+                If M IsNot Nothing Then M.Close()
+                Me.IsEnabled = True
                 MessageBox.Show("エラーが発生し、処理を中止しました")
             End Try
         End Using
@@ -799,6 +807,7 @@ Public Class WinSearch
 
     Private Sub CmdExportAll_Click(sender As Object, e As RoutedEventArgs) Handles CmdExportAll.Click
         Using f As New System.Windows.Forms.FolderBrowserDialog
+            Dim M As WinMater = Nothing
             Try
                 Dim strPath = CStr(Functions.GetRegData("LAST_EXPORT_FOLDER", ""))
                 If strPath <> "" Then
@@ -808,7 +817,7 @@ Public Class WinSearch
                     Functions.SetRegData("LAST_EXPORT_FOLDER", f.SelectedPath, Microsoft.Win32.RegistryValueKind.String)
                     Dim PE As New Functions.PictureExport(gr, BS, Nothing, f.SelectedPath)
                     Me.IsEnabled = False
-                    Dim M As New WinMater
+                    M = New WinMater
                     M.PB.Maximum = IL.Children.Count + 1
                     M.Owner = Me
                     M.Show()
@@ -827,6 +836,8 @@ Public Class WinSearch
                     MessageBox.Show("エクスポートが完了しました")
                 End If
             Catch ex As Exception
+                If M IsNot Nothing Then M.Close()
+                Me.IsEnabled = True
                 MessageBox.Show("エラーが発生し、処理を中止しました")
             End Try
         End Using

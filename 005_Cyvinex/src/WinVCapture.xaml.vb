@@ -136,8 +136,8 @@ Partial Public Class WinVCapture
         Dim CFM As New WinCameraSetting
         CFM.MWindow = Me
         CFM.CC = CC
-        CFM.ShowDialog()
         CFM.Owner = Me
+        CFM.ShowDialog()
         SetCamera(Device)
     End Sub
 
@@ -277,10 +277,12 @@ Partial Public Class WinVCapture
                     pb.Y = PicImg.Height * 0.92
                     can.Graphics.FillRectangle(System.Drawing.Brushes.White, pb)
                 Next
+                Fpen.Dispose()
             End Using
             ' Overwrites the still just saved by SaveStillBitmap, so the cover file, its
             ' thumbnails and the list tile all show the marks.
             Codec.Save(PicImg, StillName, RasterImageFormat.Jpeg, 24)
+            PicImg.Dispose()
 
             Dim I9 As New ImageInfomation
 
@@ -336,6 +338,7 @@ Partial Public Class WinVCapture
 
             CC.StopCapture()
             CC.StartCapture(CaptureMode.Still)
+            TAuto.IsEnabled = False
             Acs.Visibility = Visibility.Collapsed
 
             CmdRec.Tag = "録画"
@@ -352,6 +355,8 @@ Partial Public Class WinVCapture
             If Recording() = False Then
                 CC.StopCapture()
                 CC.StartCapture(CaptureMode.Still)
+                Acs.Visibility = Visibility.Collapsed
+                Exit Sub
             End If
             CmdCapture.IsEnabled = False
             CmdAutoRec.IsEnabled = False
@@ -381,6 +386,8 @@ Partial Public Class WinVCapture
             CmdCapture.IsEnabled = True
             ' The automatic path disabled CmdRec, so it is enabled again here.
             CmdRec.IsEnabled = True
+            CmdAutoRec.IsEnabled = True
+            CmdRec.Tag = "録画"
             CmdC1.IsEnabled = True
             CmdC2.IsEnabled = True
             CmdClose.IsEnabled = True
@@ -414,7 +421,11 @@ Partial Public Class WinVCapture
 
             If PCHost.Visibility = Visibility.Visible Then 'プレビュー
                 Try
-                    Codec.Save(RasterImageConverter.ConvertFromImage(PC.GetStillImage(-1), ConvertFromImageOptions.None), sName, RasterImageFormat.Jpeg, 24)
+                    Using Frame As System.Drawing.Image = PC.GetStillImage(-1)
+                        Using RImg As RasterImage = RasterImageConverter.ConvertFromImage(Frame, ConvertFromImageOptions.None)
+                            Codec.Save(RImg, sName, RasterImageFormat.Jpeg, 24)
+                        End Using
+                    End Using
                 Catch
                 End Try
                 ' Fallback: the still tap is switched and the position is set back to where it was
@@ -424,7 +435,11 @@ Partial Public Class WinVCapture
                     Try
                         PC.StillTap = PlayStillTap.HighNextSample
                         PC.CurrentTrackingPosition = RowP
-                        Codec.Save(RasterImageConverter.ConvertFromImage(PC.GetStillImage(-1), ConvertFromImageOptions.None), sName, RasterImageFormat.Jpeg, 24)
+                        Using Frame As System.Drawing.Image = PC.GetStillImage(-1)
+                            Using RImg As RasterImage = RasterImageConverter.ConvertFromImage(Frame, ConvertFromImageOptions.None)
+                                Codec.Save(RImg, sName, RasterImageFormat.Jpeg, 24)
+                            End Using
+                        End Using
                     Catch
                     End Try
                 End If
@@ -443,7 +458,11 @@ Partial Public Class WinVCapture
                 If PC.State = PlayState.Paused Then PC.Run()
             Else
                 Try
-                    Codec.Save(RasterImageConverter.ConvertFromImage(CC.GetStillImage(-1), ConvertFromImageOptions.None), sName, RasterImageFormat.Jpeg, 24)
+                    Using Frame As System.Drawing.Image = CC.GetStillImage(-1)
+                        Using RImg As RasterImage = RasterImageConverter.ConvertFromImage(Frame, ConvertFromImageOptions.None)
+                            Codec.Save(RImg, sName, RasterImageFormat.Jpeg, 24)
+                        End Using
+                    End Using
                 Catch
                 End Try
                 ' Live fallback when the converted-frame save leaves no file.
@@ -538,6 +557,8 @@ Partial Public Class WinVCapture
             If Recording() = False Then
                 CC.StopCapture()
                 CC.StartCapture(CaptureMode.Still)
+                Acs.Visibility = Visibility.Collapsed
+                Exit Sub
             End If
 
             T5S.IsEnabled = True
@@ -655,6 +676,14 @@ Partial Public Class WinVCapture
             CC.StopCapture()
             CC.StartCapture(CaptureMode.Still)
             NowRecording = False
+            Acs.Visibility = Visibility.Collapsed
+            CmdRec.Tag = "録画"
+            CmdCapture.IsEnabled = True
+            CmdRec.IsEnabled = True
+            CmdAutoRec.IsEnabled = True
+            CmdC1.IsEnabled = True
+            CmdC2.IsEnabled = True
+            CmdClose.IsEnabled = True
         End If
 
         CCHost.Visibility = Visibility.Collapsed

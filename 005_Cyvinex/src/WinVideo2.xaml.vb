@@ -31,6 +31,8 @@ Public Class WinVideo2
     ''' Set only by DeleteClick. StdMovie.xml is rewritten on closing only when this is True.
     ''' </summary>
     Dim DFlg As Boolean = False
+    ' True while a player's position is being copied to its slider.
+    Dim PosFlg As Boolean = False
 
     Public Property gr() As GlobalRegistry
         Get
@@ -303,10 +305,10 @@ Public Class WinVideo2
 
         Dim diff As Vector = Me.startpoint - Currentpos
 
-        ' Both X and Y must exceed the minimum drag distance, so a purely horizontal or vertical
-        ' move does not start a drag. The drag data carries the Grid, not the VideoItem.
-        If e.LeftButton = MouseButtonState.Pressed AndAlso Math.Abs(diff.X) > SystemParameters.MinimumHorizontalDragDistance AndAlso _
-            Math.Abs(diff.Y) > SystemParameters.MinimumVerticalDragDistance Then
+        ' Either X or Y must exceed the minimum drag distance, so a purely horizontal or vertical
+        ' move also starts a drag. The drag data carries the Grid, not the VideoItem.
+        If e.LeftButton = MouseButtonState.Pressed AndAlso (Math.Abs(diff.X) > SystemParameters.MinimumHorizontalDragDistance OrElse _
+            Math.Abs(diff.Y) > SystemParameters.MinimumVerticalDragDistance) Then
 
             Dim v As VideoItem = CType(g.Tag, VideoItem)
 
@@ -538,7 +540,7 @@ Public Class WinVideo2
 
     ''' <summary>
     ''' The path played is the directory of jFile joined with II.SourceFile. If that file is not
-    ''' found, SourceFile keeps its previous value and Run replays the earlier video. PlayCount is
+    ''' found, the drop is ignored and the player is left as it was. PlayCount is
     ''' not set here; it keeps the value from Loaded or the loop button.
     ''' </summary>
     Private Sub HostGrid1_Drop(sender As Object, e As DragEventArgs) Handles HostGrid1.Drop
@@ -547,11 +549,11 @@ Public Class WinVideo2
             Dim tg As Grid = CType(e.Data.GetData("ImageItem"), Grid)
             Dim v As VideoItem = CType(tg.Tag, VideoItem)
 
-            Host1.Visibility = Windows.Visibility.Visible
             If NFil.FileExt(NFil.GetFullPath(System.IO.Path.GetDirectoryName(v.jFile), v.II.SourceFile)) Then
+                Host1.Visibility = Windows.Visibility.Visible
                 PC1.SourceFile = NFil.GetFullPath(System.IO.Path.GetDirectoryName(v.jFile), v.II.SourceFile)
+                PC1.Run()
             End If
-            PC1.Run()
 
         End If
 
@@ -563,10 +565,9 @@ Public Class WinVideo2
             Dim tg As Grid = CType(e.Data.GetData("ImageItem"), Grid)
             Dim v As VideoItem = CType(tg.Tag, VideoItem)
 
+            If NFil.FileExt(NFil.GetFullPath(System.IO.Path.GetDirectoryName(v.jFile), v.II.SourceFile)) = False Then Exit Sub
             Host2.Visibility = Windows.Visibility.Visible
-            If NFil.FileExt(NFil.GetFullPath(System.IO.Path.GetDirectoryName(v.jFile), v.II.SourceFile)) Then
-                PC2.SourceFile = NFil.GetFullPath(System.IO.Path.GetDirectoryName(v.jFile), v.II.SourceFile)
-            End If
+            PC2.SourceFile = NFil.GetFullPath(System.IO.Path.GetDirectoryName(v.jFile), v.II.SourceFile)
             ' The loop setting is applied again from the button's Tag before every run on this
             ' side.
             If CmdLoop2.Tag = "1" Then
@@ -581,15 +582,25 @@ Public Class WinVideo2
     End Sub
 
     ''' <summary>
-    ''' Setting the slider also raises Sli1_ValueChanged, which writes the same position back to the
-    ''' player while it is running. The Slider keeps Value within its 0 to 10000 range.
+    ''' Setting the slider also raises Sli1_ValueChanged, which does not write this position back to
+    ''' the player. The Slider keeps Value within its 0 to 10000 range.
     ''' </summary>
     Private Sub PC1_TrackingPositionChanged(sender As Object, e As Leadtools.Multimedia.TrackingPositionChangedEventArgs) Handles PC1.TrackingPositionChanged
-        Sli1.Value = e.position
+        PosFlg = True
+        Try
+            Sli1.Value = e.position
+        Finally
+            PosFlg = False
+        End Try
     End Sub
 
     Private Sub PC2_TrackingPositionChanged(sender As Object, e As Leadtools.Multimedia.TrackingPositionChangedEventArgs) Handles PC2.TrackingPositionChanged
-        Sli2.Value = e.position
+        PosFlg = True
+        Try
+            Sli2.Value = e.position
+        Finally
+            PosFlg = False
+        End Try
     End Sub
 
     ''' <summary>
@@ -598,7 +609,7 @@ Public Class WinVideo2
     ''' </summary>
     Private Sub Sli1_ValueChanged(sender As Object, e As RoutedPropertyChangedEventArgs(Of Double)) Handles Sli1.ValueChanged
 
-        If PC1.State = Leadtools.Multimedia.PlayState.Running Then
+        If Not PosFlg AndAlso PC1.State = Leadtools.Multimedia.PlayState.Running Then
             PC1.CurrentTrackingPosition = CInt(Sli1.Value)
         End If
 
@@ -606,7 +617,7 @@ Public Class WinVideo2
 
     Private Sub Sli2_ValueChanged(sender As Object, e As RoutedPropertyChangedEventArgs(Of Double)) Handles Sli2.ValueChanged
 
-        If PC2.State = Leadtools.Multimedia.PlayState.Running Then
+        If Not PosFlg AndAlso PC2.State = Leadtools.Multimedia.PlayState.Running Then
             PC2.CurrentTrackingPosition = CInt(Sli2.Value)
         End If
 

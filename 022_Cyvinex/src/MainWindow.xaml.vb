@@ -226,9 +226,9 @@ Partial Public Class MainWindow
         Dim diff As Vector = startpoint - mousePos
         Dim G1 As Grid = sender
         If e.LeftButton = MouseButtonState.Pressed Then
-            ' The drag starts only when the mouse has passed the system threshold on both axes,
+            ' The drag starts once the mouse has passed the system threshold on either axis,
             ' measured from the window point stored on mouse down.
-            If (Math.Abs(diff.X) > SystemParameters.MinimumHorizontalDragDistance) And
+            If (Math.Abs(diff.X) > SystemParameters.MinimumHorizontalDragDistance) Or
             (Math.Abs(diff.Y) > SystemParameters.MinimumVerticalDragDistance) Then
                 Dim dragData As ThumItemClass = G1.Tag
 

@@ -195,6 +195,9 @@ Public Class WinCameraSetting
             SetSubType()
             If CmbSubType.Items.Count = 0 Then
                 SetSize()
+                If CC.VideoCaptureSizes.Count > 0 Then
+                    CmbSize.SelectedIndex = CC.VideoCaptureSizes.Selection
+                End If
             Else
                 CmbSubType.SelectedIndex = CC.VideoCaptureSubTypes.Selection
             End If

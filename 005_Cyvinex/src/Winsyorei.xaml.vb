@@ -122,14 +122,17 @@ Public Class WinSyorei
             MessageBox.Show("削除するデータがありません")
             Exit Sub
         End If
+        Dim idx As Integer = ml.Items.IndexOf(NowSI)
         ml.Items.Remove(NowSI)
-        NFil.FileDelete(NFil.GetFullPath(gr.GetBaseFolder, "Master\Syorei\" & NowSI.ID & ".jpg"), True)
         If GlobalRegistry.NXmlClass.SaveXmlClass(NFil.GetFullPath(gr.GetBaseFolder, "Master\Syorei.xml"), _
                                                  ml, GetType(Syorei), False) Then
+            NFil.FileDelete(NFil.GetFullPath(gr.GetBaseFolder, "Master\Syorei\" & NowSI.ID & ".jpg"), True)
             MessageBox.Show("削除しました")
             gr.SetLog("Syorei", "", "", NowSI.Meisyo & "を削除しました")
+            NowSI = Nothing
             MakeList()
         Else
+            If idx >= 0 Then ml.Items.Insert(idx, NowSI)
             MessageBox.Show("削除に失敗しました")
         End If
     End Sub

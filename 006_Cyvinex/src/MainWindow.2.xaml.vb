@@ -72,7 +72,8 @@ Partial Public Class MainWindow
             MakeSaveCollection()
             '1）ISFファイル生成処理
 
-            Dim TmpFn As String = Path.GetTempFileName & ".isf"
+            Dim TmpBase As String = Path.GetTempFileName
+            Dim TmpFn As String = TmpBase & ".isf"
             ' Strokes go to a temporary file first; the chart file is written only by the copy
             ' below. If that copy fails, the method returns before the XML is written or any
             ' queued file is removed.
@@ -97,6 +98,13 @@ Partial Public Class MainWindow
                 End If
                 rt = False
                 Return rt
+            Finally
+                Try
+                    File.Delete(TmpFn)
+                    File.Delete(TmpBase)
+                Catch ex As Exception
+
+                End Try
             End Try
 
             'xmlシリアライズ

@@ -130,7 +130,7 @@ Partial Public Class MainWindow
                         For Each o As UIElement In p
                             If TypeOf o Is ContentControl
                                 Dim cc As ContentControl = CType(o, ContentControl)
-                                If Functions.GetDynamicFileName(CType(CType(cc.Content, Image).Tag, KNImageTagItem).FileName, gr.GetPatientFolder(KI.KaruteNo)) = k
+                                If Functions.GetDynamicFileName(CType(CType(cc.Content, Image).Tag, KNImageTagItem).FileName, gr.GetPatientFolder(KI.KaruteNo)).ToLower = k
                                     picfe = cc
                                 End If
                             End If
@@ -149,11 +149,14 @@ Partial Public Class MainWindow
                     For Each ing As Object In IC.InkC.Children
                         If TypeOf ing Is ContentControl
                             Dim c As ContentControl = CType(ing, ContentControl)
-                            If Functions.GetDynamicFileName(CType(CType(c.Content, Image).Tag, KNImageTagItem).FileName, gr.GetPatientFolder(KI.KaruteNo)) = k
+                            If Functions.GetDynamicFileName(CType(CType(c.Content, Image).Tag, KNImageTagItem).FileName, gr.GetPatientFolder(KI.KaruteNo)).ToLower = k
                                 ' The copy that is already selected is skipped, so t comes from
                                 ' another copy of the same file.
                                 If picfe Is Nothing OrElse Not picfe Is c
                                     t = CInt(InkCanvas.GetTop(c))
+                                    Dim sel As New List(Of UIElement)
+                                    sel.Add(c)
+                                    IC.InkC.Select(sel)
                                     Exit For
                                 End If
                             End If
@@ -172,11 +175,18 @@ Partial Public Class MainWindow
                         End If
                     Next
                     Dim lt As IOrderedEnumerable(Of KNSearchTextItem) = texts.OrderBy(Function(c) c.y)
+                    Dim zz As KNSearchTextItem = Nothing
                     For Each z As KNSearchTextItem In lt
                         If z.y > t
-                            Exit Sub
+                            Exit For
                         End If
+                        zz = z
                     Next
+                    If zz Is Nothing
+                        IC.Scl.ScrollToTop()
+                    Else
+                        IC.Scl.ScrollToVerticalOffset(zz.y * IC.Scale)
+                    End If
                     ' Only the first entry holding the file is handled.
                     Exit Sub
                 End If

@@ -99,7 +99,7 @@ Partial Public Class MainWindow
 
         If Me.NowKni.ImageCollection Is Nothing = False Then
             For Each ki As KNImageItem In Me.NowKni.ImageCollection
-                ' Any exception while placing one image is swallowed. That item is left off the
+                ' Any exception while placing one image is written to the log. That item is left off the
                 ' page and the loop goes on.
                 Try
                     ' With a fixed-size page and a background image, only the first image item is
@@ -114,7 +114,7 @@ Partial Public Class MainWindow
                     ' shorter than two characters throws here.
                     If ki.Filename.Substring(0, 2) = "\\" OrElse ki.Filename.Substring(1, 1) = ":" Then
                         Dim fn As Integer = ki.Filename.ToLower.IndexOf("master")
-                        If fn > -1 Then
+                        If fn > -1 AndAlso ki.ii Is Nothing = False Then
                             ki.Filename = ki.Filename.Substring(fn, ki.Filename.Length - fn)
                             ki.ii.SchemaFlg = 1
                             ki.ii.ImageType = ImageTypeEnum.Other
@@ -148,7 +148,7 @@ Partial Public Class MainWindow
                     cc.DataContext = ki
 
                 Catch ex As Exception
-
+                    Me.WriteLog("IMAGE LOAD ERROR:" & ki.Filename & " " & ex.Message)
                 End Try
             Next
         End If

@@ -171,6 +171,8 @@ Partial Public Class MainWindow
         If Not CmdPicHyoji.IsChecked OrElse KI Is Nothing Then
             WriteLog("患者写真非表示")
             CmdPicHyoji.IsChecked = False
+            CmdPicHyoji1.IsChecked = False
+            MainGrid2.RowDefinitions(2).Height = New GridLength(0, GridUnitType.Pixel)
             MainGrid2.RowDefinitions(1).Height = New GridLength(0, GridUnitType.Pixel)
             Exit Sub
         Else
@@ -225,7 +227,7 @@ Partial Public Class MainWindow
 
         ' If no category is selected, the first one is selected and loaded so the schema list is
         ' not empty.
-        If Not CmdS1.IsChecked AndAlso Not CmdS2.IsChecked AndAlso Not CmdS3.IsChecked AndAlso Not CmdS4.IsChecked AndAlso Not CmdS5.IsChecked AndAlso Not CmdS6.IsChecked Then
+        If Not CmdS1.IsChecked AndAlso Not CmdS2.IsChecked AndAlso Not CmdS3.IsChecked AndAlso Not CmdS4.IsChecked AndAlso Not CmdS5.IsChecked AndAlso Not CmdS6.IsChecked AndAlso Not CmdS7.IsChecked Then
             CmdS1.IsChecked = True
             CmdS_Click(CmdS1, Nothing)
         End If

@@ -400,7 +400,7 @@ Partial Public Class NImageList
         ' Shows only the newest Kokeizokusho image dated on or before Kijyunbi, then every other
         ' image dated exactly Kijyunbi, ordered by type. Visibility flags are left unchanged.
         Me.IL.Children.Clear()
-        Me.SelectedItems.Clear()
+        Me.SelectedAll(False)
         Me.DisplayedItems.Clear()
         Me.LastSelectedID = -1
         Me.Offset = 0
@@ -542,7 +542,7 @@ Partial Public Class NImageList
     Public Sub SortByDate()
         ' Rebuilding clears SelectedItems and the Shift anchor (-1 means none).
         Me.IL.Children.Clear()
-        Me.SelectedItems.Clear()
+        Me.SelectedAll(False)
         Me.DisplayedItems.Clear()
         Me.LastSelectedID = -1
         Me.Offset = 0
@@ -569,7 +569,7 @@ Partial Public Class NImageList
     End Sub
     Public Sub SortByKind()
         Me.IL.Children.Clear()
-        Me.SelectedItems.Clear()
+        Me.SelectedAll(False)
         Me.DisplayedItems.Clear()
         Me.LastSelectedID = -1
         Me.Offset = 0
@@ -991,20 +991,24 @@ Partial Public Class NImageList
                     End If
 
                 Else
-                    If Me.LastSelectedID > item.ID Then
-                        maxID = Me.LastSelectedID
-                        minID = item.ID
+                    Dim anchor As Integer = Me.DisplayedItems.IndexOf(Items(Me.LastSelectedID))
+                    Dim clicked As Integer = Me.DisplayedItems.IndexOf(item)
+                    If anchor > clicked Then
+                        maxID = anchor
+                        minID = clicked
                     Else
-                        minID = Me.LastSelectedID
-                        maxID = item.ID
+                        minID = anchor
+                        maxID = clicked
                     End If
 
-                    ' Range selection uses IDs as indexes into Items, so it relies on each item's
-                    ' ID matching its position in Items. Items between the anchor and the click
-                    ' are added to the selection. Nothing is deselected, and the anchor does not
-                    ' move.
+                    ' The anchor is found by its ID as an index into Items, so it relies on each
+                    ' item's ID matching its position in Items. Shown items between the anchor and
+                    ' the click, in display order, are added to the selection. Nothing is
+                    ' deselected, and the anchor does not move.
                     For s = minID To maxID
-                        Items(s).Selected = True
+                        If Me.DisplayedItems(s).MainBorder.Visibility = System.Windows.Visibility.Visible Then
+                            Me.DisplayedItems(s).Selected = True
+                        End If
                     Next
                 End If
             Else

@@ -24,7 +24,11 @@ Public Class NImageList
                 Dim item As ImageListItem = Items(i)
                 If item.Image.Source IsNot Nothing Then
                     item.MainBorder.Width = _ItemHeight / CType(item.Image.Source, BitmapImage).PixelHeight * CType(item.Image.Source, BitmapImage).PixelWidth + 16
-                    item.MainBorder.Height = _ItemHeight + 35
+                    If item.TB2 IsNot Nothing Then
+                        item.MainBorder.Height = _ItemHeight + 40 + 25
+                    Else
+                        item.MainBorder.Height = _ItemHeight + 40
+                    End If
                 End If
             Next
         End Set
@@ -36,6 +40,7 @@ Public Class NImageList
             Return _ScrollMode
         End Get
         Set(value As Boolean)
+            _ScrollMode = value
             ' Either the panel takes manipulation or the ScrollViewer pans. They are never both
             ' on.
             If value Then
@@ -321,6 +326,11 @@ Public Class NImageList
     Public Sub Sort()
 
         IL.Children.Clear()
+        For Each item As ImageListItem In Items
+            If item.Selected Then
+                item.Selected = False
+            End If
+        Next
         SelectedItems.Clear()
         ' Sort rebuilds the panel and every list, so any earlier selection and the shift-click
         ' anchor are dropped here.
@@ -462,6 +472,7 @@ Public Class NImageList
         G.RowDefinitions.Add(R2)
         If BikoHyojiMode Then
             Tbb = New TextBlock
+            IT.TB2 = Tbb
             G.RowDefinitions.Add(R3)
 
 
@@ -737,18 +748,22 @@ Public Class NImageList
 
                 Else
                     Dim Sid, Eid As Integer
-                    If LastSelectedID > II.ID Then
-                        Eid = LastSelectedID
-                        Sid = II.ID
+                    Dim Aid As Integer = DisplayedItems.IndexOf(Items(LastSelectedID))
+                    Dim Cid As Integer = DisplayedItems.IndexOf(II)
+                    If Aid > Cid Then
+                        Eid = Aid
+                        Sid = Cid
                     Else
-                        Sid = LastSelectedID
-                        Eid = II.ID
+                        Sid = Aid
+                        Eid = Cid
                     End If
 
                     ' The range is inclusive and only adds to the selection. The anchor stays
                     ' where it was, so more shift-clicks extend from the same item.
                     For i As Integer = Sid To Eid
-                        Items(i).Selected = True
+                        If DisplayedItems(i).MainBorder.Visibility = Visibility.Visible Then
+                            DisplayedItems(i).Selected = True
+                        End If
                     Next
                 End If
 

@@ -591,10 +591,15 @@ Public Class WinShiretsu
         ' on X, keeps both sizes positive.
         If Y1 = 0 Then
             MessageBox.Show("作成領域に有効な歯番がありません")
+            Grp.Dispose()
+            Bit.Dispose()
+            FT.Dispose()
             Exit Sub
         End If
         ' The 1x1 bitmap above only served as a Graphics object for measuring. The real image is
         ' sized from the measurements.
+        Grp.Dispose()
+        Bit.Dispose()
         Bit = New System.Drawing.Bitmap(X, Y)
         Grp = System.Drawing.Graphics.FromImage(Bit)
         Grp.FillRectangle(System.Drawing.Brushes.White, 0, 0, X, Y)
@@ -637,25 +642,31 @@ Public Class WinShiretsu
             Grp.DrawLine(Pn, 0, 0, X, 0)
             Grp.DrawLine(Pn, X1 + 1, 0, X1 + 1, Y)
         End If
-        Dim DirName = System.IO.Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "shishiki")
-        If System.IO.Directory.Exists(DirName) = False Then
-            Try
-                System.IO.Directory.CreateDirectory(DirName)
-            Catch ex As Exception
-
-            End Try
-        End If
-        ' File names are unique only to the second. A second OK within the same second writes to
-        ' the same path.
-        Dim F = Now.ToString("yyyyMMddHHmmss")
-        FileName = System.IO.Path.Combine(DirName, F & ".png")
-        Bit.Save(FileName, System.Drawing.Imaging.ImageFormat.Png)
+        Try
+            Dim DirName = System.IO.Path.Combine(gr.GetPatientFolder(KI.KaruteNo), "shishiki")
+            If System.IO.Directory.Exists(DirName) = False Then
+                Try
+                    System.IO.Directory.CreateDirectory(DirName)
+                Catch ex As Exception
+                    MessageBox.Show(ex.Message, "確認")
+                    Exit Sub
+                End Try
+            End If
+            ' File names are unique only to the second. A second OK within the same second writes to
+            ' the same path.
+            Dim F = Now.ToString("yyyyMMddHHmmss")
+            FileName = System.IO.Path.Combine(DirName, F & ".png")
+            Bit.Save(FileName, System.Drawing.Imaging.ImageFormat.Png)
+        Finally
+            Grp.Dispose()
+            Bit.Dispose()
+            Pn.Dispose()
+            FT.Dispose()
+        End Try
         '文字列化する
         For i = 1 To 50
             Me.Shishiki += SB(i).ToString
         Next
-        Grp.Dispose()
-        Bit.Dispose()
         ' Only the text style is remembered. The jaw area always starts at whole jaw, and the font
         ' size is not stored here.
         gr.regkey2.SetValue("KarteNoteShishikiMode", StringMode, Microsoft.Win32.RegistryValueKind.DWord)

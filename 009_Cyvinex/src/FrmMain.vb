@@ -498,10 +498,12 @@ Public Class FrmMain
                         g.Graphics.FillRectangle(Brushes.White, r)
 
                     Next
+                    p.Dispose()
                 End Using
             End If
 
             Codec.Save(im, filename, Leadtools.RasterImageFormat.Jpeg, 24)
+            im.Dispose()
             Dim ImgInfo As New ImageInfomation
             ImgInfo.ExeID = ExeIDEnum.Video
             ImgInfo.ID = vfilename
@@ -532,7 +534,9 @@ Public Class FrmMain
             ' With CAMERA_LOCAL_CASHE the clip goes to a temp file and is copied to targetFile
             ' when recording stops.
             If CasheFlg Then
-                tmpFile = System.IO.Path.GetTempFileName & ".mp4"
+                Dim tmpBase As String = System.IO.Path.GetTempFileName
+                tmpFile = tmpBase & ".mp4"
+                System.IO.File.Delete(tmpBase)
                 targetFile = vFileName2
                 If DebugMode Then
                     MessageBox.Show(tmpFile)
@@ -901,6 +905,10 @@ Public Class FrmMain
                 End If
             End If
             CC.StartCapture(CaptureMode.Preview)
+            CmdRec.Text = "録画"
+            CmdSetting.Visible = True
+            CmdC1.Visible = True
+            CmdClose.Visible = True
             NowRecording = False
         End If
         CC.Visible = False
@@ -935,6 +943,10 @@ Public Class FrmMain
         NFil.FileDelete(Item.Filename)
         NFil.FileDelete(Item.tFilename)
         NFil.FileDelete(Item.t5Filename)
+        If Item.vFilename <> "" Then
+            PC.Stop()
+            PC.ResetSource()
+        End If
         NFil.FileDelete(Item.vFilename)
         NFil.FileDelete(Item.xFilename)
         gr.SetLog("DeltalExplorer", KI.KaruteNo, KI.KanjyaMei, "(削除)" & Item.Filename, 0, Date.MinValue, "")

@@ -159,6 +159,14 @@ Public Class PlayCtrl
     End Sub
 
     ''' <summary>
+    ''' Closes the open file.
+    ''' </summary>
+    Public Sub ResetSource()
+        Source = ""
+        _State = PlayState.NotReady
+    End Sub
+
+    ''' <summary>
     ''' The frame shown at the tracking position, which runs from 0 to 10000 over the file's length
     ''' (read by Debian's ffprobe): Debian's ffmpeg decodes from a second before it and hands on the
     ''' last frame that has started by then. Throws when no file is open or no frame comes.

@@ -223,11 +223,11 @@ Public Class FrmSetting
     End Sub
 
     ''' <summary>
-    ''' Any exception returns DefaultValue. If the subkey does not exist, Nothing is returned
-    ''' instead.
+    ''' Any exception returns DefaultValue. If the subkey does not exist, DefaultValue is
+    ''' returned as well.
     ''' </summary>
     Private Function GetRegData(ByVal key As String, ByVal DefaultValue As Object) As Object
-        Dim ret As Object = Nothing
+        Dim ret As Object = DefaultValue
         Try
             Using hKey As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Cyvinex\DE\Temp")
                 If hKey IsNot Nothing Then

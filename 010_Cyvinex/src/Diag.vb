@@ -29,7 +29,9 @@ Public Class Diag
   End Sub
   
   Public Function GetHaImage(ByVal sNo As Integer) As RasterImage
-    Return RasterImageConverter.ConvertFromImage(CType(My.Resources.ResourceManager.GetObject("k" & sNo.ToString), Bitmap), ConvertFromImageOptions.None)
+    Using bmp As Bitmap = CType(My.Resources.ResourceManager.GetObject("k" & sNo.ToString), Bitmap)
+      Return RasterImageConverter.ConvertFromImage(bmp, ConvertFromImageOptions.None)
+    End Using
   End Function
 
   Function Save(ByVal FileName As String) As Boolean
@@ -144,6 +146,7 @@ Public Class Diag
     End If
     RasterSupport.SetLicense(Path.Combine(iDir, "lead.lic"),
                             "YOUR_LEADTOOLS_DEVELOPER_KEY")
+    If Mi IsNot Nothing Then Mi.Dispose()
     Mi = New BateiImage(False)
   End Sub
 

@@ -268,13 +268,16 @@ Public Class KokuImage
     ''' label at 905. The width of the canvas is taken from fn1 only. Any exception returns False.
     ''' </summary>
     Public Function MakePocketSaveImage(fn1 As String, fn2 As String, fn3 As String) As Boolean
+        Dim RI1 As RasterImage = Nothing
+        Dim RI2 As RasterImage = Nothing
+        Dim RISave As RasterImage = Nothing
         Try
-            Dim RI1 As RasterImage = codec.Load(fn1)
-            Dim RI2 As RasterImage = codec.Load(fn2)
+            RI1 = codec.Load(fn1)
+            RI2 = codec.Load(fn2)
             If RI1 Is Nothing Or RI2 Is Nothing Then
                 Return False
             End If
-            Dim RISave As New RasterImage(RasterMemoryFlags.Conventional, RI1.ImageWidth, RI1.ImageHeight * 2 + 100, 24, RasterByteOrder.Bgr, RasterViewPerspective.TopLeft, Nothing, IntPtr.Zero, 0)
+            RISave = New RasterImage(RasterMemoryFlags.Conventional, RI1.ImageWidth, RI1.ImageHeight * 2 + 100, 24, RasterByteOrder.Bgr, RasterViewPerspective.TopLeft, Nothing, IntPtr.Zero, 0)
             Dim Fillcmmd As New Leadtools.ImageProcessing.FillCommand
             FillCmd.Color = New RasterColor(255, 255, 255)
             FillCmd.Run(RISave)
@@ -309,6 +312,9 @@ Public Class KokuImage
             codec.Save(RISave, fn3, RasterImageFormat.Jpeg, 24)
             RISave.Dispose()
         Catch ex As Exception
+            If RI1 IsNot Nothing Then RI1.Dispose()
+            If RI2 IsNot Nothing Then RI2.Dispose()
+            If RISave IsNot Nothing Then RISave.Dispose()
             Return False
         End Try
         Return True
@@ -1267,6 +1273,9 @@ Public Class KokuImage
             Next
 
         End Using
+        For i As Integer = 1 To 3
+            Pens(i).Dispose()
+        Next
         Return True
     End Function
 
@@ -1471,10 +1480,12 @@ Public Class KokuImage
                         If PoSpT <> "" Then
                             g1.DrawString(PoSpT, F, SpcBr, L(sNo) + W(sNo) / 2 - SpSz.Width / 2, T2)
                         End If
+                        F.Dispose()
                     End If
                 Next
             Next
 
+            BaseBr.Dispose()
         End Using
     End Sub
 
@@ -1756,6 +1767,7 @@ Public Class KokuImage
                     DFont = New Font("ＭＳ Ｐゴシック", FontSize)
                     Sz = g1.MeasureString(Str1, DFont)
                     If Sz.Width >= W(sNo) Then
+                        DFont.Dispose()
                         FontSize -= 1
                         Continue Do
                     End If
@@ -1769,6 +1781,7 @@ Public Class KokuImage
                     Top -= Sz.Height
                     g1.DrawString(Str1, DFont, Brushes.Black, L(sNo) + W(sNo) / 2 - Sz.Width / 2, Top)
                 End If
+                DFont.Dispose()
 
                 If XCnt = 4 Then
                     Exit For
@@ -1809,6 +1822,7 @@ Public Class KokuImage
                                 DFont = New Font("ＭＳ Ｐゴシック", FontSize)
                                 Sz = g1.MeasureString(Str1, DFont)
                                 If Sz.Width >= W(sNo) Then
+                                    DFont.Dispose()
                                     FontSize -= 1
                                     Continue Do
                                 End If
@@ -1822,6 +1836,7 @@ Public Class KokuImage
                                 Top -= Sz.Height
                                 g1.DrawString(Str1, DFont, Brushes.Black, L(sNo) + W(sNo) / 2 - Sz.Width / 2, Top)
                             End If
+                            DFont.Dispose()
 
                             ' XCnt is checked after drawing, so the fifth line (XCnt 4) is the
                             ' last one written.

@@ -816,6 +816,7 @@ Public Class Ope
                         img.SetPocket()
                         If img.SaveShiretsu(Filename) = False Then Return False
                     End If
+                    If pj.PMode = PocketModeEnum.Mode4 Then img.PocketMode = 1
                     img.Pocket = img.Pocket2
                     img.Syuketsu = img.Syuketsu2
                     If img.MakeShiretsuImages(KokuImage.MakeMode.Pocket) Then

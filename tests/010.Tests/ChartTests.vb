@@ -236,6 +236,15 @@ Public Class ChartTests
         Assert.Equal(0, Count(FileIn("alone.jpg"), Red))
         Assert.True(Count(FileIn("hikaku.jpg"), Red) > 50)
     End Sub
+
+    <Fact>
+    Public Sub FourSiteFurcationChartMarksBleedingOnTheWholeToothInItsSecondHalf()
+        BS.ColorInfo.PocketSyuketsu = "#00C000"
+        Assert.True(Ope.PocketFurcImage(gr, BS, NewPocket(PocketModeEnum.Mode4), KI, FileIn("4a.jpg"), FileIn("4b.jpg")))
+        Assert.True(Ope.PocketFurcImage(gr, BS, NewPocket(), KI, FileIn("6a.jpg"), FileIn("6b.jpg")))
+        ' Pocket mode 1 marks the whole tooth, where mode 3 marks only the bleeding site.
+        Assert.True(Count(FileIn("4b.jpg"), Color.FromArgb(0, 192, 0)) > Count(FileIn("6b.jpg"), Color.FromArgb(0, 192, 0)) * 3 \ 2)
+    End Sub
 #End Region
 
 #Region "Tooth condition, quotation"

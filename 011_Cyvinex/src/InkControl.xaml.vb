@@ -173,10 +173,10 @@ Public Class InkControl
         Set(value As Boolean)
             _RangeMode = value
             If value = True Then
-                Grd.IsManipulationEnabled = False
                 ' RangeMode and RangeLineMode call each other only with False, and the False
                 ' branches do not call back, so the pair cannot recurse.
                 RangeLineMode = False
+                Grd.IsManipulationEnabled = False
                 _RecMode = False
                 _EllMode = False
                 _MoveMode = False
@@ -203,8 +203,8 @@ Public Class InkControl
         Set(value As Boolean)
             _RangeLineMode = value
             If value = True Then
-                Grd.IsManipulationEnabled = False
                 RangeMode = False
+                Grd.IsManipulationEnabled = False
                 _RecMode = False
                 _EllMode = False
                 _MoveMode = False
@@ -342,7 +342,8 @@ Public Class InkControl
                 Dim data = bmp.LockBits(New System.Drawing.Rectangle(System.Drawing.Point.Empty, bmp.Size), System.Drawing.Imaging.ImageLockMode.[WriteOnly], System.Drawing.Imaging.PixelFormat.Format32bppPArgb)
                 ' Int32Rect.Empty copies the whole image into a buffer of the locked bitmap's
                 ' Height times Stride.
-                bmpi.CopyPixels(Int32Rect.Empty, data.Scan0, data.Height * data.Stride, data.Stride)
+                Dim conv As New FormatConvertedBitmap(bmpi, PixelFormats.Pbgra32, Nothing, 0)
+                conv.CopyPixels(Int32Rect.Empty, data.Scan0, data.Height * data.Stride, data.Stride)
                 bmp.UnlockBits(data)
                 Return bmp
             End If
@@ -391,7 +392,9 @@ Public Class InkControl
                     Dim enc As BitmapEncoder = New BmpBitmapEncoder()
                     enc.Frames.Add(BitmapFrame.Create(GetBitmapImage))
                     enc.Save(outStream)
-                    Return New System.Drawing.Bitmap(outStream)
+                    Using bmpTmp As New System.Drawing.Bitmap(outStream)
+                        Return New System.Drawing.Bitmap(bmpTmp)
+                    End Using
                 End Using
             End If
         End Get
@@ -991,6 +994,7 @@ Public Class InkControl
             Dim pngEnc2 As BitmapEncoder = New PngBitmapEncoder()
             pngEnc2.Frames.Add(BitmapFrame.Create(cropped))
             pngEnc2.Save(stm)
+            stm.Seek(0, SeekOrigin.Begin)
             Dim bmps As BitmapImage = New BitmapImage
             bmps.BeginInit()
             bmps.StreamSource = stm
@@ -1865,7 +1869,7 @@ Public Class InkControl
                 If Double.IsNaN(_FitScale) Then
                     SetScale()
                 End If
-                _Scale = _FitScale - 0.1
+                _Scale = Math.Max(_FitScale - 0.1, 0.1)
                 FitMode = False
             Else
                 If _Scale - 0.1 >= 0.1 Then

@@ -328,6 +328,7 @@ Public Class Kana
                     kX = (From c As KanaItem In Li Order By c.NoInt Select c).ToList
                 End If
             Else
+                Try
                 If RbKana.IsChecked = True Then
                     ' Text typed into the box becomes a Like pattern, so ?, *, # and [ act as
                     ' wildcards. The trailing * makes it a prefix match.
@@ -335,6 +336,10 @@ Public Class Kana
                 Else
                     kX = (From c As KanaItem In Li Where c.Kana Like Replace(tKarute.Text, "_", " ") & "*" Order By c.NoInt Select c).ToList
                 End If
+                Catch ex As ArgumentException
+                    ' An incomplete pattern matches nothing.
+                    kX = New List(Of KanaItem)()
+                End Try
             End If
 
             For Each c In kX
@@ -394,6 +399,8 @@ Public Class Kana
     Private Sub CmdClear_Click(sender As Object, e As RoutedEventArgs) Handles CmdClear.Click
         tKarute.Text = ""
         sp.Children.Clear()
+        SelectedNo = ""
+        tS.Text = ""
     End Sub
 
     Private Sub CmdAll_Click(sender As Object, e As RoutedEventArgs) Handles CmdAll.Click

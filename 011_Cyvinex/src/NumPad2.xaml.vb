@@ -31,7 +31,7 @@ Public Class WinNumPad2
             ' starts a new entry.
             If CalNew Then
                 CalNew = False
-                TempValue = Me.tValue.Text
+                If Me.tValue.Text = "" Then TempValue = 0 Else TempValue = Me.tValue.Text
                 Me.tValue.Text = "0"
             End If
             ' A lone "0" is replaced, so pressing 5 gives "5", not "05".
@@ -57,12 +57,12 @@ Public Class WinNumPad2
     End Sub
 
     Private Sub CmdEnter_Click(sender As Object, e As RoutedEventArgs) Handles CmdEnter.Click
-        Value = Me.tValue.Text
+        If Me.tValue.Text = "" Then Value = 0 Else Value = Me.tValue.Text
         Me.DialogResult = True
     End Sub
     Private Sub NumPad_KeyDown(sender As Object, e As Input.KeyEventArgs) Handles MyBase.KeyDown
         If e.Key = Input.Key.Enter Then
-            Value = Me.tValue.Text
+            If Me.tValue.Text = "" Then Value = 0 Else Value = Me.tValue.Text
             Me.DialogResult = True
         ElseIf e.Key = Input.Key.Delete Then
             Me.tValue.Text = ""

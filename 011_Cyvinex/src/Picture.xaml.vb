@@ -166,8 +166,11 @@ Public Class Picture
         If NFil.FileExt(xmlfile) = True Then
             ImageInfo = _
                 CType(GlobalRegistry.NXmlClass.LoadXmlClass(xmlfile, GetType(ImageInfomation)), ImageInfomation)
-            ImageInfo.XmlFile = xmlfile
         End If
+        If ImageInfo Is Nothing Then
+            ImageInfo = New ImageInfomation
+        End If
+        ImageInfo.XmlFile = xmlfile
 
         ' Images whose metadata marks them not visible are left out of the list.
         If ImageInfo.Visible = True Then

@@ -7,7 +7,7 @@ Public Class PictureSaveDialog
         No
         Cancel
     End Enum
-    Public Property Result As DialogResultEnum
+    Public Property Result As DialogResultEnum = DialogResultEnum.Cancel
     Sub New(ByVal Bmp As BitmapImage)
         InitializeComponent()
         Me.Img.Source = Bmp

@@ -331,6 +331,10 @@ Partial Public Class PrintLayout
                 Dim SI As Integer = Cmb.SelectedIndex
                 MakeList()
                 Cmb.SelectedIndex = SI
+                If SelectedItem IsNot Nothing AndAlso SelectedItem Is Btn.Item Then
+                    SelectedItem = Nothing
+                    Me.RaiseEvent(New Windows.RoutedEventArgs(PrintLayout.ItemChangedEvent))
+                End If
             End If
         Catch ex As Exception
             MessageBox.Show("削除に失敗しました")
@@ -347,11 +351,17 @@ Partial Public Class PrintLayout
             Dim MStr As String = InputBox("変更する名称を入力してください", "名前の変更", Btn.Txt)
             ' An empty entry, including Cancel, leaves the name unchanged.
             If MStr <> "" Then
+                Dim OldStr As String = Btn.Txt
                 Btn.Item.Meisyo = MStr
                 ' The setter raises PropertyChanged, so the thumbnail label updates without
                 ' rebuilding the list.
                 Btn.Txt = MStr
-                GlobalRegistry.NXmlClass.SaveXmlClass(Path.GetDirectoryName(Btn.Item.FileName).GetFullPath(Path.GetFileNameWithoutExtension(Btn.Item.FileName)) & ".xml", Btn.Item, ItemType, False, gr)
+                Dim R = GlobalRegistry.NXmlClass.SaveXmlClass(Path.GetDirectoryName(Btn.Item.FileName).GetFullPath(Path.GetFileNameWithoutExtension(Btn.Item.FileName)) & ".xml", Btn.Item, ItemType, False, gr)
+                If R = False Then
+                    Btn.Item.Meisyo = OldStr
+                    Btn.Txt = OldStr
+                    MessageBox.Show("名前の変更に失敗しました")
+                End If
             End If
 
         Catch ex As Exception

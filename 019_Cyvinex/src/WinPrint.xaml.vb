@@ -215,6 +215,7 @@ Public Class WinPrint
     End Function
 
     Private Sub Preview1()
+        If PrintProfile Is Nothing Then Exit Sub
         Dim bpath As String = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
         Dim ReportDir As String = "Tatsujin6\RC"
         ' The timestamp to the second names the preview file, so each refresh adds a new file in

@@ -112,10 +112,11 @@ Public Class TimePicker
 
     Private Sub CmdNow_Click(sender As Object, e As RoutedEventArgs) Handles CmdNow.Click
         ' "HH" is 24-hour and zero-padded, so 9:05 gives "09" and "05".
-        t1.DataContext = Now.ToString("HH").Substring(0, 1)
-        t2.DataContext = Now.ToString("HH").Substring(1, 1)
-        t3.DataContext = Now.ToString("mm").Substring(0, 1)
-        t4.DataContext = Now.ToString("mm").Substring(1, 1)
+        Dim n As DateTime = Now
+        t1.DataContext = n.ToString("HH").Substring(0, 1)
+        t2.DataContext = n.ToString("HH").Substring(1, 1)
+        t3.DataContext = n.ToString("mm").Substring(0, 1)
+        t4.DataContext = n.ToString("mm").Substring(1, 1)
     End Sub
 
     Private Sub CmdBS_Click(sender As Object, e As RoutedEventArgs) Handles CmdBS.Click

@@ -30,7 +30,7 @@ Partial Public Class NImageList
                 Dim item As ImageListItem = Items(ii)
                 If item.Image.Source IsNot Nothing Then
                     item.MainBorder.Width = ((_ItemHeight) / (CType(item.Image.Source, BitmapImage).PixelHeight)) * (CType(item.Image.Source, BitmapImage).PixelWidth) + 16
-                    item.MainBorder.Height = _ItemHeight + 35
+                    item.MainBorder.Height = _ItemHeight + 40
                 End If
             Next
         End Set
@@ -845,6 +845,7 @@ Partial Public Class NImageList
         Me.Items.Clear()
         Me.SelectedItems.Clear()
         Me.DisplayedItems.Clear()
+        Me.LastSelectedID = -1
         ' Lets ChangeThumbnail run again for the next load.
         _BigThumFlg = False
         Me.Offset = 0

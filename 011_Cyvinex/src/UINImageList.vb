@@ -179,7 +179,7 @@ Public Class UINImageList
                 With Items(I)
                     If .Image.Source IsNot Nothing Then
                         .MainBorder.Width = Me._ItemHeight / .BitmapImage.Height * .BitmapImage.Width + 16
-                        .MainBorder.Height = Me._ItemHeight + 35
+                        .MainBorder.Height = Me._ItemHeight + 40
                     End If
                 End With
             Next
@@ -527,6 +527,7 @@ Public Class UINImageList
         Me.IL.Children.Clear()
         Items.Clear()
         SelectedItems.Clear()
+        LastSelectedID = -1
         ' Allows ChangeThumbnail to run again for the next set of items.
         _BigThumFlg = False
     End Sub

@@ -66,7 +66,7 @@ Public Class WinAutoLayout
         _gr = gr
         _BS = BS
 
-        SetLayout(SelectedItem)
+        AddHandler Loaded, Sub() SetLayout(SelectedItem)
 
     End Sub
 
@@ -206,6 +206,7 @@ Public Class WinAutoLayout
                     txt.FontSize = PI.Win.W * 0.6
                 End If
                 ExpressList(i) = P.ExpressList(i)
+                ExpressCount = Math.Max(ExpressCount, P.ExpressList(i))
             End If
 
             '・−クリックオーダーエリアに追加

@@ -118,7 +118,7 @@ Public Class WinBikoSelect
                     If GaijiFile <> "" AndAlso File.Exists(GaijiFile) AndAlso Path.GetFileName(GaijiFile) = "EUDC.TTE" Then
 
                         Dim FontFolder As String = Path.Combine(Path.GetDirectoryName(GaijiFile), "#EUDC")
-                        FontFolder.Replace("\", "/")
+                        FontFolder = FontFolder.Replace("\", "/")
                         fontlist.Add(FontFolder)
                         fontlist.Add("Meiryo")
 

@@ -534,9 +534,9 @@ Public Class WinChart
                 C1.WPF.C1Chart.Extended.Export.SaveImage(C1C, stream, C1.WPF.C1Chart.Extended.ImageFormat.Jpeg)
 
             End Using
+            ' The save notice is shown only when the description was saved.
+            UI.ShowSave(Me.FindResource("BG"), Me.FindResource("BD"), Me, 500)
         End If
-        ' The save notice is shown whether or not the save succeeded.
-        UI.ShowSave(Me.FindResource("BG"), Me.FindResource("BD"), Me, 500)
     End Sub
 
     Private Sub CmbLang_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles CmbLang.SelectionChanged

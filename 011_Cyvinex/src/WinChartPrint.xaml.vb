@@ -109,13 +109,16 @@ Partial Public Class WinChartPrint
             ' An existing PDF of the same name is overwritten, and the preview is rendered from
             ' this copy.
             File.Copy(PdfV.FileName, newfile, True)
-            Dim PDF As New RasterRenderer("YOUR_BYTESCOUT_REGISTRATION_NAME", "YOUR_BYTESCOUT_REGISTRATION_KEY")
-            PDF.LoadDocumentFromFile(newfile)
-            PDF.Save(newimgfile, RasterImageFormat.JPEG, 0, -1, 500)
+            Using PDF As New RasterRenderer("YOUR_BYTESCOUT_REGISTRATION_NAME", "YOUR_BYTESCOUT_REGISTRATION_KEY")
+                PDF.LoadDocumentFromFile(newfile)
+                PDF.Save(newimgfile, RasterImageFormat.JPEG, 0, -1, 500)
+            End Using
         Catch ex As Exception
-
+            MessageBox.Show("保存できませんでした")
+            Me.IsEnabled = True
+            Exit Sub
         End Try
-        ' The XML record is written even when the copy or preview above failed.
+        ' The XML record is written only when the copy and preview above succeeded.
         GlobalRegistry.NXmlClass.SaveXmlClass(newxmlfile, Info, GetType(ImageInfomation), False, gr)
 
         'Wk201611↓
@@ -129,10 +132,11 @@ Partial Public Class WinChartPrint
                         Call NFil.FileCopy(newxmlfile, NFil.GetFullPath(dtaDir, Path.GetFileName(newxmlfile)), True)
                         Call NFil.FileCopy(newfile, NFil.GetFullPath(dtaDir, Path.GetFileName(newfile)), False)
                         Try
-                            Dim PDF As New RasterRenderer("YOUR_BYTESCOUT_REGISTRATION_NAME", "YOUR_BYTESCOUT_REGISTRATION_KEY")
-                            PDF.LoadDocumentFromFile(newfile)
-                            ' The portal preview passes 750 where the local preview passes 500.
-                            PDF.Save(NFil.GetFullPath(dtaDir, Path.GetFileName(newimgfile)), RasterImageFormat.JPEG, 0, -1, 750)
+                            Using PDF As New RasterRenderer("YOUR_BYTESCOUT_REGISTRATION_NAME", "YOUR_BYTESCOUT_REGISTRATION_KEY")
+                                PDF.LoadDocumentFromFile(newfile)
+                                ' The portal preview passes 750 where the local preview passes 500.
+                                PDF.Save(NFil.GetFullPath(dtaDir, Path.GetFileName(newimgfile)), RasterImageFormat.JPEG, 0, -1, 750)
+                            End Using
                         Catch ex As Exception
 
                         End Try

@@ -16,6 +16,7 @@ Public Enum RasterOutputFormat
 End Enum
 
 Public Class RasterRenderer
+    Implements IDisposable
     Private Data As Byte()
 
     ''' <summary>Name and key are the callers' licence line; the renderer needs none.</summary>
@@ -60,5 +61,10 @@ Public Class RasterRenderer
 
     Public Sub RenderPageToFile(Page As Integer, Format As RasterOutputFormat, FileName As String)
         Save(FileName, RasterImageFormat.JPEG, Page, -1, -1)
+    End Sub
+
+    ''' <summary>Lets go of the loaded document.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Data = Nothing
     End Sub
 End Class

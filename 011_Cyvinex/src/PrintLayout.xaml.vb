@@ -73,11 +73,7 @@ Partial Public Class PrintLayout
     ''' <remarks></remarks>
     Public Property ItemType As Type
 
-    ''' <summary>
-    ''' Built when the control is constructed, so it gets whatever gr and BS hold at that moment,
-    ''' not the values later passed to Initialize.
-    ''' </summary>
-    Dim UI As New UIHelper(gr, BS)
+    Dim UI As UIHelper
 
     Public Property BS As BaseSettingInfo
     Public Property gr As GlobalRegistry
@@ -117,6 +113,7 @@ Partial Public Class PrintLayout
     Public Sub Initialize(ByVal gr As GlobalRegistry, ByVal BS As BaseSettingInfo, ByVal ItemType As Type, ByVal FolderName As String, Optional ByVal DItem As String = "")
         Me.gr = gr
         Me.BS = BS
+        UI = New UIHelper(gr, BS)
         Me.ItemType = ItemType
         Me.LayoutFolder = FolderName
         Me.DefaultItem = DItem

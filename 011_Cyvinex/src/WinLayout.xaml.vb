@@ -7,7 +7,7 @@ Imports System.Windows.Media.Imaging
 Public Class WinLayout
 
     Public Property ItemType As Type
-    Dim UI As New UIHelper(gr, BS)
+    Dim UI As UIHelper
     Public Property BS As BaseSettingInfo
     Public Property gr As GlobalRegistry
     Public Property SelectedItem As Object
@@ -60,6 +60,7 @@ Public Class WinLayout
         ' InitializeComponent() 呼び出しの後で初期化を追加します。
         Me.gr = gr
         Me.BS = BS
+        UI = New UIHelper(gr, BS)
         Me.ItemType = ItemType
         Me.LayoutFolder = FolderName
         ' MakeList has to fill Cmb before the saved group is looked up. Setting SelectedIndex
@@ -259,11 +260,16 @@ Public Class WinLayout
             ' An empty answer, which is also what a cancelled InputBox returns, leaves the name
             ' unchanged.
             If NewValue <> "" Then
+                Dim OldMeisyo = B.Item.Meisyo
                 B.Item.Meisyo = NewValue
-                B.Txt = NewValue
                 ' Only the XML is rewritten. The .pdf, .docx and .jpg keep their file names,
                 ' because the display name is stored inside the XML.
-                GlobalRegistry.NXmlClass.SaveXmlClass(GetFullPath(Path.GetDirectoryName(B.Item.FileName), Path.GetFileNameWithoutExtension(B.Item.FileName)) & ".xml", B.Item, ItemType, False, gr)
+                If GlobalRegistry.NXmlClass.SaveXmlClass(GetFullPath(Path.GetDirectoryName(B.Item.FileName), Path.GetFileNameWithoutExtension(B.Item.FileName)) & ".xml", B.Item, ItemType, False, gr) = False Then
+                    B.Item.Meisyo = OldMeisyo
+                    MessageBox.Show("名前の変更に失敗しました")
+                Else
+                    B.Txt = NewValue
+                End If
             End If
 
         Catch ex As Exception

@@ -260,6 +260,8 @@ Public Class WinMM
         '그라데이션 색상 지정
         If X1 = 0 And C > 0 Then '명도가 검정일 경우
             MMGB.GradientStops(0).Color = Color.FromArgb(&HFF, C, C, C)
+        Else
+            MMGB.GradientStops(0).Color = Color.FromArgb(&HFF, 0, 0, 0)
         End If
 
         If X2 = 128 And (C > 0 Or B > 0) Then '명도가 밝일 경우
@@ -271,14 +273,20 @@ Public Class WinMM
                 C1 = 255
             End If
             MMGB.GradientStops(2).Color = Color.FromArgb(&HFF, C1, C1, C1)
+        Else
+            MMGB.GradientStops(2).Color = Color.FromArgb(&HFF, 255, 255, 255)
         End If
 
         If X1 > 0 Then
             MMGB.GradientStops(1).Offset = X1 / 128
+        Else
+            MMGB.GradientStops(1).Offset = 0
         End If
 
         If X2 < 128 Then
             MMGB.GradientStops(2).Offset = X2 / 128
+        Else
+            MMGB.GradientStops(2).Offset = 1
         End If
         Lin.X1 = X1
         Lin.X2 = X2

@@ -354,7 +354,7 @@ Public Class WinMonshin
         End If
 
         ' Compares the radio buttons, not T. If B.KansyokuKbn is not 1, 2 or 3 (0 on a new item),
-        ' no case matches, so this item never counts as a change.
+        ' T.KansyokuKbn is compared instead.
         Select Case B.KansyokuKbn
 
             Case 1
@@ -369,6 +369,11 @@ Public Class WinMonshin
 
             Case 3
                 If Me.RbKansyokuShinai.IsChecked = False Then
+                    Return True
+                End If
+
+            Case Else
+                If B.KansyokuKbn <> T.KansyokuKbn Then
                     Return True
                 End If
 

@@ -35,8 +35,8 @@ Public Class WinPrintDateSelect2
     Private Sub WinPrintDateSelect_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         ' Nothing for DateTime is DateTime.MinValue, so a first slot the caller left unset takes
         ' DefDate.
-        If SelectedDate(0) = Nothing Then
-            SelectedDate(0) = DefDate
+        If SelectedDate(0) = Nothing AndAlso DefDate <> Nothing Then
+            SetDef1()
         End If
     End Sub
 

@@ -349,8 +349,11 @@ Partial Public Class WinPrint
             ' The print printer is set only for the duration of the dialog. The default printer is
             ' restored afterwards.
             psi.SetTPPrinter()
-            PdfV.PrintWithDialog()
-            psi.SetDefPrinter()
+            Try
+                PdfV.PrintWithDialog()
+            Finally
+                psi.SetDefPrinter()
+            End Try
         End If
 
 

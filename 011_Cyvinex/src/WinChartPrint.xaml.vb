@@ -39,11 +39,14 @@ Partial Public Class WinChartPrint
         ' otherwise the click does nothing.
         If String.IsNullOrEmpty(PdfV.FileName) = False AndAlso NFil.FileExt(PdfV.FileName) = True Then
             Dim ps As New PrinterSetting()
-            ' SetTPPrinter runs before the dialog and SetDefPrinter after it returns, so keep
-            ' PrintWithDialog between the two calls.
+            ' SetTPPrinter runs before the dialog and SetDefPrinter after it returns or fails, so
+            ' keep PrintWithDialog between the two calls.
             ps.SetTPPrinter()
-            PdfV.PrintWithDialog()
-            ps.SetDefPrinter()
+            Try
+                PdfV.PrintWithDialog()
+            Finally
+                ps.SetDefPrinter()
+            End Try
         End If
     End Sub
     '-------------------------------------------------------------------------------

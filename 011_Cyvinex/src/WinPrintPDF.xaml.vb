@@ -19,10 +19,13 @@ Partial Public Class WinPrintPDF
     '-------------------------------------------------------------------------------
     Private Sub CmdPrint_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles CmdPrint.Click
         Dim ps As New PrinterSetting()
-        ' SetTPPrinter runs before the dialog and SetDefPrinter after it returns.
+        ' SetTPPrinter runs before the dialog and SetDefPrinter after it returns or fails.
         ps.SetTPPrinter()
-        PdfV.PrintWithDialog()
-        ps.SetDefPrinter()
+        Try
+            PdfV.PrintWithDialog()
+        Finally
+            ps.SetDefPrinter()
+        End Try
     End Sub
     '-------------------------------------------------------------------------------
     '   画面クローズ

@@ -28,8 +28,11 @@ Partial Public Class WinPrint
     Private Sub CmdPrint_Click(sender As Object, e As RoutedEventArgs) Handles CmdPrint.Click
         Dim ps As New PrinterSetting
         ps.SetTPPrinter()
-        PdfV.PrintWithDialog()
-        ps.SetDefPrinter()
+        Try
+            PdfV.PrintWithDialog()
+        Finally
+            ps.SetDefPrinter()
+        End Try
     End Sub
 
     Private Sub CmdClose_Click(sender As Object, e As RoutedEventArgs) Handles CmdClose.Click

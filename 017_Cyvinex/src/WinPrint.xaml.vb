@@ -44,8 +44,11 @@ Partial Public Class WinPrint
         If PdfV.FileName = "" Then Exit Sub
         Dim ps As New PrinterSetting
         ps.SetTPPrinter()
-        PdfV.PrintWithDialog()
-        ps.SetDefPrinter()
+        Try
+            PdfV.PrintWithDialog()
+        Finally
+            ps.SetDefPrinter()
+        End Try
     End Sub
 
     Private Sub CmdClose_Click(sender As Object, e As RoutedEventArgs) Handles CmdClose.Click

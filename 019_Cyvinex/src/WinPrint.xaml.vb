@@ -404,8 +404,11 @@ Public Class WinPrint
             ' Switches to the configured printer for the dialog and restores the default
             ' afterwards.
             psettinhg.SetTPPrinter()
-            PdfV.PrintWithDialog()
-            psettinhg.SetDefPrinter()
+            Try
+                PdfV.PrintWithDialog()
+            Finally
+                psettinhg.SetDefPrinter()
+            End Try
         End If
     End Sub
 

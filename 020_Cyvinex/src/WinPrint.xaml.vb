@@ -87,9 +87,12 @@ Public Class WinPrint
 
         Dim dp As New PrinterSetting
         dp.SetTPPrinter()            'プリンタを既定に変更
-        PdfV.PrintWithDialog()
-        ' The default printer is restored only after the print dialog returns.
-        dp.SetDefPrinter()
+        Try
+            PdfV.PrintWithDialog()
+        Finally
+            ' The default printer is restored only after the print dialog returns or fails.
+            dp.SetDefPrinter()
+        End Try
     End Sub
 
     Private Sub Refresh()

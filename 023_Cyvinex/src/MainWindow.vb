@@ -678,8 +678,11 @@ Public Class MainWindow
 
         ' The printer is switched only around the print dialog and then set back.
         PrinterSet.SetTPPrinter()
-        PdfV.PrintWithDialog()
-        PrinterSet.SetDefPrinter()
+        Try
+            PdfV.PrintWithDialog()
+        Finally
+            PrinterSet.SetDefPrinter()
+        End Try
     End Sub
 
     Private Sub CmdClose_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles CmdClose.Click

@@ -660,8 +660,11 @@ Partial Public Class MainWindow
     Dim ps As New PrinterSetting
     ' The printer is switched only for this print dialog and then restored to the default.
     ps.SetTPPrinter()
-    PdfV.PrintWithDialog()
-    ps.SetDefPrinter()
+    Try
+      PdfV.PrintWithDialog()
+    Finally
+      ps.SetDefPrinter()
+    End Try
 
 
   End Sub

@@ -702,8 +702,11 @@ Class MainWindow
             ' default.
             pr.SetTPPrinter()
 
-            PdfV.PrintWithDialog()
-            pr.SetDefPrinter()
+            Try
+                PdfV.PrintWithDialog()
+            Finally
+                pr.SetDefPrinter()
+            End Try
         End If
     End Sub
 

@@ -442,8 +442,11 @@ Public Class MainWindow
         ' The print dialog runs with the TP printer made current, and the default printer is
         ' restored afterwards, so this order must be kept.
         PS.SetTPPrinter()
-        PdfV.PrintWithDialog()
-        PS.SetDefPrinter()
+        Try
+            PdfV.PrintWithDialog()
+        Finally
+            PS.SetDefPrinter()
+        End Try
     End Sub
 
     Private Sub MainWindow_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing

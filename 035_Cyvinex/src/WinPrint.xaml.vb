@@ -409,8 +409,11 @@ Public Class WinPrint
             ' The TP printer is set before the dialog opens so the dialog starts on it. The
             ' default printer is restored afterwards.
             PS.SetTPPrinter()
-            PdfPreview.PrintWithDialog()
-            PS.SetDefPrinter()
+            Try
+                PdfPreview.PrintWithDialog()
+            Finally
+                PS.SetDefPrinter()
+            End Try
         End If
     End Sub
 
@@ -436,8 +439,11 @@ Public Class WinPrint
             PdfPreview.LoadFile(d)
             Dim PS As New PrinterSetting
             PS.SetTPPrinter()
-            PdfPreview.PrintWithDialog()
-            PS.SetDefPrinter()
+            Try
+                PdfPreview.PrintWithDialog()
+            Finally
+                PS.SetDefPrinter()
+            End Try
         End If
     End Sub
 

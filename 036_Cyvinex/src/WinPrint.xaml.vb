@@ -585,16 +585,22 @@ Public Class WinPrint
         If pp Is Nothing Then Exit Sub
         Dim PS As New PrinterSetting
         PS.SetTPPrinter()
-        PdfV.PrintWithDialog()
-        PS.SetDefPrinter()
+        Try
+            PdfV.PrintWithDialog()
+        Finally
+            PS.SetDefPrinter()
+        End Try
     End Sub
     Public Sub DirectPrint()
         Try
             If pp Is Nothing Then Exit Sub
             Dim PS As New PrinterSetting
             PS.SetTPPrinter()
-            PdfV.Print()
-            PS.SetDefPrinter()
+            Try
+                PdfV.Print()
+            Finally
+                PS.SetDefPrinter()
+            End Try
         Catch ex As Exception
 
         End Try
@@ -628,8 +634,11 @@ Public Class WinPrint
 
             Dim PS As New PrinterSetting
             PS.SetTPPrinter()
-            PdfV.PrintWithDialog()
-            PS.SetDefPrinter()
+            Try
+                PdfV.PrintWithDialog()
+            Finally
+                PS.SetDefPrinter()
+            End Try
         End If
     End Sub
     ''' <summary>

@@ -85,8 +85,11 @@ Partial Public Class WinPrint2
         Dim PS As New PrinterSetting
         PS.SetTPPrinter()
 
-        PdfV.PrintWithDialog()
-        PS.SetDefPrinter()
+        Try
+            PdfV.PrintWithDialog()
+        Finally
+            PS.SetDefPrinter()
+        End Try
     End Sub
     Private Sub CmdPrint2_Click(sender As Object, e As RoutedEventArgs) Handles CmdPrint2.Click
         ' Needs a loaded preview file that still exists on disk.
@@ -115,8 +118,11 @@ Partial Public Class WinPrint2
 
         Dim PS As New PrinterSetting
         PS.SetTPPrinter()
-        PdfV.PrintWithDialog()
-        PS.SetDefPrinter()
+        Try
+            PdfV.PrintWithDialog()
+        Finally
+            PS.SetDefPrinter()
+        End Try
 
     End Sub
 

@@ -85,6 +85,7 @@ Class Cal2
     Private Sub tDate2_KeyDown(sender As Object, e As KeyEventArgs) Handles tDate2.PreviewKeyDown
         Dim st As String = tDate2.Text
         Dim ima As Boolean = False
+        If tDate2.Text.Length < 11 Then Return
 
         If e.Key = Key.R Then '令和
             ' Keeps the nine year, month and day characters after the two-character era, so only

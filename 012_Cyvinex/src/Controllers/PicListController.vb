@@ -82,34 +82,33 @@ Public Class PicListController
 
 	Private Function GetThumImage(ByVal ImgFile As String, ByVal TargetFile As String) As Boolean
 
+		Dim imgSource As Image = Nothing
+		Dim R As Bitmap = Nothing
+		Dim F As FileStream = Nothing
 		Try
-            Dim imgSource As Image
-            Using F As FileStream = New FileStream(ImgFile, FileMode.Open, FileAccess.Read)
-                imgSource = Image.FromStream(F)
-                F.Close()
-            End Using
+            F = New FileStream(ImgFile, FileMode.Open, FileAccess.Read)
+            imgSource = Image.FromStream(F)
 
 			If imgSource Is Nothing Then
 				Return False
 			End If
 
-			Dim R As Bitmap = Nothing
 
 			If imgSource.Height < 200 = True Then
 				'サムネイル画像の幅(200)がオリジナルより大きい場合、小さい方に合わせて縮小率を決定
 				R = New Bitmap(imgSource.Width, imgSource.Height)
-                Dim Ng As Graphics = Graphics.FromImage(R)
-                Ng.InterpolationMode = InterpolationMode.Bicubic
-                Ng.DrawImage(imgSource, 0, 0, R.Width, R.Height)
-				Ng.Dispose()
+                Using Ng As Graphics = Graphics.FromImage(R)
+                    Ng.InterpolationMode = InterpolationMode.Bicubic
+                    Ng.DrawImage(imgSource, 0, 0, R.Width, R.Height)
+                End Using
 
             Else
 				'サムネイル画像の幅に合わせて、縮小率を決定
 				R = New Bitmap(CInt(200 / imgSource.Height * imgSource.Width), 200)
-                Dim Ng As Graphics = Graphics.FromImage(R)
-                Ng.InterpolationMode = InterpolationMode.Bicubic
-                Ng.DrawImage(imgSource, 0, 0, R.Width, R.Height)
-				Ng.Dispose()
+                Using Ng As Graphics = Graphics.FromImage(R)
+                    Ng.InterpolationMode = InterpolationMode.Bicubic
+                    Ng.DrawImage(imgSource, 0, 0, R.Width, R.Height)
+                End Using
             End If
 
 
@@ -136,6 +135,10 @@ Public Class PicListController
 			Return True
 		Catch ex As Exception
 			Return False
+		Finally
+			If imgSource IsNot Nothing Then imgSource.Dispose()
+			If R IsNot Nothing Then R.Dispose()
+			If F IsNot Nothing Then F.Dispose()
 		End Try
 
 

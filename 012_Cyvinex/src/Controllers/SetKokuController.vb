@@ -19,7 +19,7 @@ Public Class SetKokuController
                     If Not IO.Directory.Exists(printDir) Then
                         IO.Directory.CreateDirectory(printDir)
                     End If
-                    Using sw As New IO.StreamWriter(IO.Path.Combine(printDir, "Koku" & ld.Kok.Shinryobi.ToString("yyyyMMdd") & "_" & ld.Kok.KNo & ".txt"))
+                    Using sw As New IO.StreamWriter(IO.Path.Combine(printDir, "Koku" & ld.Kok.Shinryobi.ToString("yyyyMMdd") & "_" & IO.Path.GetFileName(ld.Kok.KNo) & ".txt"))
                         If ld.PrintFlg Then
                             sw.Write("Print")
                             g.SetLog("TPMobile - Koku", ld.Kok.KNo, , ld.Kok.Shinryobi.ToString("yyyyMMdd") & "印刷指示を出しました")
@@ -28,7 +28,10 @@ Public Class SetKokuController
                         sw.Close()
                     End Using
                 Catch ex As Exception
-
+                    g.SetLog("TPMobile - Koku", ld.Kok.KNo, , ex.Message)
+                    If ld.PrintFlg Then
+                        returnValue.ReturnBool = False
+                    End If
                 End Try
             Else
                 returnValue.ReturnBool = False

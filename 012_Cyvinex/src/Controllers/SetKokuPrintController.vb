@@ -15,7 +15,12 @@ Public Class SetKokuPrintController
                 If Not IO.Directory.Exists(printDir) Then
                     IO.Directory.CreateDirectory(printDir)
                 End If
-                Using sw As New IO.StreamWriter(IO.Path.Combine(printDir, "Koku" & ld.Kok.Shinryobi.ToString("yyyyMMdd") & "_" & ld.Kok.KNo & ".txt"))
+                Dim fileName As String = "Koku" & ld.Kok.Shinryobi.ToString("yyyyMMdd") & "_" & ld.Kok.KNo & ".txt"
+                If fileName.IndexOfAny(IO.Path.GetInvalidFileNameChars()) >= 0 Then
+                    returnValue.ReturnBool = False
+                    Return returnValue
+                End If
+                Using sw As New IO.StreamWriter(IO.Path.Combine(printDir, fileName))
                     sw.Write("Print")
                     If BS.PrintTouchKaruteFlg Then
                         sw.Write(ld.KarutePrintDateString)

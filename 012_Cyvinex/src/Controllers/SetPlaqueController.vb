@@ -19,7 +19,7 @@ Public Class SetPlaqueController
                     If Not IO.Directory.Exists(printDir) Then
                         IO.Directory.CreateDirectory(printDir)
                     End If
-                    Using sw As New IO.StreamWriter(IO.Path.Combine(printDir, "Plaque" & ld.Pla.Kensabi.ToString("yyyyMMdd") & "_" & ld.Pla.KNo & ".txt"))
+                    Using sw As New IO.StreamWriter(IO.Path.Combine(printDir, "Plaque" & ld.Pla.Kensabi.ToString("yyyyMMdd") & "_" & IO.Path.GetFileName(ld.Pla.KNo) & ".txt"))
                         If ld.PrintFlg Then
                             sw.Write("Print")
                             g.SetLog("TPMobile - Plaque", ld.Pla.KNo, , ld.Pla.Kensabi.ToString("yyyyMMdd") & "印刷指示を出しました")
@@ -28,7 +28,9 @@ Public Class SetPlaqueController
                         sw.Close()
                     End Using
                 Catch ex As Exception
-
+                    If ld.PrintFlg Then
+                        returnValue.ReturnBool = False
+                    End If
                 End Try
             Else
                 returnValue.ReturnBool = False

@@ -15,7 +15,7 @@ Public Class SetPlaquePrintController
                 If Not IO.Directory.Exists(printDir) Then
                     IO.Directory.CreateDirectory(printDir)
                 End If
-                Using sw As New IO.StreamWriter(IO.Path.Combine(printDir, "Plaque" & ld.Pla.Kensabi.ToString("yyyyMMdd") & "_" & ld.Pla.KNo & ".txt"))
+                Using sw As New IO.StreamWriter(IO.Path.Combine(printDir, IO.Path.GetFileName("Plaque" & ld.Pla.Kensabi.ToString("yyyyMMdd") & "_" & ld.Pla.KNo & ".txt")))
                     sw.Write("Print")
                     If BS.PrintTouchKaruteFlg Then
                         sw.Write(ld.KarutePrintDateString)

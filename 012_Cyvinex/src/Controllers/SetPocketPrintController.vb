@@ -14,7 +14,7 @@ Public Class SetPocketPrintController
                 If Not IO.Directory.Exists(printDir) Then
                     IO.Directory.CreateDirectory(printDir)
                 End If
-                Using sw As New IO.StreamWriter(IO.Path.Combine(printDir, "Pocket" & ld.Pok.Kensabi.ToString("yyyyMMdd") & "_" & ld.Pok.KNo & ".txt"))
+                Using sw As New IO.StreamWriter(IO.Path.Combine(printDir, IO.Path.GetFileName("Pocket" & ld.Pok.Kensabi.ToString("yyyyMMdd") & "_" & ld.Pok.KNo & ".txt")))
                     sw.Write("Print")
                     If BS.PrintTouchKaruteFlg Then
                         sw.Write(ld.KarutePrintDateString)

@@ -19,7 +19,7 @@ Public Class SetPocketController
                     If Not IO.Directory.Exists(printDir) Then
                         IO.Directory.CreateDirectory(printDir)
                     End If
-                    Using sw As New IO.StreamWriter(IO.Path.Combine(printDir, "Pocket" & ld.Pok.Kensabi.ToString("yyyyMMdd") & "_" & ld.Pok.KNo & ".txt"))
+                    Using sw As New IO.StreamWriter(IO.Path.Combine(printDir, IO.Path.GetFileName("Pocket" & ld.Pok.Kensabi.ToString("yyyyMMdd") & "_" & ld.Pok.KNo & ".txt")))
                         If ld.PrintFlg Then
                             sw.Write("Print")
                             g.SetLog("TPMobile - Pocket", ld.Pok.KNo, , ld.Pok.Kensabi.ToString("yyyyMMdd") & "印刷指示を出しました")
@@ -28,6 +28,10 @@ Public Class SetPocketController
                         sw.Close()
                     End Using
                 Catch ex As Exception
+                    If ld.PrintFlg Then
+                        returnValue.ReturnBool = False
+                        g.SetLog("TPMobile - Pocket", ld.Pok.KNo, , ld.Pok.Kensabi.ToString("yyyyMMdd") & "印刷指示を出せませんでした: " & ex.Message)
+                    End If
 
                 End Try
             Else

@@ -92,7 +92,7 @@ Public Class setimageController
                     If Not IO.Directory.Exists(printDir) Then
                         IO.Directory.CreateDirectory(printDir)
                     End If
-                    Using sw As New IO.StreamWriter(IO.Path.Combine(printDir, "Pic" & Now.ToString("yyyyMMddHHmmssfff") & "_" & ld.PatientNo & ".txt"))
+                    Using sw As New IO.StreamWriter(IO.Path.Combine(printDir, "Pic" & Now.ToString("yyyyMMddHHmmssfff") & "_" & IO.Path.GetFileName(ld.PatientNo) & ".txt"))
                         sw.Write(savePath)
                         If ld.PrintFlg Then
                             sw.Write(vbNewLine & "Print")

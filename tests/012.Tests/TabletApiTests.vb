@@ -161,6 +161,19 @@ Public Class TabletApiTests
     End Sub
 
     <Fact>
+    Public Sub TwoPhotosUploadedInOneSecondAreBothKept()
+        Dim Jpeg As Byte()
+        Using bmp As New Bitmap(40, 30), ms As New MemoryStream
+            bmp.Save(ms, Imaging.ImageFormat.Jpeg)
+            Jpeg = ms.ToArray
+        End Using
+        For i = 1 To 2
+            Assert.True(Post("setimage2", New RequesutData With {.PatientNo = "7", .BASE64 = Convert.ToBase64String(Jpeg)}).ReturnBool)
+        Next
+        Assert.Equal(2, Directory.GetFiles(PatientFile("7", "DE"), "*.jpg").Length)
+    End Sub
+
+    <Fact>
     Public Sub VideoArrivesInChunksAndIsStoredWithItsRecord()
         Dim Token As String = Client.GetAsync("http://localhost/api/videofile").Result.Content.ReadAsAsync(Of String)().Result
         Dim Chunks As Byte()() = {New Byte() {1, 2, 3}, New Byte() {4, 5}}

@@ -30,12 +30,17 @@ Public Class setimage2Controller
             Dim FN As String
 
 
-            FN = Now.ToString("yyyyMMddHHmmss")
+            Dim FT As DateTime = Now
+            FN = FT.ToString("yyyyMMddHHmmss")
 
             Dim D As String = Path.Combine(G.GetPatientFolder(ld.PatientNo), "DE")
             If Directory.Exists(D) = False Then
                 Directory.CreateDirectory(D)
             End If
+            Do While File.Exists(Path.Combine(D, FN & ".jpg")) OrElse File.Exists(Path.Combine(D, FN & ".xml"))
+                FT = FT.AddSeconds(1)
+                FN = FT.ToString("yyyyMMddHHmmss")
+            Loop
 
             Dim XFile As String
             XFile = Path.Combine(D, FN & ".xml")
@@ -44,7 +49,7 @@ Public Class setimage2Controller
             JFile = Path.Combine(D, FN & ".jpg")
 
             Dim byBuffer() As Byte = System.Convert.FromBase64String(ld.BASE64)
-            Using fileStream As FileStream = New FileStream(JFile, FileMode.Create, FileAccess.Write)
+            Using fileStream As FileStream = New FileStream(JFile, FileMode.CreateNew, FileAccess.Write)
                 fileStream.Write(byBuffer, 0, byBuffer.Length)
                 fileStream.Flush()
                 fileStream.Close()

@@ -174,6 +174,20 @@ Public Class TabletApiTests
     End Sub
 
     <Fact>
+    Public Sub AStrokeFromTheImageOriginIsDrawn()
+        Directory.CreateDirectory(PatientFile("7", "DE"))
+        Using bmp As New Bitmap(400, 300)
+            bmp.Save(PatientFile("7", "DE", "A.jpg"), Imaging.ImageFormat.Jpeg)
+        End Using
+        GlobalRegistry.NXmlClass.SaveXmlClass(PatientFile("7", "DE", "A.xml"), New ImageInfomation With {.KNo = "7"}, GetType(ImageInfomation))
+        Dim Line As New LineItem With {.A = 255, .R = 255, .StrokeWidth = 4, .LinePointItem = New List(Of PointF) From {New PointF(0, 0), New PointF(100, 100)}}
+        Assert.True(Post("setimage", New RequesutData With {.PatientNo = "7", .BaseJPG = PatientFile("7", "DE", "A.jpg"), .BaseXML = PatientFile("7", "DE", "A.xml"), .BASE64 = "-", .LineList = New List(Of LineItem) From {Line}}).ReturnBool)
+        Using Annotated As New Bitmap(PatientFile("7", "DE", "A-1.jpg"))
+            Assert.Equal(255, Annotated.GetPixel(50, 50).R)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub VideoArrivesInChunksAndIsStoredWithItsRecord()
         Dim Token As String = Client.GetAsync("http://localhost/api/videofile").Result.Content.ReadAsAsync(Of String)().Result
         Dim Chunks As Byte()() = {New Byte() {1, 2, 3}, New Byte() {4, 5}}

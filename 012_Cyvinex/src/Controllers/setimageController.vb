@@ -44,19 +44,22 @@ Public Class setimageController
                             SkipBoxBitMap.Dispose()
                         End Try
                         Dim prevPoint As New PointF
+                        Dim hasPrev As Boolean = False
                         If ld.LineList IsNot Nothing Then
                             For Each l In ld.LineList
                                 Using p As New Pen(Color.FromArgb(l.A, l.R, l.G, l.B), l.StrokeWidth),
                                     myBrush As New SolidBrush(Color.FromArgb(l.A, l.R, l.G, l.B))
                                     For Each lp In l.LinePointItem
-                                        If prevPoint <> Nothing Then
+                                        If hasPrev Then
                                             gr.DrawLine(p, prevPoint, lp)
                                             Dim rct As New Rectangle(lp.X - p.Width / 2, lp.Y - p.Width / 2, p.Width, p.Width)
                                             gr.FillEllipse(myBrush, rct)
                                         End If
                                         prevPoint = lp
+                                        hasPrev = True
                                     Next
                                     prevPoint = Nothing
+                                    hasPrev = False
                                 End Using
                             Next
                         End If
@@ -76,7 +79,9 @@ Public Class setimageController
                             Return returnValue
                         End Try
                     Catch ex As Exception
-
+                        g.SetLog("TPMobile - SetImage", ld.PatientNo, , "画像作成エラー" & ex.ToString)
+                        returnValue.ReturnBool = False
+                        Return returnValue
                     Finally
                         If bmp IsNot Nothing Then bmp.Dispose()
                         If gr IsNot Nothing Then gr.Dispose()

@@ -78,6 +78,7 @@ Public Class GlobalRegistry
         Return _BaseFolder
     End Function
     Private Function GetBaseFolder2() As String
+        If regkey Is Nothing Then Return ""
         Return regkey.GetValue("BaseFolder", "")
     End Function
     Public Function GetKijyunbi() As Date
@@ -391,6 +392,8 @@ Public Class GlobalRegistry
                 Return nen + 1925
             Case "平成"
                 Return nen + 1988
+            Case "令和"
+                Return nen + 2018
         End Select
         Return nen
     End Function
@@ -706,7 +709,9 @@ Public Class GlobalRegistry
                 End If
 
                 If ClassType Is GetType(ImageInfomation) Then
+                    Dim ownGr As Boolean = False
                     Try
+                        ownGr = (gr Is Nothing)
                         If gr Is Nothing Then gr = New GlobalRegistry(False, True)
 
 
@@ -744,6 +749,11 @@ Public Class GlobalRegistry
 
                     Catch ex As Exception
 
+                    Finally
+                        If ownGr AndAlso gr IsNot Nothing Then
+                            If gr.regkey IsNot Nothing Then gr.regkey.Close()
+                            If gr.regkey2 IsNot Nothing Then gr.regkey2.Close()
+                        End If
                     End Try
 
                 End If

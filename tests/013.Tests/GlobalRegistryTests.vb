@@ -87,4 +87,17 @@ Public Class GlobalRegistryTests
             Assert.False(gr.CheckLicense())
         End Using
     End Sub
+
+    <Fact>
+    Public Sub ReadModeWithoutTheProductKeyHasNoBaseFolder()
+        Registry.LocalMachine.DeleteSubKeyTree("Software\Cyvinex\DE", False)
+        Assert.Equal("", New GlobalRegistry().GetBaseFolder())
+    End Sub
+
+    <Fact>
+    Public Sub ReiwaYearsBecomeWesternYears()
+        Using New TestBase()
+            Assert.Equal(2024, New GlobalRegistry().ChangeNengo("令和", 6))
+        End Using
+    End Sub
 End Class

@@ -22,6 +22,7 @@ Public Class NStr
 		Str = Replace(Str, "|", "｜") 'ファイル名に使えない
 		Str = Replace(Str, "<", "＜") 'ファイル名に使えない
 		Str = Replace(Str, ">", "＞") 'ファイル名に使えない
+		Str = Replace(Str, """", ChrW(&HFF02)) 'ファイル名に使えない
 
 		Return Str
 
@@ -198,7 +199,7 @@ Public Class NStr
 		If LenMbcs(StrData) > cSize Then
 			Do
 				If LenMbcs(Mid(StrData, 1, i)) > cSize Then
-					i = i - 2
+					i = i - 1
 					Exit Do
 				End If
 				i = i + 1
@@ -215,7 +216,7 @@ Public Class NStr
 		If LenMbcs(StrData) > cSize Then
 			Do
 				If LenMbcs(Mid(StrData, 1, i)) > cSize Then
-					i = i - 2
+					i = i - 1
 					Exit Do
 				End If
 				i = i + 1
@@ -297,7 +298,7 @@ Public Class NStr
 
 		Next
 
-		Return Mid(StringDataL, 1, StringDataL.Length - 1)
+		Return Mid(StringDataL, 1, StringDataL.Length - 2)
 
 	End Function
 
@@ -314,7 +315,7 @@ Public Class NStr
 			If i <= 0 Then Return Str
 		Next
 
-		Return Mid(Str, 1, i)
+		Return Mid(Str, 1, Math.Max(i - 1, 0))
 
 	End Function
 

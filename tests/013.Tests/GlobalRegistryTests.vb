@@ -100,4 +100,12 @@ Public Class GlobalRegistryTests
             Assert.Equal(2024, New GlobalRegistry().ChangeNengo("令和", 6))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub TextIsCutToTheLongestShiftJisPrefixThatFitsAndAtWholeLineBreaks()
+        Assert.Equal("あい", NStr.SizeChange("あいう", 4))
+        Assert.Equal("aあ", NStr.SizeChangeByMoji("aあb", 3))
+        Assert.Equal("あいう" & vbCrLf & "え", NStr.StrSetCrlf("あいうえ", 6))
+        Assert.Equal("a", NStr.StrCutByCrlf("a" & vbCrLf & "b" & vbCrLf & "c", 1))
+    End Sub
 End Class

@@ -23,7 +23,7 @@ Public Class Ncrypt
 			cvp.IV = IV
 
 			'出力ストリーム
-			Dim fs As New System.IO.FileStream(OutputFileName, System.IO.FileMode.Create, System.IO.FileAccess.Write)
+			Using fs As New System.IO.FileStream(OutputFileName, System.IO.FileMode.Create, System.IO.FileAccess.Write)
 
 			'暗号化するためのオブジェクト作成
 			Dim ict As ICryptoTransform = cvp.CreateEncryptor()
@@ -35,6 +35,7 @@ Public Class Ncrypt
 
 			'終了処理
 			fs.Close()
+			End Using
 
 
 			If File.Exists(OutputFileName) And DeleteFlg Then
@@ -83,13 +84,13 @@ Public Class Ncrypt
 				cvp.IV = IV
 
 				'入力ストリーム
-				Dim fs As New System.IO.FileStream(CryptoFileName, System.IO.FileMode.Open, System.IO.FileAccess.Read)
+				Using fs As New System.IO.FileStream(CryptoFileName, System.IO.FileMode.Open, System.IO.FileAccess.Read)
 				'復号化するためのオブジェクト作成
 				Dim ict As ICryptoTransform = cvp.CreateDecryptor()
 				'復号化する
 				Dim cs As New System.Security.Cryptography.CryptoStream(fs, ict, System.Security.Cryptography.CryptoStreamMode.Read)
 				'出力ストリーム
-				Dim fsOut As New System.IO.FileStream(OutputFileName, System.IO.FileMode.Create, System.IO.FileAccess.Write)
+				Using fsOut As New System.IO.FileStream(OutputFileName, System.IO.FileMode.Create, System.IO.FileAccess.Write)
 
 				'終了処理
 				Dim sr As New System.IO.StreamReader(cs)
@@ -109,6 +110,8 @@ Public Class Ncrypt
 
 				Return True
 
+				End Using
+				End Using
 			End Using
 
 		Catch ex As Exception

@@ -47,6 +47,11 @@ Public Class NOleDb
         ' Disposeメソッドにより、明示的な解放呼び出しであればfalseになる
         If (disposing) Then
             'マネージリソースの解放
+            If Not _Trans Is Nothing Then
+                _Trans.Dispose()
+                _Trans = Nothing
+            End If
+            _Cn.Dispose()
         End If
         'アンマネージリソースの解放
 
@@ -239,7 +244,7 @@ Public Class NOleDb
                 Return ""
             End If
             ' A value of exactly one space is returned as empty, the same as NULL.
-            If Val = " " Then
+            If TypeOf Val Is String AndAlso CStr(Val) = " " Then
                 Return ""
             End If
             Return CType(Val, String)

@@ -335,6 +335,13 @@ Public Class NSql
             Return True
 
         Catch ex As Exception
+            If _Trans IsNot Nothing Then
+                Try
+                    _Trans.Dispose()
+                Catch
+                End Try
+                _Trans = Nothing
+            End If
             _IsError = True
             _LastError = ex.Message.ToString()
             Debug.Print(ex.Message.ToString())
@@ -354,6 +361,13 @@ Public Class NSql
             Return True
 
         Catch ex As Exception
+            If _Trans IsNot Nothing Then
+                Try
+                    _Trans.Dispose()
+                Catch
+                End Try
+                _Trans = Nothing
+            End If
             _IsError = True
             _LastError = ex.Message.ToString()
             Debug.Print(ex.Message.ToString())
@@ -382,8 +396,14 @@ Public Class NSql
             ' this statement. A later CommitTrans then has nothing to commit, and the caller has
             ' to call BeginTrans again.
             If _Trans IsNot Nothing Then
-                _Trans.Rollback()
-                _Trans.Dispose()
+                Try
+                    _Trans.Rollback()
+                Catch
+                End Try
+                Try
+                    _Trans.Dispose()
+                Catch
+                End Try
                 _Trans = Nothing
             End If
             _IsError = True
@@ -696,6 +716,7 @@ Public Class NSql
 
         Catch ex As Exception
             _IsError = True
+            _LastError = ex.Message.ToString()
             Return False
         End Try
 
@@ -719,8 +740,14 @@ Public Class NSql
             ' As with Query(sSql), a failure here rolls back and discards the whole open
             ' transaction.
             If _Trans IsNot Nothing Then
-                _Trans.Rollback()
-                _Trans.Dispose()
+                Try
+                    _Trans.Rollback()
+                Catch
+                End Try
+                Try
+                    _Trans.Dispose()
+                Catch
+                End Try
                 _Trans = Nothing
             End If
             _IsError = True
@@ -748,8 +775,14 @@ Public Class NSql
 
         Catch ex As Exception
             If _Trans IsNot Nothing Then
-                _Trans.Rollback()
-                _Trans.Dispose()
+                Try
+                    _Trans.Rollback()
+                Catch
+                End Try
+                Try
+                    _Trans.Dispose()
+                Catch
+                End Try
                 _Trans = Nothing
             End If
             _IsError = True
@@ -1120,6 +1153,7 @@ Public Class NSql
 
         Catch ex As Exception
             _IsError = True
+            _LastError = ex.Message.ToString()
             Return -1
         End Try
 

@@ -216,6 +216,7 @@ Partial Public Class WinCameraSetting
         ' Each camera change creates a new device from the stored moniker and rebuilds the
         ' port list.
         LocalWebCam = New VideoCaptureDevice(frameSize.MonikerString)
+        AllClear()
         SetPort()
     End Sub
 

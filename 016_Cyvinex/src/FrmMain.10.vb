@@ -295,9 +295,11 @@ Partial Public Class FrmMain
                     pi.ToothCount = ToothCount
                     ' Percentages of all measured sites. Example: 28 teeth in Pocket6 give
                     ' AllCount 168, and 42 deep sites give a PI4 of 25.
-                    pi.PI4 = (PI4 / AllCount) * 100
-                    pi.PI7 = (PI7 / AllCount) * 100
-                    pi.BOP = (PI10 / AllCount) * 100
+                    If AllCount > 0 Then
+                        pi.PI4 = (PI4 / AllCount) * 100
+                        pi.PI7 = (PI7 / AllCount) * 100
+                        pi.BOP = (PI10 / AllCount) * 100
+                    End If
                     pi.Count4 = PI4
                     pi.Count7 = PI7
                     pi.Countb = PI10

@@ -57,6 +57,18 @@ Public Class ConvertTests
         Return String.Concat(Directory.GetFiles(Path.Combine(Base.Folder, "LOG", "CONVERT")).Select(AddressOf File.ReadAllText))
     End Function
 
+    ''' <summary>Adds to a table of the old data a copy of its first row, changed as Change says.</summary>
+    Private Sub AddRow(Mdb As String, Table As String, Change As Action(Of DataRow))
+        Using ds As New DataSet
+            ds.ReadXml(Path.Combine(Old, Mdb))
+            Dim r As DataRow = ds.Tables(Table).NewRow
+            r.ItemArray = ds.Tables(Table).Rows(0).ItemArray
+            Change(r)
+            ds.Tables(Table).Rows.Add(r)
+            ds.WriteXml(Path.Combine(Old, Mdb), XmlWriteMode.WriteSchema)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub StaffAndPatientsAreImportedBeforeAJob()
         Click(Main.CmdLetter)
@@ -187,6 +199,17 @@ Public Class ConvertTests
         Click(Main.CmdHanyo)
         Dim HD As HanyoData = Load(Of List(Of HanyoData))("Master", "HanyoData.xml").Single
         Assert.Equal({"101", "体重", "測定値", "62.5"}, {HD.KaruteNo, HD.BunruiMeisyo, HD.KomokuMeisyo, CStr(HD.Value)})
+    End Sub
+
+    <Fact>
+    Public Sub APocketRecordWithNoCountedSiteHasNoPercentages()
+        AddRow("PP.mdb", "POCKET", Sub(r)
+                                       r("KENSASHI") = New String("1"c, 50)
+                                       r("SHINRYOBI") = OldData.Visit.AddDays(1)
+                                   End Sub)
+        Click(Main.CmdPocket)
+        Dim PO As PocketItem = Load(Of PocketItem)("101", "Clinical", "POCKET20150602.xml")
+        Assert.Equal({0, 0, 0, 0}, {PO.AllCount, PO.PI4, PO.PI7, PO.BOP})
     End Sub
 
     <Fact>

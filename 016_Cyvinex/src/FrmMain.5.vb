@@ -77,6 +77,7 @@ Partial Public Class FrmMain
             dt = DB.GetDataTable("SELECT * FROM KOMOKU WHERE MUKO_FLG = 0 ORDER BY SORT_NO")
             If dt IsNot Nothing Then
                 For Each dr As DataRow In dt.Rows
+                    If Not DicBunrui.ContainsKey(CType(dr("BID"), Integer)) Then Continue For
                     Dim item As HanyoKomoku = List2.Where(Function(n) n.KomokuMeisyo = CType(dr("KMEISYO"), String) AndAlso _
                                                            n.BunruiMeisyo = DicBunrui(CType(dr("BID"), Integer))).FirstOrDefault()
 

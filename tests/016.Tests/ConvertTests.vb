@@ -213,6 +213,20 @@ Public Class ConvertTests
     End Sub
 
     <Fact>
+    Public Sub GeneralDataSkipsTheItemsOfAVoidCategory()
+        AddRow("OptionalData.mdb", "BUNRUI", Sub(r)
+                                                 r("BID") = 2
+                                                 r("MUKO_FLG") = 1
+                                             End Sub)
+        AddRow("OptionalData.mdb", "KOMOKU", Sub(r)
+                                                 r("KID") = 2
+                                                 r("BID") = 2
+                                             End Sub)
+        Click(Main.CmdHanyo)
+        Assert.Equal("62.5", CStr(Load(Of List(Of HanyoData))("Master", "HanyoData.xml").Single.Value))
+    End Sub
+
+    <Fact>
     Public Sub MedicineMastersAreAddedToTheExistingOnes()
         Directory.CreateDirectory(Path.Combine(Base.Folder, "Master"))
         GlobalRegistry.NXmlClass.SaveXmlClass(Path.Combine(Base.Folder, "Master", "MedicineTitle.xml"), New List(Of BikoMasterItem) From {New BikoMasterItem With {.Meisyo = "既存"}}, GetType(List(Of BikoMasterItem)))

@@ -176,13 +176,13 @@ Partial Public Class FrmMain
                     Dim KChuShi As String = NGetSqlObject.SetString(dr("KENSASHI"))
                     Dim KenShi As String = NGetSqlObject.SetString(dr("SHISHIKI"))
                     ' Each of the 50 positions takes 3 where KENSASHI has "1", else 2 where
-                    ' SHISHIKI has "1", else 1; KENSASHI wins when both are set. Both strings need
-                    ' at least 50 characters. Example: KENSASHI "10…" and SHISHIKI "11…" start the
-                    ' result with "32".
+                    ' SHISHIKI has "1", else 1; KENSASHI wins when both are set. A position beyond
+                    ' the end of a shorter value counts as not "1". Example: KENSASHI "10…" and
+                    ' SHISHIKI "11…" start the result with "32".
                     For mIdx As Integer = 0 To 49
-                        If KChuShi.Substring(mIdx, 1) = "1" Then
+                        If Mid(KChuShi, mIdx + 1, 1) = "1" Then
                             KensaShi = KensaShi & "3"
-                        ElseIf KenShi.Substring(mIdx, 1) = "1" Then
+                        ElseIf Mid(KenShi, mIdx + 1, 1) = "1" Then
                             KensaShi = KensaShi & "2"
                         Else
                             KensaShi = KensaShi & "1"

@@ -130,14 +130,13 @@ Partial Public Class FrmMain
                         Dim k2 As String = ""
                         Dim k As String = NGetSqlObject.SetString(dr.Item("KENSASHI"))
                         Dim s As String = NGetSqlObject.SetString(dr.Item("SHISHIKI"))
-                        ' Fifty positions are read from both strings, so KENSASHI and SHISHIKI
-                        ' must each be at least 50 characters long. A shorter value makes
-                        ' Substring throw, and nothing in this method catches it. KENSASHI wins
+                        ' Fifty positions are read from both strings. A position beyond the end
+                        ' of a shorter or empty value counts as not "1". KENSASHI wins
                         ' over SHISHIKI: with k = "10…" and s = "11…", k2 starts "32…".
                         For K1 As Integer = 0 To 49
-                            If k.Substring(K1, 1) = "1" Then
+                            If Mid(k, K1 + 1, 1) = "1" Then
                                 k2 = k2 & "3"
-                            ElseIf s.Substring(K1, 1) = "1" Then
+                            ElseIf Mid(s, K1 + 1, 1) = "1" Then
                                 k2 = k2 & "2"
                             Else
                                 k2 = k2 & "1"
@@ -257,16 +256,16 @@ Partial Public Class FrmMain
                     If IO.Path.GetFileNameWithoutExtension(fi.Name).Length > 6 Then
                         Continue For
                     End If
-                    Dim c As Leadtools.Codecs.CodecsImageInfo = codec.GetInformation(fi.FullName, False)
+                    Using c As Leadtools.Codecs.CodecsImageInfo = codec.GetInformation(fi.FullName, False)
 
-                    ' Files already reported as JPEG or as format 98 are left as they are. Any
-                    ' other file is loaded and saved in place as 24-bit JPEG under the same name.
-                    If Not c.Format = Leadtools.RasterImageFormat.Jpeg And Not c.Format = CType(98, Leadtools.RasterImageFormat) Then
-                        Dim oImg As Leadtools.RasterImage = codec.Load(fi.FullName)
-                        codec.Save(oImg, fi.FullName, Leadtools.RasterImageFormat.Jpeg, 24)
-                        oImg.Dispose()
-                    End If
-                    c.Dispose()
+                        ' Files already reported as JPEG or as format 98 are left as they are. Any
+                        ' other file is loaded and saved in place as 24-bit JPEG under the same name.
+                        If Not c.Format = Leadtools.RasterImageFormat.Jpeg And Not c.Format = CType(98, Leadtools.RasterImageFormat) Then
+                            Using oImg As Leadtools.RasterImage = codec.Load(fi.FullName)
+                                codec.Save(oImg, fi.FullName, Leadtools.RasterImageFormat.Jpeg, 24)
+                            End Using
+                        End If
+                    End Using
                 Catch ex As Exception
                     E = E & "ファイルコンバートに失敗しました" & vbNewLine & "ファイル名：" & K & vbNewLine & ex.Message.ToString & vbNewLine
                     cnt += 1
@@ -308,14 +307,14 @@ Partial Public Class FrmMain
                 Dim K As String = ""
                 Try
                     K = fi.FullName
-                    Dim c As Leadtools.Codecs.CodecsImageInfo = codec.GetInformation(K, False)
-                    ' A .tif file is rewritten as JPEG but keeps its .tif name.
-                    If Not c.Format = Leadtools.RasterImageFormat.Jpeg And Not c.Format = CType(98, Leadtools.RasterImageFormat) Then
-                        Dim oImg As Leadtools.RasterImage = codec.Load(fi.FullName)
-                        codec.Save(oImg, fi.FullName, Leadtools.RasterImageFormat.Jpeg, 24)
-                        oImg.Dispose()
-                    End If
-                    c.Dispose()
+                    Using c As Leadtools.Codecs.CodecsImageInfo = codec.GetInformation(K, False)
+                        ' A .tif file is rewritten as JPEG but keeps its .tif name.
+                        If Not c.Format = Leadtools.RasterImageFormat.Jpeg And Not c.Format = CType(98, Leadtools.RasterImageFormat) Then
+                            Using oImg As Leadtools.RasterImage = codec.Load(fi.FullName)
+                                codec.Save(oImg, fi.FullName, Leadtools.RasterImageFormat.Jpeg, 24)
+                            End Using
+                        End If
+                    End Using
 
                 Catch ex As Exception
                     E = E & "ファイルコンバートに失敗しました" & vbNewLine & "ファイル名：" & K & vbNewLine & ex.Message.ToString & vbNewLine

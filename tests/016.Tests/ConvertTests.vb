@@ -202,6 +202,16 @@ Public Class ConvertTests
     End Sub
 
     <Fact>
+    Public Sub APlaqueRecordWithoutInspectedTeethIsConverted()
+        AddRow("PP.mdb", "PLAQUE", Sub(r)
+                                       r("KENSASHI") = ""
+                                       r("SHINRYOBI") = OldData.Visit.AddDays(1)
+                                   End Sub)
+        Click(Main.CmdPlaque)
+        Assert.Equal("11111111112211111111211111111111111111111111111111", Load(Of PlaqueItem)("101", "Clinical", "PLAQUE20150602.xml").KensashiSave)
+    End Sub
+
+    <Fact>
     Public Sub APocketRecordWithNoCountedSiteHasNoPercentages()
         AddRow("PP.mdb", "POCKET", Sub(r)
                                        r("KENSASHI") = New String("1"c, 50)

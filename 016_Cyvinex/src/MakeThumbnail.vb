@@ -14,7 +14,9 @@ Public Class MakeThumbnail
             Dim tbm As Bitmap
             Dim img As Image
             Using fs As New FileStream(ImgFile, FileMode.Open, FileAccess.Read)
-                img = Image.FromStream(fs)
+                Using src As Image = Image.FromStream(fs)
+                    img = New Bitmap(src)
+                End Using
                 fs.Close()
             End Using
             Dim gr As Graphics
@@ -75,7 +77,9 @@ Public Class MakeThumbnail
             Dim tbm As Bitmap
             Dim img As Image
             Using fs As New FileStream(ImgFile, FileMode.Open, FileAccess.Read)
-                img = Image.FromStream(fs)
+                Using src As Image = Image.FromStream(fs)
+                    img = New Bitmap(src)
+                End Using
                 fs.Close()
             End Using
             Dim gr As Graphics

@@ -83,6 +83,7 @@ Public Class NDBGet
                 Return 0
             End If
         Catch ex As Exception
+            _LastError = ex.Message.ToString
             Return 0
         End Try
     End Function

@@ -16,7 +16,7 @@ Public Class NOleDb
     End Sub
     Private Sub Dispose(ByVal disposing As Boolean)
         If Not Me.disposed Then
-
+            If disposing AndAlso Not _Cn Is Nothing Then _Cn.Dispose()
             disposed = True
         End If
     End Sub

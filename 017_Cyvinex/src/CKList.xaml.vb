@@ -227,7 +227,7 @@ Public Class CKList
                     tb.Tag = NewItem
                     ' The TextBlock's Tag carries the row. Click and move handlers reach the row
                     ' through b.Content, so the button content must stay this TextBlock.
-                    tb.Text = SetNo(ReverseNo(Mode, j), SubItem.S(Mode * 10 + j))
+                    tb.Text = SetNo(ReverseNo(Mode, j), SubItem.S(Mode * 10 + ReverseNo(Mode, j)))
                     tb.HorizontalAlignment = HorizontalAlignment.Center
                     tb.VerticalAlignment = Windows.VerticalAlignment.Center
                     tb.TextAlignment = TextAlignment.Center
@@ -473,14 +473,17 @@ Public Class CKList
         tb.Foreground = FindResource("TextColor")
         tb.FontSize = 14
         tb.Text = SetNo(sNo Mod 10, Value)
+        Dim Prev As Integer = Item.Item.S(sNo)
         Item.Item.S(sNo) = Value
 
 
-        ' Each call adds 1 to the total regardless of HyojyunKaisu.
-        If IsNumeric(Item.tGokei.Text) Then
-            Item.tGokei.Text += 1
-        Else
-            Item.tGokei.Text = 1
+        ' HyojyunKaisu is added only when an unmarked tooth becomes marked.
+        If Prev = 0 AndAlso Value <> 0 Then
+            If IsNumeric(Item.tGokei.Text) Then
+                Item.tGokei.Text += Item.Item.HyojyunKaisu
+            Else
+                Item.tGokei.Text = Item.Item.HyojyunKaisu
+            End If
         End If
 
         MWindow.DataChange = True
@@ -646,7 +649,7 @@ Public Class CKList
         ' actually changes.
         If e.LeftButton = MouseButtonState.Pressed Then
 
-            If Item.Item.S(No) = 0 Then
+            If Item.Item.S(No) = 0 AndAlso Not b.IsPressed Then
 
                 tb.Foreground = FindResource("TextColor")
                 tb.FontSize = 14

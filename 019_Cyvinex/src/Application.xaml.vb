@@ -41,13 +41,13 @@ Partial Public Class Application
                                 '外字フォント
                                 Dim strGaiji As String = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(EUDC), "#EUDC")
                                 '外字パスの編集
-                                strGaiji.Replace("\", "/")
+                                strGaiji = strGaiji.Replace("\", "/")
 
                                 '外字フォントの設定　1) #EUDC
                                 fonts.Add("Meiryo")
                                 ' Order matters: the comma list falls back left to right, so
                                 ' Meiryo is tried first and the EUDC font only for glyphs it
-                                ' lacks. For example, C:\X\EUDC.TTE gives "Meiryo,C:\X\#EUDC".
+                                ' lacks. For example, C:\X\EUDC.TTE gives "Meiryo,C:/X/#EUDC".
                                 fonts.Add(strGaiji)
 
 

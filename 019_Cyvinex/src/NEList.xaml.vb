@@ -285,6 +285,7 @@ Public Class NEList
                         Dim TBEL As NEListItem = TB.DataContext
                         Dim V As Double = CDbl(TB.Text)
                         Dim i As Integer
+                        If Not TBEL.MItem.SubItems Is Nothing Then
                         For i = 0 To TBEL.MItem.Level
                             Dim MIS As RCMasterSubItem = TBEL.MItem.SubItems(i)
                             ' Both bounds are inclusive and the lowest matching level wins. If
@@ -298,6 +299,7 @@ Public Class NEList
                                 Exit For
                             End If
                         Next
+                        End If
                         ' This runs for any numeric entry, even one that matches no level and
                         ' leaves the selection unchanged.
                         MWindow.DataChange = True
@@ -312,7 +314,7 @@ Public Class NEList
     ''' DataChange.
     ''' </summary>
     Public Sub SetIndex(nel As NEListItem)
-        If IsNumeric(nel.tValue.Text) Then
+        If IsNumeric(nel.tValue.Text) AndAlso nel.MItem.SubItems IsNot Nothing Then
             Dim V As Double = CDbl(nel.tValue.Text)
             Dim i As Integer
             For i = 0 To nel.MItem.Level

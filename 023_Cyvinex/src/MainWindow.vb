@@ -52,6 +52,8 @@ Public Class MainWindow
             For i As Integer = 0 To TmpInfo.Length - 1
                 Dim TmpOI As OrthoItem = GlobalRegistry.NXmlClass.LoadXmlClass(TmpInfo(i).FullName, GetType(OrthoItem))
                 If Not TmpOI Is Nothing Then
+                    If TmpOI.Chk Is Nothing Then TmpOI.Chk = New List(Of OrthoClinicalItem)
+                    If TmpOI.Diagnosis Is Nothing Then TmpOI.Diagnosis = New OrthoDiagnosisItem
                     PL.Add(TmpOI)
                 End If
             Next
@@ -334,7 +336,7 @@ Public Class MainWindow
         ' ImageIndex 0 means the layout has no sketch area, so the canvas and its tools are
         ' hidden. The saved sketch is reused only when the visit was last saved with the same
         ' image index. Otherwise the stock background for that index is shown.
-        If NowPP.ImageIndex > 0 Then
+        If NowPP IsNot Nothing AndAlso NowPP.ImageIndex > 0 Then
             If NowPP.ImageIndex = OI.PrintIndex Then
                 ' The sketch file is keyed by visit date, in parallel with the XML file.
                 Dim bImg As String = NFil.GetFullPath(gr.GetPatientFolder(KI.KaruteNo), "CP\Ortho" & OI.Kensabi.ToString("yyyyMMdd") & ".jpg")
@@ -358,6 +360,7 @@ Public Class MainWindow
         IC.Mode = InkCanvasEditingMode.Ink
         CType(CmdEdit.Content, Image).Source = Me.FindResource("EditFreeline")
         DataChange = False
+        OldDate = Nothing
     End Sub
     ''' <summary>
     ''' Only indexes 1 and 2 have stock backgrounds. Any other index leaves the current image in
@@ -579,6 +582,8 @@ Public Class MainWindow
             If TmpOI2 IsNot Nothing Then
                 Dim OIFile As String = NFil.GetFullPath(gr.GetPatientFolder(KNo), "Clinical\Ortho" & TmpOI2.Kensabi.ToString("yyyyMMdd") & ".xml")
                 OI = GlobalRegistry.NXmlClass.LoadXmlClass(OIFile, GetType(OrthoItem))
+                If OI.Chk Is Nothing Then OI.Chk = New List(Of OrthoClinicalItem)
+                If OI.Diagnosis Is Nothing Then OI.Diagnosis = New OrthoDiagnosisItem
                 OI.Kensabi = tDate.Text
                 ' The sketch is not copied, because OpenData looks for the image under the new
                 ' date.
@@ -601,7 +606,7 @@ Public Class MainWindow
             ' FirstOrDefault yields Nothing for a Date when no entry matches, so Nothing here
             ' means the date is free.
             If (From c In KL Where c = UI.SelectedDate).FirstOrDefault = Nothing Then
-                OldDate = tDate.Text
+                If OldDate = Nothing Then OldDate = tDate.Text
                 tDate.Text = UI.SelectedDate
                 OI.Kensabi = UI.SelectedDate
                 DataChange = True
@@ -818,9 +823,9 @@ Public Class MainWindow
             Else
                 Ret.Year = DateDiff(DateInterval.Year, Birth, Today) - 1
                 If Today.Day >= Birth.Day Then
-                    Ret.Month = Today.Month - Birth.Month
+                    Ret.Month = Today.Month - Birth.Month + 12
                 Else
-                    Ret.Month = Today.Month - Birth.Month - 1
+                    Ret.Month = Today.Month - Birth.Month - 1 + 12
                 End If
             End If
         Else
@@ -969,7 +974,6 @@ Public Class MainWindow
                                         Dim CI As OrthoClinicalItem = (From c In OI.Chk Where c.Key = ClinKey).FirstOrDefault
                                         If CI Is Nothing Then
                                             Call ReplaceText(s, "#C" & ClinKey & "#", "□")
-                                            s = "□"
                                         Else
                                             If CI.Value = True Then
                                                 Call ReplaceText(s, "#C" & ClinKey & "#", "☑")
@@ -980,7 +984,7 @@ Public Class MainWindow
                                     End If
                                 End If
                             Next
-                            Dim cf As System.Drawing.Font = New System.Drawing.Font(NowPP.Others(i).FontFamily, NowPP.Others(i).FontSize)
+                            Using cf As System.Drawing.Font = New System.Drawing.Font(NowPP.Others(i).FontFamily, NowPP.Others(i).FontSize)
                             Dim ff As TrueTypeFont = New TrueTypeFont(cf, True, True)
                             fto = SetAlign(NowPP.Others(i).Position, fto)
                             fto.KeepWhiteSpaces = True
@@ -998,7 +1002,7 @@ Public Class MainWindow
                             If s = Nothing Then Continue For
                             If s = "" Then Continue For
                             PageCanvas.DrawTextBox(s, ff, TextBrush, NowPP.Others(i).Print.X, NowPP.Others(i).Print.Y, NowPP.Others(i).Print.W, NowPP.Others(i).Print.H, fto)
-                            cf.Dispose()
+                            End Using
                         Catch ex As Exception
 
                         End Try
@@ -1128,7 +1132,7 @@ Public Class MainWindow
                 Call ChangeVisible(Visibility.Collapsed)
             Else
                 If NowPP.ImageIndex = OI.PrintIndex Then
-
+                    Call ChangeVisible(Visibility.Visible)
                 Else
                     Call SetDefaultImage(NowPP.ImageIndex)
                     Call ChangeVisible(Visibility.Visible)

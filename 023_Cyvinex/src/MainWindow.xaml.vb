@@ -52,6 +52,8 @@ Partial Public Class MainWindow
         Dim PI As OrthoItem
         PI = CType(GlobalRegistry.NXmlClass.LoadXmlClass(f.FullName, GetType(OrthoItem)), OrthoItem)
         If PI IsNot Nothing Then
+          If PI.Chk Is Nothing Then PI.Chk = New List(Of OrthoClinicalItem)
+          If PI.Diagnosis Is Nothing Then PI.Diagnosis = New OrthoDiagnosisItem
           PL.Add(PI)
         End If
       Next
@@ -355,7 +357,7 @@ Partial Public Class MainWindow
     ' ImageIndex 0 means the layout has no drawing area, so the canvas and its tools are hidden.
     ' The saved drawing is reloaded only when the layout's index matches the index stored with the
     ' record. Otherwise the layout's default background is used.
-    If NowPP.ImageIndex > 0 Then
+    If NowPP IsNot Nothing AndAlso NowPP.ImageIndex > 0 Then
       If NowPP.ImageIndex = OI.PrintIndex Then
         Dim ImgFN As String = NFil.GetFullPath(gr.GetPatientFolder(KI.KaruteNo), "CP\Ortho" & OI.Kensabi.ToString("yyyyMMdd") & ".jpg")
         If NFil.FileExt(ImgFN) Then
@@ -576,6 +578,8 @@ Partial Public Class MainWindow
     If OOI IsNot Nothing Then
       Dim XFI As String = NFil.GetFullPath(gr.GetPatientFolder(KNo), "Clinical\Ortho" & OOI.Kensabi.ToString("yyyyMMdd") & ".xml")
       OI = CType(GlobalRegistry.NXmlClass.LoadXmlClass(XFI, GetType(OrthoItem)), OrthoItem)
+      If OI.Chk Is Nothing Then OI.Chk = New List(Of OrthoClinicalItem)
+      If OI.Diagnosis Is Nothing Then OI.Diagnosis = New OrthoDiagnosisItem
       OI.Kensabi = CDate(tDate.Text)
       OpenData()
       DataChange = True
@@ -925,7 +929,7 @@ Partial Public Class MainWindow
               End If
             Next
 
-            Dim fnt As New System.Drawing.Font(p.FontFamily, CType(p.FontSize, Single))
+            Using fnt As New System.Drawing.Font(p.FontFamily, CType(p.FontSize, Single))
             Dim fn As New TrueTypeFont(CType(fnt, System.Drawing.Font), True, True)
             FO = PrintFunctions.SetAlign(p.Position, FO)
 
@@ -946,7 +950,7 @@ Partial Public Class MainWindow
             If s = Nothing Then Continue For
             If s = "" Then Continue For
             c.DrawTextBox(s, fn, fc, CDbl(p.Print.X), CDbl(p.Print.Y), CDbl(p.Print.W), CDbl(p.Print.H), FO)
-            fnt.Dispose()
+            End Using
           Catch ex As Exception
 
           End Try
@@ -1060,12 +1064,12 @@ Partial Public Class MainWindow
     W1.Owner = Me
     If W1.ShowDialog = True Then
       NowPP = CType(W1.SelectedItem, OrthoPrint)
-      ' When the new layout uses the same image index as the record, the current drawing and
-      ' visibility are kept.
+      ' When the new layout uses the same image index as the record, the current drawing is kept.
       If NowPP.ImageIndex = 0 Then
         ChangeVisible(Visibility.Collapsed)
       Else
         If NowPP.ImageIndex = OI.PrintIndex Then
+          ChangeVisible(Visibility.Visible)
         Else
           SetDefaultImage(NowPP.ImageIndex)
           ChangeVisible(Visibility.Visible)

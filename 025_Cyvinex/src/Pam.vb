@@ -13,18 +13,23 @@ Public Class Pam
     Public Event GetMessage()
 
     Public Shared Function GetPamPortName() As String
-        Dim mos As New ManagementClass("Win32_PnPEntity")
-        For Each mo As ManagementObject In mos.GetInstances()
-            Dim deviceName As String = CStr(mo.GetPropertyValue("Name"))
-            If Not String.IsNullOrEmpty(deviceName) Then
-                ' The port text must not start the name; a match such as "Cyvinex-Pam (COM3)"
-                ' yields "COM3".
-                If deviceName.IndexOf("(COM") > 0 AndAlso deviceName.IndexOf(PamDeviceName) >= 0 Then
-                    Dim Index As Integer = deviceName.IndexOf("(COM")
-                    Return Replace(Replace(deviceName.Substring(Index), "(", ""), ")", "")
-                End If
-            End If
-        Next
+        Using mos As New ManagementClass("Win32_PnPEntity")
+            Using moc As ManagementObjectCollection = mos.GetInstances()
+                For Each mo As ManagementObject In moc
+                    Using mo
+                        Dim deviceName As String = CStr(mo.GetPropertyValue("Name"))
+                        If Not String.IsNullOrEmpty(deviceName) Then
+                            ' The port text must not start the name; a match such as "Cyvinex-Pam (COM3)"
+                            ' yields "COM3".
+                            If deviceName.IndexOf("(COM") > 0 AndAlso deviceName.IndexOf(PamDeviceName) >= 0 Then
+                                Dim Index As Integer = deviceName.IndexOf("(COM")
+                                Return Replace(Replace(deviceName.Substring(Index), "(", ""), ")", "")
+                            End If
+                        End If
+                    End Using
+                Next
+            End Using
+        End Using
         ' An empty string means no matching device was listed.
         Return ""
     End Function

@@ -12,11 +12,15 @@ Namespace System.Management
     End Class
 
     Public MustInherit Class ManagementBaseObject
+        Implements IDisposable
         Default Public MustOverride ReadOnly Property Item(ByVal Name As String) As Object
 
         Public Function GetPropertyValue(ByVal Name As String) As Object
             Return Item(Name)
         End Function
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
     End Class
 
     Public Class ManagementObject

@@ -17,7 +17,7 @@ Public Class Application
                         If System.IO.File.Exists(tmp_s) Then
                             If IO.Path.GetFileName(tmp_s) = "EUDC.TTE" Then
                                 Dim p2 = IO.Path.Combine(IO.Path.GetDirectoryName(tmp_s), "#EUDC")
-                                p2.Replace("\", "/")
+                                p2 = p2.Replace("\", "/")
                                 fList.Add("Meiryo")
                                 fList.Add(p2)
                                 ' A comma-separated family list is a fallback chain: Meiryo first,

@@ -34,10 +34,11 @@ Public Class Form1
     End Sub
     Private Sub SetOldKanjya()
         'D:\testet\DCF\DS\KI10-12.xml
+        OldPatientFolder = ""
         If String.IsNullOrEmpty(tKOld.Text) Then Exit Sub
         If IsNumeric(tKOld.Text) = False Then Exit Sub
 
-        ' With no old DCF folder, OldPatientFolder keeps its earlier value.
+        ' With no old DCF folder, OldPatientFolder stays empty.
         If Not tDCFOld.Text = "" Then
             OldPatientFolder = Path.Combine(tDCFOld.Text, tKOld.Text)
         End If
@@ -91,7 +92,7 @@ Public Class Form1
         ' missing old folder clears tKOld, and the check below then stops.
         SetOldKanjya()
         SetNewKanjya()
-        If tK.Text = "" Or tKOld.Text = "" Then
+        If tK.Text = "" Or tKOld.Text = "" Or OldPatientFolder = "" Then
             MessageBox.Show("カルテ番号を入力してください")
             Exit Sub
         End If
@@ -109,7 +110,7 @@ Public Class Form1
             Dim FM As String = Path.Combine(OldPatientFolder, "KI" & tKOld.Text & ".xml")
             If fi.Name.ToLower = ("KI" & tKOld.Text & ".xml").ToLower Then
                 ' An existing card under the new number is kept and not overwritten.
-                If Not System.IO.File.Exists(KI) Then
+                If Not System.IO.File.Exists(KI) AndAlso OldKI IsNot Nothing Then
                     OldKI.KaruteNo = gr.GetPatientNo(gr.GetPatientNo(tK.Text))
                     GlobalRegistry.NXmlClass.SaveXmlClass(KI, OldKI, GetType(KanjyaItem), False, Nothing)
                 End If
@@ -137,9 +138,8 @@ Public Class Form1
                             If Not NumberCheck(NumberNo) Then Continue For
                             ' Adds 1000 to the trailing digits so copied images get new numbers.
                             ' For example, "IMG12.jpg" becomes "IMG1012.jpg" with info file
-                            ' "IMG1012.xml". A digit run longer than Integer range makes CInt
-                            ' throw.
-                            NumberNo = (CInt(NumberNo) + 1000).ToString
+                            ' "IMG1012.xml".
+                            NumberNo = AddThousand(NumberNo)
                             Dim xmlName As String = NumberMei & NumberNo & ".xml"
                             MI = NumberMei & NumberNo & Path.GetExtension(fi.Name)
                             System.IO.File.Copy(fi.FullName, Path.Combine(Import, MI), True)
@@ -165,6 +165,18 @@ Public Class Form1
         tM.Text = ""
         tMOld.Text = ""
     End Sub
+    Private Function AddThousand(Digits As String) As String
+        Dim Result As String = ""
+        Dim Carry As Integer = 1000
+        For i As Integer = Digits.Length To 1 Step -1
+            Dim Sum As Integer = CInt(Mid(Digits, i, 1)) + Carry
+            Result = (Sum Mod 10).ToString & Result
+            Carry = Sum \ 10
+        Next
+        If Carry > 0 Then Result = Carry.ToString & Result
+        Return Result.TrimStart("0"c)
+    End Function
+
     ''' <summary>
     ''' Accepts only ASCII digits and is False on empty. IsNumeric would also accept signs and
     ''' decimals.

@@ -40,4 +40,51 @@ Public Class MergeTests
             Assert.False(Directory.Exists(Path.Combine(NewPatient, "Thumbnail")))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub AnImageNumberedWithATimestampGetsItsNewNumber()
+        Using base As New TestBase()
+            Dim OldPatient As String = Path.Combine(base.Folder, "old", "12")
+            Directory.CreateDirectory(OldPatient)
+            File.WriteAllText(Path.Combine(OldPatient, "IMG20240101123456.jpg"), "jpeg")
+            GlobalRegistry.NXmlClass.SaveXmlClass(Path.Combine(OldPatient, "IMG20240101123456.xml"), New ImageInfomation With {.KNo = "12"}, GetType(ImageInfomation))
+
+            Using f As New Form1
+                f.Show()
+                f.tDCFOld.Text = Path.Combine(base.Folder, "old")
+                f.tKOld.Text = "12"
+                f.tK.Text = "34"
+                Using New Dialogs(f)
+                    f.CmdOK.PerformClick()
+                End Using
+            End Using
+
+            Assert.Equal("jpeg", File.ReadAllText(Path.Combine(base.Folder, "34", "Import", "IMG20240101124456.jpg")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ASecondMergeWithAnOldNumberThatIsNotANumberCopiesNothing()
+        Using base As New TestBase()
+            Dim OldPatient As String = Path.Combine(base.Folder, "old", "12")
+            Directory.CreateDirectory(OldPatient)
+            File.WriteAllText(Path.Combine(OldPatient, "memo.txt"), "12's")
+
+            Using f As New Form1
+                f.Show()
+                f.tDCFOld.Text = Path.Combine(base.Folder, "old")
+                f.tKOld.Text = "12"
+                f.tK.Text = "34"
+                Using d As New Dialogs(f)
+                    f.CmdOK.PerformClick()
+                    f.tKOld.Text = "A-3"
+                    f.tK.Text = "56"
+                    f.CmdOK.PerformClick()
+                    Assert.Equal("カルテ番号を入力してください", d.Seen.Last)
+                End Using
+            End Using
+
+            Assert.False(File.Exists(Path.Combine(base.Folder, "56", "memo.txt")))
+        End Using
+    End Sub
 End Class

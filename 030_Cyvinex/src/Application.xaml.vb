@@ -21,7 +21,7 @@ Partial Public Class Application
 						' C:\Fonts\EUDC.TTE gives C:\Fonts\#EUDC, a reference to the EUDC family
 						' in that folder.
 						Dim defaultFont As String = Path.Combine(Path.GetDirectoryName(gaiji), "#EUDC")
-						defaultFont.Replace("\", "/")
+						defaultFont = defaultFont.Replace("\", "/")
 
                         cache.Add("Meiryo")
                         cache.Add(defaultFont)

@@ -128,6 +128,10 @@ Public Class WinDataSub
             System.Windows.MessageBox.Show("項目名を選択して下さい")
             Return
         End If
+        If tDate.Text <> "" AndAlso Not IsDate(tDate.Text) Then
+            System.Windows.MessageBox.Show("日付を正しく入力して下さい")
+            Return
+        End If
         hdGbl.BunruiMeisyo = CmbBunrui.SelectedItem.ToString
         hdGbl.KomokuMeisyo = kName
         hdGbl.KaruteNo = KaruteNo

@@ -44,8 +44,8 @@ Public Class FrmMain
 
             End Try
         End If
-        ' The form stays disabled while this handler blocks the UI thread polling the worker, so
-        ' the import cannot be started twice.
+        ' The form stays disabled while this handler polls the worker, so the import cannot be
+        ' started twice.
         Me.Enabled = False
         PBValue = 0
         DcfPath = TxtDcf.Text
@@ -74,6 +74,7 @@ Public Class FrmMain
             Do While T.IsAlive
                 System.Threading.Thread.Sleep(500)
                 PB.Value = PBValue
+                Application.DoEvents()
             Loop
             Environment.ExitCode = 1
         Catch ex As Exception
@@ -171,6 +172,7 @@ Public Class FrmMain
 
                 Dim sDate As Date = Nothing
                 Try
+                    SyncLock Codec
                     Dim RCM As Leadtools.RasterCommentMetadataCollection = Codec.ReadComments(f.FullName, 1)
                     For Each meta As Leadtools.RasterCommentMetadata In RCM
                         If meta.Type = Leadtools.RasterCommentMetadataType.DateTimeOriginal Then
@@ -185,6 +187,7 @@ Public Class FrmMain
                             Exit For
                         End If
                     Next
+                    End SyncLock
                 Catch ex As Exception
 
                 End Try
@@ -197,7 +200,7 @@ Public Class FrmMain
                 p.Kno = ki.Kno
                 PicLst.Add(p)
             Next
-            If PicLst.Count = 0 Then Exit Sub
+            If PicLst.Count = 0 Then Exit Try
             ' Sorting by capture date keeps same-day pictures adjacent, so the counter below
             ' numbers them in capture order.
             Dim pToat As IEnumerable(Of PicItem) = PicLst.OrderBy(Function(c) c.Satsueibi)
@@ -223,16 +226,21 @@ Public Class FrmMain
                     End If
                     ir.ID = p.Satsueibi.ToString("yyyyMMdd") & n.ToString("00000000")
                     Dim r As Leadtools.RasterImage
-                    r = Codec.Load(p.FullName)
-                    ' Saved as 24-bit JPEG. As the form's notice says, a file with the same name
-                    ' in the output folder is overwritten.
-                    Codec.Save(r, Path.Combine(DcfPath, gr.GetPatientNo(p.Kno), "Import", p.Satsueibi.ToString("yyyyMMdd") & n.ToString("00000000") & ".jpg"), Leadtools.RasterImageFormat.Jpeg, 24)
-                    r.Dispose()
+                    SyncLock Codec
+                        r = Codec.Load(p.FullName)
+                        Try
+                            ' Saved as 24-bit JPEG. As the form's notice says, a file with the same name
+                            ' in the output folder is overwritten.
+                            Codec.Save(r, Path.Combine(DcfPath, gr.GetPatientNo(p.Kno), "Import", p.Satsueibi.ToString("yyyyMMdd") & n.ToString("00000000") & ".jpg"), Leadtools.RasterImageFormat.Jpeg, 24)
+                        Finally
+                            r.Dispose()
+                        End Try
+                    End SyncLock
                     ' If the XML cannot be saved, the JPEG is deleted so no image is left without
                     ' its metadata. The error is logged and the next picture is tried.
                     If Not GlobalRegistry.NXmlClass.SaveXmlClass(Path.Combine(DcfPath, gr.GetPatientNo(p.Kno), "Import", p.Satsueibi.ToString("yyyyMMdd") & n.ToString("00000000") & ".xml"), ir, GetType(ImageInfomation), False, gr) Then
                         NFil.FileDelete(Path.Combine(DcfPath, gr.GetPatientNo(p.Kno), "Import", p.Satsueibi.ToString("yyyyMMdd") & n.ToString("00000000") & ".jpg"))
-                        Throw New Exception("設定ファイルを保存できませんでした。ファイル名：" & Path.Combine(DcfPath, p.Kno, "Import", p.Satsueibi.ToString("yyyyMMdd") & n.ToString("00000000") & ".xml"))
+                        Throw New Exception("設定ファイルを保存できませんでした。ファイル名：" & Path.Combine(DcfPath, gr.GetPatientNo(p.Kno), "Import", p.Satsueibi.ToString("yyyyMMdd") & n.ToString("00000000") & ".xml"))
                     End If
                     ' n and bSat advance only after a successful save, so a failed picture's
                     ' number is taken by the next one.

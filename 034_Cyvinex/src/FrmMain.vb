@@ -38,6 +38,10 @@ Public Class FrmMain
             Exit Sub
         End If
         Tani = CInt(TxtTani.Text)
+        If Tani = 0 Then
+            MessageBox.Show("以降単位を設定してください。")
+            Exit Sub
+        End If
 
         If MessageBox.Show("一括インポート処理を開始します。コピー元と出力先は正しいですか？", "確認", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
 
@@ -75,9 +79,9 @@ Public Class FrmMain
                         tx = di.Name
                     End If
                     If IsNumeric(tx) Then
-                        ' A number outside Integer range throws, and the outer handler ends the
+                        ' A number outside Long range throws, and the outer handler ends the
                         ' whole run.
-                        kno = CInt(tx)
+                        kno = CLng(tx)
                         Dim kitm As New KItem
                         kiLst.Add(kitm)
                         kitm.D = di
@@ -131,13 +135,17 @@ Public Class FrmMain
 
                                         proc.Start()
                                         proc.WaitForExit()
+                                        Dim Succeeded As Boolean = (proc.ExitCode = 1)
+                                        proc.Dispose()
 
                                         ' Only exit code 1 advances MadeKno and the progress bar.
-                                        ' A failed batch leaves MadeKno where it was, so the final
-                                        ' call restarts from there.
-                                        If proc.ExitCode = 1 Then
+                                        ' A failed batch leaves MadeKno where it was and no later
+                                        ' batch runs, so the final call restarts from there.
+                                        If Succeeded Then
                                             MadeKno = ToNo
                                             PB.Value += Tani
+                                        Else
+                                            Exit For
                                         End If
                                         Application.DoEvents()
                                     End If
@@ -152,6 +160,7 @@ Public Class FrmMain
                                 proc.StartInfo.Arguments = " /f " & MadeKno & " /t " & TxtLastKno.Text & " /fp """ & fpath & """ /tp """ & tpath & """"
                                 proc.Start()
                                 proc.WaitForExit()
+                                proc.Dispose()
                             End If
 
                         Catch ex As Exception

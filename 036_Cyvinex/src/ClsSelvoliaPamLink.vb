@@ -36,11 +36,21 @@ Public Class ClsSelvoliaPamLink
         Dim intRecvLen As Integer = 0
         Dim mstream As New IO.MemoryStream
         Do
-            intRecvLen = objStm.Read(byteStx, 0, byteStx.Length)
+            Dim intWant As Integer
+            If mstream.Length > 3 Then
+                Dim lenbuf(3) As Byte
+                System.Buffer.BlockCopy(mstream.GetBuffer, 0, lenbuf, 0, 4)
+                Array.Reverse(lenbuf)
+                intWant = Math.Min(byteStx.Length, BitConverter.ToInt32(lenbuf, 0) - CInt(mstream.Length))
+            Else
+                intWant = 4 - CInt(mstream.Length)
+            End If
+            intRecvLen = objStm.Read(byteStx, 0, intWant)
             If intRecvLen = 0 Then
                 Throw New Exception("サーバとの通信が切断されました")
             End If
             mstream.Write(byteStx, 0, intRecvLen)
+            intLoopCnt = 0
 
             If mstream.Length > 3 Then
                 Dim headbuf(3) As Byte
@@ -56,8 +66,8 @@ Public Class ClsSelvoliaPamLink
             End If
             intLoopCnt = intLoopCnt + 1
             System.Threading.Thread.Sleep(10)
-            ' Each pass that still lacks a full frame sleeps 10 ms. The 101st such pass gives up,
-            ' so the sleeps add up to about one second plus the time spent blocked in Read.
+            ' Each pass that still lacks a full frame sleeps 10 ms. The count restarts whenever
+            ' bytes arrive, so only passes without new data count toward the limit.
             If intLoopCnt > 100 Then
                 Throw New Exception("サーバータイムアウト")
             End If
@@ -77,9 +87,9 @@ Public Class ClsSelvoliaPamLink
             ' so Type comes out as &H11, &H12, &HF2 or &HFF.
             System.Buffer.BlockCopy(byteStx, 4, tyearray, 0, 4)
             ret.Type = BitConverter.ToInt32(tyearray, 0)
-            ' Message gets intRecvLen - 8 elements and holds everything after the header. That
-            ' includes any bytes read past the declared length. A frame under 8 bytes makes the
-            ' copy throw, and Nothing is returned.
+            ' Message gets intRecvLen - 8 elements and holds everything after the header. Reading
+            ' stops at the declared length, so no bytes of a following frame are included. A frame
+            ' under 8 bytes makes the copy throw, and Nothing is returned.
             ReDim ret.Message(intRecvLen - 9)
             System.Buffer.BlockCopy(byteStx, 8, ret.Message, 0, intRecvLen - 8)
             Return ret

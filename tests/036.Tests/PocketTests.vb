@@ -42,6 +42,26 @@ Public Class PocketTests
     End Sub
 
     ''' <summary>
+    ''' An answer and the close that follows it at once are read as two frames.
+    ''' </summary>
+    <Fact>
+    Public Sub FramesSentBackToBackAreReadOneByOne()
+        Dim listener As New TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        Using client As New TcpClient()
+            client.Connect(IPAddress.Loopback, CType(listener.LocalEndpoint, IPEndPoint).Port)
+            client.ReceiveTimeout = 5000
+            Using server As TcpClient = listener.AcceptTcpClient()
+                Assert.True(ClsSelvoliaPamLink.SendMessage(server.GetStream, ClsSelvoliaPamLink.SendTypeEnum.Response, New Byte() {1, 2}))
+                Assert.True(ClsSelvoliaPamLink.SendMessage(server.GetStream, ClsSelvoliaPamLink.SendTypeEnum.Close, Nothing))
+                Assert.Equal(New Byte() {1, 2}, ClsSelvoliaPamLink.ReadMessage(client.GetStream).Message)
+                Assert.Equal(&HFF, ClsSelvoliaPamLink.ReadMessage(client.GetStream).Type)
+            End Using
+        End Using
+        listener.Stop()
+    End Sub
+
+    ''' <summary>
     ''' Clear (AllFlg False) takes the cached chart images of the day and keeps the record's own files;
     ''' AllFlg True takes those too. Another day's images stay.
     ''' </summary>

@@ -480,6 +480,12 @@ Partial Public Class WinPrint
             Try
 
                 IO.File.Copy(PdfV.FileName, pfn, True)
+            Catch ex As Exception
+                MessageBox.Show("ファイルをコピーできませんでした")
+                Me.IsEnabled = True
+                Return
+            End Try
+            Try
                 Dim t1 As New Thread(AddressOf ThumbnailWorker)
                 ' Join waits until the thumbnail is written, so the save completes before the
                 ' window is re-enabled.

@@ -508,6 +508,12 @@ Public Class WinPrint
             IInfo.KNo = Patient.KaruteNo
             Try
                 File.Copy(PdfV.FileName, Dest, True)
+            Catch ex As Exception
+                MessageBox.Show("ファイルをコピーできませんでした")
+                Me.IsEnabled = True
+                Exit Sub
+            End Try
+            Try
                 Dim renderer As RasterRenderer = New RasterRenderer("YOUR_REGISTRATION_NAME", "YOUR_REGISTRATION_KEY")
                 renderer.LoadDocumentFromFile(Dest)
                 renderer.Save(DestJpg, Bytescout.PDFRenderer.RasterImageFormat.Jpeg, 0, -1, 500)

@@ -185,11 +185,17 @@ Public Class WinPrint
             Try
                 ' Overwrite is on, so saving the same preview twice replaces the earlier copy.
                 File.Copy(PdfV.FileName, tgtfile, True)
+            Catch ex As Exception
+                MessageBox.Show("ファイルをコピーできませんでした")
+                Me.IsEnabled = True
+                Return
+            End Try
+            Try
 
                 '一時サムネール作成
                 Dim renderer As New RasterRenderer("licensee@company.example", "YOUR-LICENSE-KEY")
                 ' The thumbnail is rendered from the copied file in the patient folder, not
-                ' from the preview file. A failed copy or render is swallowed here.
+                ' from the preview file. A failed render is swallowed here.
                 renderer.LoadDocumentFromFile(tgtfile)
                 ' renders PDF page into JPG file (first page of the PDF document)
                 renderer.RenderPageToFile(0, RasterOutputFormat.JPG, img)
@@ -198,7 +204,7 @@ Public Class WinPrint
             Catch ex As Exception
             End Try
             ' This runs outside the Try above, so the metadata record is written even when the
-            ' copy or thumbnail failed.
+            ' thumbnail failed.
             GlobalRegistry.NXmlClass.SaveXmlClass(xml, II, GetType(ImageInfomation), False)
         End If
 

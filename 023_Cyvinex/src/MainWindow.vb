@@ -1067,6 +1067,12 @@ Public Class MainWindow
                 LI.KNo = KI.KaruteNo
                 Try
                     System.IO.File.Copy(PdfV.FileName, SFName, True)
+                Catch ex As Exception
+                    MessageBox.Show("ファイルをコピーできませんでした")
+                    Me.IsEnabled = True
+                    Exit Sub
+                End Try
+                Try
                     Dim rr As New Bytescout.PDFRenderer.RasterRenderer("YOUR_REGISTRATION_NAME", "YOUR_REGISTRATION_KEY")
                     rr.LoadDocumentFromFile(SFName)
                     rr.Save(ImgerImg, Bytescout.PDFRenderer.RasterImageFormat.JPEG, 0, -1, 500)

@@ -634,9 +634,15 @@ Class MainWindow
             Info.KNo = KI.KaruteNo
 
             Try
-                ' The copy overwrites an existing file. Copy or render failures are ignored, and
-                ' the record XML below is still written.
+                ' The copy overwrites an existing file. A copy failure stops the save; render
+                ' failures are ignored, and the record XML below is still written.
                 File.Copy(PdfV.FileName, ph, True)
+            Catch ex As Exception
+                MessageBox.Show("ファイルをコピーできませんでした")
+                Me.IsEnabled = True
+                Exit Sub
+            End Try
+            Try
                 Dim ren As Bytescout.PDFRenderer.RasterRenderer
                 ren = New Bytescout.PDFRenderer.RasterRenderer("YOUR_BYTESCOUT_REGISTRATION_NAME", "YOUR_BYTESCOUT_REGISTRATION_KEY")
                 ren.LoadDocumentFromFile(ph)

@@ -872,10 +872,16 @@ Public Class WinPrint
             IM.ImageType = ImageTypeEnum.PDF
             IM.SourceFile = FileName
             IM.KNo = KI.KaruteNo
-            ' A failed copy or render is swallowed here; the XML record below is still written and
-            ' listed in the main window.
+            ' A failed copy stops the save; a failed render is swallowed here, and the XML record
+            ' below is still written and listed in the main window.
             Try
                 IO.File.Copy(PdfV.FileName, DestFileName, True)
+            Catch ex As Exception
+                MessageBox.Show("ファイルをコピーできませんでした")
+                Me.IsEnabled = True
+                Exit Sub
+            End Try
+            Try
 
 
                 Dim renderer As RasterRenderer = New RasterRenderer("YOUR_BYTESCOUT_REGISTRATION_NAME", "YOUR_BYTESCOUT_REGISTRATION_KEY")

@@ -239,10 +239,16 @@ Partial Public Class WinPrint2
             II.ImageType = ImageTypeEnum.PDF
             II.SourceFile = FN
             II.KNo = KI.KaruteNo
-            ' Copy or thumbnail errors are ignored, and the XML record below is still written and
-            ' registered.
+            ' A copy error stops the save; thumbnail errors are ignored, and the XML record below is
+            ' still written and registered.
             Try
                 IO.File.Copy(PdfV.FileName, DestFN, True)
+            Catch ex As Exception
+                MessageBox.Show("ファイルをコピーできませんでした")
+                Me.IsEnabled = True
+                Exit Sub
+            End Try
+            Try
                 Dim r As New Bytescout.PDFRenderer.RasterRenderer("registered-user@company.example", "YOUR-BYTESCOUT-REGISTRATION-KEY")
                 r.LoadDocumentFromFile(DestFN)
                 r.Save(DestJpg, CType(1, RasterImageFormat), 0, -1, 500)

@@ -144,7 +144,7 @@ Public Class FrmMain
         e.PageSettings.Margins.Bottom = topmar
         e.PageSettings.Margins.Right = mar
 
-        Dim hname As String
+        Dim hname As String = "達人プラス"
 
         ' 前の文字列の最後からの位置
 
@@ -154,8 +154,10 @@ Public Class FrmMain
 
         startY = 0.0
         Using rKey As RegistryKey = Registry.LocalMachine.OpenSubKey("Software\Cyvinex\DE")
-            hname = CStr(rKey.GetValue("AppName", "達人プラス"))
-            rKey.Close()
+            If rKey IsNot Nothing Then
+                hname = CStr(rKey.GetValue("AppName", "達人プラス"))
+                rKey.Close()
+            End If
         End Using
         If hname = "達人プラス" Then
             string1 = "TO  : 株式会社サンプル　達人プラス登録係行"
@@ -366,6 +368,9 @@ Public Class FrmMain
 
 
         e.HasMorePages = False
+        MFont1.Dispose()
+        MFont14.Dispose()
+        MFont16.Dispose()
     End Sub
     Private Function StrWidth(ByVal g As Graphics, ByVal Str As String, ByVal Ft As Font) As Single
         Dim sf As SizeF
@@ -482,6 +487,7 @@ Public Class FrmMain
             bc.Type = DotNetBarcode.Types.QRCode
             bc.PrintCheckDigitChar = True
             bc.WriteBar(MakeUrlString(), 0, 0, myBitmap.Width, myBitmap.Height, g)
+            g.Dispose()
             QR.Visible = True
         Else
             QR.Visible = False

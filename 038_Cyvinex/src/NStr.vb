@@ -28,6 +28,7 @@ Public Class NStr
 		Str = Replace(Str, "|", "｜")
 		Str = Replace(Str, "<", "＜")
 		Str = Replace(Str, ">", "＞")
+		Str = Replace(Str, """", ChrW(&HFF02))
 		Return Str
 	End Function
 
@@ -229,11 +230,11 @@ Public Class NStr
 
 		If LenMbcs(StrData) > cSize Then
 			' n stops at the first prefix length whose Shift_JIS size exceeds cSize, then drops by
-			' two, so "ABCDE" with cSize 3 gives "AB".
+			' one, so "ABCDE" with cSize 3 gives "ABC".
 			Do Until LenMbcs(Mid(StrData, 1, n)) > cSize
 				n = n + 1
 			Loop
-			n = n - 2
+			n = n - 1
 			buf = Mid(StrData, 1, n)
 		Else
 			buf = StrData
@@ -253,12 +254,12 @@ Public Class NStr
 		Dim n As Integer = 1
 
 		If LenMbcs(StrData) > cSize Then
-			' Same loop as SizeChange, so "ABCDE" with cSize 3 returns "AB". Input that already
+			' Same loop as SizeChange, so "ABCDE" with cSize 3 returns "ABC". Input that already
 			' fits is returned as is.
 			Do Until LenMbcs(Mid(StrData, 1, n)) > cSize
 				n = n + 1
 			Loop
-			n = n - 2
+			n = n - 1
 			buf = Mid(StrData, 1, n)
 		Else
 			buf = StrData
@@ -319,7 +320,7 @@ Public Class NStr
 				tmp3 = tmp3 & tmp1 & vbCrLf
 			End If
 		Next
-		Return Mid$(tmp3, 1, tmp3.Length - 1)
+		Return Mid$(tmp3, 1, tmp3.Length - 2)
 	End Function
 
 	''' <summary>
@@ -339,7 +340,7 @@ Public Class NStr
 			If s <= 0 Then Return Str
 		Next i
 
-		Return Mid$(Str, 1, s)
+		Return Mid$(Str, 1, Math.Max(s - 1, 0))
 	End Function
 
 End Class

@@ -56,8 +56,8 @@ Public Class NSys
 			' failure returns 0.
 			Dim li As Long = CLng(grap.DpiX)
 			'後始末
-			grap = Nothing
-			wForm.Close() : wForm = Nothing
+			grap.Dispose() : grap = Nothing
+			wForm.Close() : wForm.Dispose() : wForm = Nothing
 			Return li
 		Catch ex As Exception
 			Return 0
@@ -103,8 +103,8 @@ Public Class NSys
 			Next
 			'後始末
 			c = Nothing
-			csc = Nothing
-			searcher = Nothing
+			csc.Dispose() : csc = Nothing
+			searcher.Dispose() : searcher = Nothing
 			Return rtn
 		Catch ex As Exception
 			Return ""
@@ -128,8 +128,8 @@ Public Class NSys
 			Next
 			'後始末
 			MO = Nothing
-			queryCol = Nothing
-			queryObj = Nothing
+			queryCol.Dispose() : queryCol = Nothing
+			queryObj.Dispose() : queryObj = Nothing
 			Return str
 		Catch ex As Exception
 			Return ""
@@ -153,8 +153,8 @@ Public Class NSys
 				str = CStr(MO("OSArchitecture"))
 			Next
 			MO = Nothing
-			queryCol = Nothing
-			queryObj = Nothing
+			queryCol.Dispose() : queryCol = Nothing
+			queryObj.Dispose() : queryObj = Nothing
 			' Only text beginning with "32" counts as 32-bit. Any other text returns True.
 			If Mid(str, 1, 2) = "32" Then
 				Return False
@@ -185,8 +185,8 @@ Public Class NSys
 			str = CStr(mem) & "MB"
 
 			MO = Nothing
-			queryCol = Nothing
-			queryObj = Nothing
+			queryCol.Dispose() : queryCol = Nothing
+			queryObj.Dispose() : queryObj = Nothing
 			Return str
 		Catch ex As Exception
 			Return ""
@@ -209,8 +209,8 @@ Public Class NSys
 				str = MO("Name").ToString()
 			Next
 			MO = Nothing
-			queryCol = Nothing
-			queryObj = Nothing
+			queryCol.Dispose() : queryCol = Nothing
+			queryObj.Dispose() : queryObj = Nothing
 
 			'スペースを半角一個にする
 			Dim ic As Integer
@@ -245,8 +245,8 @@ Public Class NSys
 				End If
 			Next
 			MO = Nothing
-			queryCol = Nothing
-			queryObj = Nothing
+			queryCol.Dispose() : queryCol = Nothing
+			queryObj.Dispose() : queryObj = Nothing
 			' When CSDVersion is null, the result ends in a trailing space.
 			Return str1 & " " & str2
 		Catch ex As Exception
@@ -339,8 +339,8 @@ Public Class NSys
 				End If
 			Next
 			MO = Nothing
-			queryCol = Nothing
-			queryObj = Nothing
+			queryCol.Dispose() : queryCol = Nothing
+			queryObj.Dispose() : queryObj = Nothing
 			' A missing maker or model leaves its side empty, so the joined text can start or end
 			' with a space.
 			str = strMaker & " " & strModel

@@ -68,9 +68,14 @@ Namespace System.Management
 
     Public Class ManagementObjectCollection
         Inherits List(Of ManagementObject)
+        Implements IDisposable
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
     End Class
 
     Public Class ManagementClass
+        Implements IDisposable
         Private ReadOnly ClassName As String
 
         Public Sub New(ByVal Path As String)
@@ -80,6 +85,9 @@ Namespace System.Management
         Public Function GetInstances() As ManagementObjectCollection
             Return Instances(ClassName)
         End Function
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
 
         Friend Shared Function Instances(ByVal ClassName As String) As ManagementObjectCollection
             Dim c As New ManagementObjectCollection

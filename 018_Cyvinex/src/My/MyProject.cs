@@ -142,11 +142,7 @@ namespace Cyvinex.My
 				// Disposes first, then clears the caller's field through the ref so the property
 				// reports no instance.
 				instance.Dispose();
-				ref T local = ref instance;
-
-                T t = default(T);
-
-                local = t;
+				instance = default(T);
             }
 			
 			[EditorBrowsable(EditorBrowsableState.Never)]
@@ -242,11 +238,7 @@ namespace Cyvinex.My
 			private void Dispose__Instance__<T>(ref T instance)
 			{
 				// Only clears the caller's reference; nothing is disposed here.
-				ref T local = ref instance;
-
-                T t = default(T);
-
-                local = t;
+				instance = default(T);
             }
 			
 			[EditorBrowsable(EditorBrowsableState.Never)]

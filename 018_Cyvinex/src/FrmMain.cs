@@ -196,15 +196,15 @@ namespace Cyvinex
 				if (RK != null)
 				{
 					// A missing value reads as an empty string, which is treated as no folder set.
-					string XE = Conversions.ToString(RK.GetValue("BaseFolder", ""));
-					if (Operators.CompareString(XE, "", false) != 0)
+					string Folder = Conversions.ToString(RK.GetValue("BaseFolder", ""));
+					if (Operators.CompareString(Folder, "", false) != 0)
 					{
-						hist[0] = XE;
-						Txt.Items.Add(XE);
+						hist[0] = Folder;
+						Txt.Items.Add(Folder);
 						// Shows the saved folder even when it no longer exists; the label below
 						// only warns.
 						Txt.SelectedIndex = 0;
-						if (!Directory.Exists(XE))
+						if (!Directory.Exists(Folder))
 						{
 							Lbl.Text = "現在接続されていません";
 						}
@@ -227,11 +227,11 @@ namespace Cyvinex
 					int I = 1;
 					do
 					{
-						string XE = Conversions.ToString(RK.GetValue("HIST" + Conversions.ToString(I), ""));
-						if (Operators.CompareString(XE, "", false) != 0)
+						string Folder = Conversions.ToString(RK.GetValue("HIST" + Conversions.ToString(I), ""));
+						if (Operators.CompareString(Folder, "", false) != 0)
 						{
-							Txt.Items.Add(XE);
-							hist[I] = XE;
+							Txt.Items.Add(Folder);
+							hist[I] = Folder;
 						}
 						I = (I + 1);
 					} while (I <= 5);
@@ -242,17 +242,17 @@ namespace Cyvinex
 		
 		private void CmdOK_Click(object sender, EventArgs e)
 		{
-			string XE = Txt.Text;
+			string Folder = Txt.Text;
 			
 			// The text is used as typed, so a path entered by hand is accepted only if it holds
 			// Iin.xml.
-			if (Directory.Exists(XE) && File.Exists(Path.Combine(XE, "Iin.xml")))
+			if (Directory.Exists(Folder) && File.Exists(Path.Combine(Folder, "Iin.xml")))
 			{
 				using (RegistryKey RK = Registry.LocalMachine.CreateSubKey(@"Software\Cyvinex\DE"))
 				{
 					if (RK != null)
 					{
-						RK.SetValue("BaseFolder", XE, RegistryValueKind.String);
+						RK.SetValue("BaseFolder", Folder, RegistryValueKind.String);
 						using (RegistryKey HK = Registry.LocalMachine.CreateSubKey(@"Software\Cyvinex\DE\History"))
 						{
 							if (HK != null)
@@ -272,7 +272,7 @@ namespace Cyvinex
 								// folder G, F is dropped.
 								for (int J = 0; J <= 5; J++)
 								{
-									if (!String.IsNullOrEmpty(hist[J]) && Operators.CompareString(Strings.StrConv(hist[J], VbStrConv.Lowercase, 0), Strings.StrConv(XE, VbStrConv.Lowercase, 0), false) != 0)
+									if (!String.IsNullOrEmpty(hist[J]) && Operators.CompareString(Strings.StrConv(hist[J], VbStrConv.Lowercase, 0), Strings.StrConv(Folder, VbStrConv.Lowercase, 0), false) != 0)
 									{
 										HK.SetValue("HIST" + Conversions.ToString(I), hist[J]);
 										
@@ -311,11 +311,11 @@ namespace Cyvinex
 			if (FBD.ShowDialog() == System.Windows.Forms.DialogResult.OK)
 			{
 				//'接続確認を行う
-				string XE = Path.Combine(FBD.SelectedPath, "Iin.xml");
+				string IinFile = Path.Combine(FBD.SelectedPath, "Iin.xml");
 				
 				// Checks for Iin.xml here so a wrong folder is rejected before it reaches the
 				// combo box.
-				if (File.Exists(XE))
+				if (File.Exists(IinFile))
 				{
 					Txt.Text = FBD.SelectedPath;
 				}

@@ -95,18 +95,18 @@ Module Module1
                     Dim Des As String = CType(RegDE.GetValue("InstallDir"), String)
                     ' The step's Plus set goes to the install folder, Sys to the system folder and
                     ' DCF to the data folder. A set whose folder does not exist counts as done.
-                    If Not CheckFolder(NFil.GetFullPath(DCFFolder, "Master\dSys\" & newver.ToString("0.00") & "\Plus"), Des) Then
+                    If Not CopyFolder(NFil.GetFullPath(DCFFolder, "Master\dSys\" & newver.ToString("0.00") & "\Plus"), Des) Then
                         Exit Sub
                     End If
                     Dim Src As String = NFil.GetFullPath(DCFFolder, "Master\dSys\" & newver.ToString("0.00") & "\Sys")
                     Des = CType(RegDE.GetValue("SystemFolder", Environment.GetFolderPath(Environment.SpecialFolder.System)), String)
-                    If Not CheckFolder(Src, Des) Then
+                    If Not CopyFolder(Src, Des) Then
                         Exit Sub
                     End If
 
                     Src = NFil.GetFullPath(DCFFolder, "Master\dSys\" & newver.ToString("0.00") & "\DCF")
                     Des = DCFFolder
-                    If Not CheckFolder(Src, Des, True) Then
+                    If Not CopyFolder(Src, Des, True) Then
                         Exit Sub
                     End If
 
@@ -157,7 +157,7 @@ Module Module1
     ''' Copies every file under Src to the same relative path under Des. It returns False on the
     ''' first file that cannot be written, leaving later files uncopied.
     ''' </summary>
-    Public Function CheckFolder(ByVal Src As String, ByVal Des As String, Optional ByVal OWCheck As Boolean = False) As Boolean
+    Public Function CopyFolder(ByVal Src As String, ByVal Des As String, Optional ByVal OWCheck As Boolean = False) As Boolean
         If Not System.IO.Directory.Exists(Src) Then
             Return True
         End If

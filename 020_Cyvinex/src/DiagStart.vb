@@ -107,21 +107,21 @@ Public Module DiagStart
         End If
         For ii As Integer = 1 To 50
             Dim S As String = KI.ShishikiSave.Substring(ii - 1, 1)
-            If S = CStr(0) Then
+            If S = "0" Then
                 DD1.KensashiSave &= "0"
-            ElseIf S = CStr(1) Then
+            ElseIf S = "1" Then
                 DD1.KensashiSave &= "1"
-            ElseIf S = CStr(2) Then
+            ElseIf S = "2" Then
                 DD1.KensashiSave &= "2"
-            ElseIf S = CStr(3) Then
+            ElseIf S = "3" Then
                 DD1.KensashiSave &= "1"
-            ElseIf S = CStr(4) Then
+            ElseIf S = "4" Then
                 DD1.KensashiSave &= "3"
-            ElseIf S = CStr(5) Then
+            ElseIf S = "5" Then
                 DD1.KensashiSave &= "3"
-            ElseIf S = CStr(6) Then
+            ElseIf S = "6" Then
                 DD1.KensashiSave &= "3"
-            ElseIf S = CStr(7) Then
+            ElseIf S = "7" Then
                 DD1.KensashiSave &= "3"
             End If
         Next

@@ -6,7 +6,6 @@ Imports System.Windows.Input
 Imports System.Windows.Media
 Imports System.Windows.Media.Imaging
 Imports System.Windows.Threading
-Imports NarcRegistry
 
 Partial Public Class MainWindow
 

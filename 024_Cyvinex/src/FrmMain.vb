@@ -370,7 +370,7 @@ Public Class FrmMain
                             Next
                             ' PMode is forced to 0 whatever BS.PlaqueMode gave, so PlaqueCalc
                             ' counts 4 surfaces on every tooth.
-                            PT.PMode = 0
+                            PT.PMode = PlaqueModeEnum.OLeary
                             For Each D As PlaqueScore In K.PlaqueScores
                                 Dim FDI As Integer = D.FDI
                                 If D.FDI > 48 Then
@@ -507,7 +507,7 @@ Public Class FrmMain
 
         Dim SCOUNT As Integer = 0
 
-        If PJ.PMode = 1 Then
+        If PJ.PMode = PlaqueModeEnum.Tsuho Then
             '大臼歯
             SCOUNT = 5
         Else

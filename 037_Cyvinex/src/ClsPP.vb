@@ -105,7 +105,7 @@ Public Class ClsPP
                     Ini.SetIniString("PLAQUE", "P4", PlqXml.PlaqueSave.Item(4))
                     Ini.SetIniString("PLAQUE", "P5", PlqXml.PlaqueSave.Item(5))
                     ' Plaque SOKUTEIHO is 0 only for PMode 0; every other mode writes 1.
-                    If PlqXml.PMode = 0 Then
+                    If PlqXml.PMode = PlaqueModeEnum.OLeary Then
                         Ini.SetIniString("PLAQUE", "SOKUTEIHO", "0")
                     Else
                         Ini.SetIniString("PLAQUE", "SOKUTEIHO", "1")

@@ -75,8 +75,8 @@ Public Class FrmMain
                     XFiles.Add(New DirectoryInfo(gr.GetPatientFolder(CStr(i))))
                 Next
             Else
-                Dim ABCDir As New DirectoryInfo(gr.GetBaseFolder())
-                For Each XDirectoryInfo As DirectoryInfo In ABCDir.GetDirectories()
+                Dim BaseDir As New DirectoryInfo(gr.GetBaseFolder())
+                For Each XDirectoryInfo As DirectoryInfo In BaseDir.GetDirectories()
                     ' Only folders with numeric names are taken as patient folders.
                     If IsNumeric(XDirectoryInfo.Name) Then
                         XFiles.Add(XDirectoryInfo)

@@ -41,7 +41,7 @@ Public Class FrmMain
         Me.Enabled = False
         Try
 
-            Dim XFiles As New List(Of DirectoryInfo)()
+            Dim XPatientDirs As New List(Of DirectoryInfo)()
 
             Dim Bitrate As Long
             ' The bitrate is passed in bits per second, so "4000kbps" at index 2 becomes 4000000. With
@@ -72,24 +72,24 @@ Public Class FrmMain
                     te.Text = ts.Text
                 End If
                 For i As Integer = CLng(ts.Text) To CLng(te.Text)
-                    XFiles.Add(New DirectoryInfo(gr.GetPatientFolder(CStr(i))))
+                    XPatientDirs.Add(New DirectoryInfo(gr.GetPatientFolder(CStr(i))))
                 Next
             Else
                 Dim BaseDir As New DirectoryInfo(gr.GetBaseFolder())
                 For Each XDirectoryInfo As DirectoryInfo In BaseDir.GetDirectories()
                     ' Only folders with numeric names are taken as patient folders.
                     If IsNumeric(XDirectoryInfo.Name) Then
-                        XFiles.Add(XDirectoryInfo)
+                        XPatientDirs.Add(XDirectoryInfo)
                     End If
                 Next
             End If
 
-            PB1.Maximum = XFiles.Count + 1
+            PB1.Maximum = XPatientDirs.Count + 1
             PB1.Value = 0
 
             ' Mono keeps an open key's values in memory and never sees what the converter writes,
             ' so the key is opened anew before and after each conversion.
-            For Each XPatientDir As DirectoryInfo In XFiles
+            For Each XPatientDir As DirectoryInfo In XPatientDirs
                 ' A number in the range may have no folder, and such numbers are skipped.
                 If XPatientDir.Exists Then
                     Dim FileLst As New List(Of FileInfo)()

@@ -120,12 +120,12 @@ namespace Cyvinex
         public string Register(out bool Ends)
         {
             Ends = true;
-            string text = gr.GetBaseFolder();
+            string targetFolder = gr.GetBaseFolder();
             if (!string.IsNullOrEmpty(this.sList[2]))
             {
-                string masterFolder = System.IO.Path.Combine(text, "master");
-                text = System.IO.Path.Combine(masterFolder, this.sList[2]);
-                if (!IsInsideFolder(masterFolder, text))
+                string masterFolder = System.IO.Path.Combine(targetFolder, "master");
+                targetFolder = System.IO.Path.Combine(masterFolder, this.sList[2]);
+                if (!IsInsideFolder(masterFolder, targetFolder))
                 {
                     Ends = false;
                     return "コピーに失敗しました";
@@ -133,13 +133,13 @@ namespace Cyvinex
             }
             else
             {
-                text = System.IO.Path.Combine(text, "master");
+                targetFolder = System.IO.Path.Combine(targetFolder, "master");
             }
-            if (!Directory.Exists(text))
+            if (!Directory.Exists(targetFolder))
             {
                 try
                 {
-                    Directory.CreateDirectory(text);
+                    Directory.CreateDirectory(targetFolder);
                 }
                 catch (System.Exception ex)
                 {
@@ -157,7 +157,7 @@ namespace Cyvinex
                     Ends = false;
                     return "コピーに失敗しました";
                 }
-                DirectoryInfo directoryInfo = new DirectoryInfo(text);
+                DirectoryInfo directoryInfo = new DirectoryInfo(targetFolder);
                 FileInfo[] fileInfoList = directoryInfo.GetFiles("*.xml");
                 foreach (FileInfo fileInfo in fileInfoList)
                 {
@@ -184,7 +184,7 @@ namespace Cyvinex
                 }
                 MaxID = MaxID + 1;
                 rCMaster.MasterNo = MaxID;
-                if (!GlobalRegistry.NXmlClass.SaveXmlClass(System.IO.Path.Combine(text, "RCMaster" + Conversions.ToString(MaxID) + ".xml"), rCMaster, typeof(RCMaster), false, null))
+                if (!GlobalRegistry.NXmlClass.SaveXmlClass(System.IO.Path.Combine(targetFolder, "RCMaster" + Conversions.ToString(MaxID) + ".xml"), rCMaster, typeof(RCMaster), false, null))
                 {
                     Ends = false;
                     return "コピーに失敗しました";
@@ -193,7 +193,7 @@ namespace Cyvinex
             else if (Operators.CompareString(this.sList[2], "KN", false) == 0)
             {
                 int MaxID = 0;
-                DirectoryInfo directoryInfo = new DirectoryInfo(text);
+                DirectoryInfo directoryInfo = new DirectoryInfo(targetFolder);
                 FileInfo[] fileInfoArray = directoryInfo.GetFiles("*.xml");
                 int index1 = 0;
                 while ((index1 < fileInfoArray.Length))
@@ -225,7 +225,7 @@ namespace Cyvinex
                 KNTTarget.SortNo = MaxID;
                 KNTTarget.ID = MaxID;
 
-                if (!GlobalRegistry.NXmlClass.SaveXmlClass(System.IO.Path.Combine(text, Conversions.ToString(MaxID) + ".xml"), KNTTarget, typeof(KNTemplateItem), false, null))
+                if (!GlobalRegistry.NXmlClass.SaveXmlClass(System.IO.Path.Combine(targetFolder, Conversions.ToString(MaxID) + ".xml"), KNTTarget, typeof(KNTemplateItem), false, null))
                 {
                     Ends = false;
                     return "コピーに失敗しました";
@@ -235,7 +235,7 @@ namespace Cyvinex
                 {
                     try
                     {
-                        File.Copy(System.IO.Path.Combine(Tmp, jfn), System.IO.Path.Combine(text, Conversions.ToString(MaxID) + ".jpg"), true);
+                        File.Copy(System.IO.Path.Combine(Tmp, jfn), System.IO.Path.Combine(targetFolder, Conversions.ToString(MaxID) + ".jpg"), true);
                     }
                     catch (System.Exception ex)
                     {
@@ -250,7 +250,7 @@ namespace Cyvinex
             {
                 try
                 {
-                    File.Copy(System.IO.Path.Combine(Tmp, xfn), System.IO.Path.Combine(text, xfn), true);
+                    File.Copy(System.IO.Path.Combine(Tmp, xfn), System.IO.Path.Combine(targetFolder, xfn), true);
                 }
                 catch (System.Exception ex)
                 {

@@ -161,14 +161,14 @@ namespace Cyvinex
                 FileInfo[] fileInfoList = directoryInfo.GetFiles("*.xml");
                 foreach (FileInfo fileInfo in fileInfoList)
                 {
-                    string text2 = fileInfo.Name;
-                    text2 = text2.Replace(fileInfo.Extension, "");
-                    text2 = text2.Replace("RCMaster", "");
-                    if (Information.IsNumeric(text2))
+                    string number = fileInfo.Name;
+                    number = number.Replace(fileInfo.Extension, "");
+                    number = number.Replace("RCMaster", "");
+                    if (Information.IsNumeric(number))
                     {
-                        if (MaxID < Conversions.ToInteger(text2))
+                        if (MaxID < Conversions.ToInteger(number))
                         {
-                            MaxID = Conversions.ToInteger(text2);
+                            MaxID = Conversions.ToInteger(number);
                         }
                     }
                     else

@@ -421,7 +421,7 @@ namespace Cyvinex
                                 {
                                     // Index tID in D is marked "1"; D has 91 slots, so the highest
                                     // mapped value, 48, fits.
-                                    info.D[tID] = Conversions.ToString(1);
+                                    info.D[tID] = "1";
                                 }
                             }
                         }

@@ -212,10 +212,10 @@ Partial Public Class WinCameraSetting
     Private Sub CmbCamera_SelectionChanged(sender As Object, e As System.Windows.Controls.SelectionChangedEventArgs) Handles CmbCamera.SelectionChanged
         If FFlg Then Exit Sub
         If CmbCamera.SelectedIndex = -1 Then Exit Sub
-        Dim frameSize = CType(CType(CmbCamera.SelectedItem, TextBlock).Tag, FilterInfo)
+        Dim camera = CType(CType(CmbCamera.SelectedItem, TextBlock).Tag, FilterInfo)
         ' Each camera change creates a new device from the stored moniker and rebuilds the
         ' port list.
-        LocalWebCam = New VideoCaptureDevice(frameSize.MonikerString)
+        LocalWebCam = New VideoCaptureDevice(camera.MonikerString)
         AllClear()
         SetPort()
     End Sub
@@ -223,10 +223,10 @@ Partial Public Class WinCameraSetting
     Private Sub CmbPort_SelectionChanged(sender As Object, e As System.Windows.Controls.SelectionChangedEventArgs) Handles CmbPort.SelectionChanged
         If FFlg Then Exit Sub
         If CmbPort.SelectedIndex = -1 Then Exit Sub
-        Dim frameSize As VideoInput
-        frameSize = CType(CType(CmbPort.SelectedItem, TextBlock).Tag, VideoInput)
+        Dim port As VideoInput
+        port = CType(CType(CmbPort.SelectedItem, TextBlock).Tag, VideoInput)
         ' The chosen input is applied to the device before the sizes are refilled.
-        LocalWebCam.CrossbarVideoInput = frameSize
+        LocalWebCam.CrossbarVideoInput = port
         SetSize()
     End Sub
 End Class

@@ -606,12 +606,12 @@ Class MainWindow
         ' The window stays disabled during the save and is re-enabled on every exit path below.
         Me.IsEnabled = False
         If PdfV.FileName <> "" AndAlso KI IsNot Nothing Then
-            Dim png As String = Path.GetFileName(PdfV.FileName)
+            Dim pdfName As String = Path.GetFileName(PdfV.FileName)
             ' The preview base name is reused, so X.pdf is saved as PDF\X.pdf, with PDF\X.xml and
             ' PDF\X.jpg beside it in the patient folder.
-            Dim ph As String = NFil.GetFullPath(gr.GetPatientFolder(KI.KaruteNo), "PDF\" & png)
-            Dim pf As String = NFil.GetFullPath(gr.GetPatientFolder(KI.KaruteNo), "PDF\" & Path.GetFileNameWithoutExtension(png) & ".xml")
-            Dim iph As String = NFil.GetFullPath(gr.GetPatientFolder(KI.KaruteNo), "PDF\" & Path.GetFileNameWithoutExtension(png) & ".jpg")
+            Dim ph As String = NFil.GetFullPath(gr.GetPatientFolder(KI.KaruteNo), "PDF\" & pdfName)
+            Dim pf As String = NFil.GetFullPath(gr.GetPatientFolder(KI.KaruteNo), "PDF\" & Path.GetFileNameWithoutExtension(pdfName) & ".xml")
+            Dim iph As String = NFil.GetFullPath(gr.GetPatientFolder(KI.KaruteNo), "PDF\" & Path.GetFileNameWithoutExtension(pdfName) & ".jpg")
 
             If NFil.FileExt(Path.GetDirectoryName(ph)) = False Then
                 Try
@@ -627,10 +627,10 @@ Class MainWindow
             Dim Info As New ImageInfomation
             Info.ExeID = ExeIDEnum.Medicine
             Info.PDFType = PDFTypeEnum.Medicine
-            Info.ID = png
+            Info.ID = pdfName
             Info.ImageDate = Today.ToString("yyyy/MM/dd")
             Info.ImageType = ImageTypeEnum.PDF
-            Info.SourceFile = png
+            Info.SourceFile = pdfName
             Info.KNo = KI.KaruteNo
 
             Try

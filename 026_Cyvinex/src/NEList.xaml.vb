@@ -382,7 +382,7 @@ Public Class NEList
         W.Owner = Me.MWindow
         ' The row changes only when the dialog returns True; a cancel leaves it as it was.
         If W.ShowDialog = True Then
-            Dim Item = CType(W.SelectedItem, MedicineMasterItem)
+            Dim Item = W.SelectedItem
             ni.tMeisyo.Text = Item.Meisyo
             ' An amount of zero or less is shown as a blank box instead of "0".
             If Item.Syohoryo > 0 Then

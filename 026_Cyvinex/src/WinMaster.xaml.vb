@@ -24,8 +24,7 @@ Public Class WinMaster
 
     End Sub
     Private Sub BTN_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
-        Dim tmp = CType(sender, Button).Tag
-        SelectedItem = CType(tmp, MedicineMasterItem)
+        SelectedItem = CType(CType(sender, Button).Tag, MedicineMasterItem)
         ' Setting DialogResult closes the dialog; SelectedItem stays Nothing if it closes any
         ' other way.
         DialogResult = True

@@ -107,7 +107,6 @@ Public Class Form1
         ' The patient card, pl.xml, other .xml and .csv files are never copied as files. Every
         ' other file overwrites a same-named file in the new folder.
         For Each fi As FileInfo In diol.GetFiles
-            Dim FM As String = Path.Combine(OldPatientFolder, "KI" & tKOld.Text & ".xml")
             If fi.Name.ToLower = ("KI" & tKOld.Text & ".xml").ToLower Then
                 ' An existing card under the new number is kept and not overwritten.
                 If Not System.IO.File.Exists(KI) AndAlso OldKI IsNot Nothing Then

@@ -286,19 +286,19 @@ Public Class NEList
                         Dim V As Double = CDbl(TB.Text)
                         Dim i As Integer
                         If Not TBEL.MItem.SubItems Is Nothing Then
-                        For i = 0 To TBEL.MItem.Level
-                            Dim MIS As RCMasterSubItem = TBEL.MItem.SubItems(i)
-                            ' Both bounds are inclusive and the lowest matching level wins. If
-                            ' level 0 is 0–10 and level 1 is 10–20, a value of 10 picks level 0.
-                            If MIS.Max >= V And V >= MIS.Min Then
-                                ' A changed index raises ComboBox_SelectionChanged, which replaces
-                                ' the notes with that level's Biko.
-                                TBEL.tCmb.SelectedIndex = i
-                                TBEL.SButton(i).IsChecked = True
-                                MWindow.SetData(Nothing)
-                                Exit For
-                            End If
-                        Next
+                            For i = 0 To TBEL.MItem.Level
+                                Dim MIS As RCMasterSubItem = TBEL.MItem.SubItems(i)
+                                ' Both bounds are inclusive and the lowest matching level wins. If
+                                ' level 0 is 0–10 and level 1 is 10–20, a value of 10 picks level 0.
+                                If MIS.Max >= V And V >= MIS.Min Then
+                                    ' A changed index raises ComboBox_SelectionChanged, which replaces
+                                    ' the notes with that level's Biko.
+                                    TBEL.tCmb.SelectedIndex = i
+                                    TBEL.SButton(i).IsChecked = True
+                                    MWindow.SetData(Nothing)
+                                    Exit For
+                                End If
+                            Next
                         End If
                         ' This runs for any numeric entry, even one that matches no level and
                         ' leaves the selection unchanged.

@@ -411,8 +411,8 @@ Public Class MainWindow
         ElseIf NotSave Then
             Return True
         Else
-            Dim barekey = MessageBox.Show("保存しますか", "", MessageBoxButton.YesNoCancel, MessageBoxImage.Question)
-            Select Case barekey
+            Dim answer = MessageBox.Show("保存しますか", "", MessageBoxButton.YesNoCancel, MessageBoxImage.Question)
+            Select Case answer
                 Case MessageBoxResult.Cancel
                     Return False
                 Case MessageBoxResult.Yes

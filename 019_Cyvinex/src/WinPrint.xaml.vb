@@ -487,7 +487,7 @@ Public Class WinPrint
             ' The PDF, its XML info and its JPEG share the preview's timestamp base name in the
             ' patient's PDF folder.
             Dim Dest As String = NFil.GetFullPath(Registry.GetPatientFolder(Patient.KaruteNo), "PDF\" & fname)
-            Dim Destjkl As String = NFil.GetFullPath(Registry.GetPatientFolder(Patient.KaruteNo), "PDF\" & Path.GetFileNameWithoutExtension(fname) & ".xml")
+            Dim DestXml As String = NFil.GetFullPath(Registry.GetPatientFolder(Patient.KaruteNo), "PDF\" & Path.GetFileNameWithoutExtension(fname) & ".xml")
             Dim DestJpg As String = NFil.GetFullPath(Registry.GetPatientFolder(Patient.KaruteNo), "PDF\" & Path.GetFileNameWithoutExtension(fname) & ".jpg")
             If Not NFil.FileExt(Path.GetDirectoryName(Dest)) Then
                 Try
@@ -519,7 +519,7 @@ Public Class WinPrint
                 renderer.Save(DestJpg, Bytescout.PDFRenderer.RasterImageFormat.Jpeg, 0, -1, 500)
             Catch ex As Exception
             End Try
-            GlobalRegistry.NXmlClass.SaveXmlClass(Destjkl, IInfo, GetType(ImageInfomation), False, Registry)
+            GlobalRegistry.NXmlClass.SaveXmlClass(DestXml, IInfo, GetType(ImageInfomation), False, Registry)
             Try
                 ' The portal copy is made only when AG_MYPAGE is 1, the clinic is not a light
                 ' install, and a portal folder is returned. The XML overwrites an existing copy;
@@ -528,7 +528,7 @@ Public Class WinPrint
                     If Not Registry.GetIinInfo.LightFlg Then
                         Dim agfolder As String = Functions.GetAGDataFolder(Registry, Patient.KaruteNo)
                         If agfolder <> "" Then
-                            NFil.FileCopy(Destjkl, NFil.GetFullPath(agfolder, Path.GetFileName(Destjkl)), True)
+                            NFil.FileCopy(DestXml, NFil.GetFullPath(agfolder, Path.GetFileName(DestXml)), True)
                             NFil.FileCopy(Dest, NFil.GetFullPath(agfolder, Path.GetFileName(Dest)), False)
                             Try
                                 Dim renderer As RasterRenderer = New RasterRenderer("YOUR_REGISTRATION_NAME", "YOUR_REGISTRATION_KEY")
@@ -541,7 +541,7 @@ Public Class WinPrint
                 End If
             Catch ex As Exception
             End Try
-            MWindow.sXInfo.Add(Destjkl)
+            MWindow.sXInfo.Add(DestXml)
             MWindow.TpNewFlg = True
             ViewHelper.ShowSave(Me.FindResource("BG"), Me.FindResource("BD"), Me, 500)
         End If

@@ -259,9 +259,9 @@ Public Class WinPrint
         Dim NewPage As Boolean = True
         ' The chart image is read from the patient's CP folder by examination date, and drawn only
         ' if it exists and the chart box has width.
-        Dim karuteno As String = NFil.GetFullPath(Registry.GetPatientFolder(Patient.KaruteNo), "CP\RC" & CurrentRecord.Kensabi.ToString("yyyyMMdd") & ".jpg")
-        If NFil.FileExt(karuteno) And PrintProfile.Chart.W > 0 Then
-            Dim ch As New PDF4NET.Graphics.Shapes.PDFImage(karuteno)
+        Dim ChartImage As String = NFil.GetFullPath(Registry.GetPatientFolder(Patient.KaruteNo), "CP\RC" & CurrentRecord.Kensabi.ToString("yyyyMMdd") & ".jpg")
+        If NFil.FileExt(ChartImage) And PrintProfile.Chart.W > 0 Then
+            Dim ch As New PDF4NET.Graphics.Shapes.PDFImage(ChartImage)
             Dim size As Drawing.Rectangle = GetPosition(LayoutPosition.TopCenter, ch.Width, ch.Height, PrintProfile.Chart)
             g.DrawImage(ch, size.X, size.Y, size.Width, size.Height, 0, PDF4NET.Graphics.Shapes.PDFKeepAspectRatio.Expand)
         End If

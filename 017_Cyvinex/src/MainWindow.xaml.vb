@@ -41,8 +41,8 @@ Public Class MainWindow
         KL.Clear()
         ' KL lists plan dates newest first. The calendar and the date picker take their choices
         ' from it.
-        Dim __ = From n1 In CKLst Order By (n1.Sakuseibi) Descending
-        For Each n1 In __
+        Dim NewestFirst = From n1 In CKLst Order By (n1.Sakuseibi) Descending
+        For Each n1 In NewestFirst
             KL.Add(n1.Sakuseibi)
         Next
     End Sub

@@ -544,11 +544,11 @@ Public Class MainWindow
                 UI.Owner = Me
                 UI.SelectedDate = CDate(tDate.Text)
                 If UI.ShowCalendar() = True Then
-                    Dim cki2 = (From n In KL Where n = UI.SelectedDate).FirstOrDefault
+                    Dim TakenDate = (From n In KL Where n = UI.SelectedDate).FirstOrDefault
                     ' A date that already has a saved plan is refused, so the rename cannot
                     ' overwrite it. The file itself moves only on the next successful DataSave,
                     ' which deletes the OldDate file; after several changes that is the first date.
-                    If cki2 = Nothing Then
+                    If TakenDate = Nothing Then
                         If OldDate = Nothing Then OldDate = CDate(tDate.Text)
                         tDate.Text = UI.SelectedDate
                         CKI.Sakuseibi = UI.SelectedDate

@@ -251,22 +251,22 @@ Public Class UINImageList
 
     Public Shadows Sub VisibleChange()
         For Each cImageListItem In Me.Items
-            Dim ZZZ = True
+            Dim IsShown = True
             cImageListItem.MainBorder.Visibility = Visibility.Collapsed
 
             '表示対象においては
             If Not Me.DateAll Then
                 If cImageListItem.ImageInfo.ImageDate <> _Hyojibi Then
-                    ZZZ = False
+                    IsShown = False
                 End If
             Else
                 'すべてなのじゃよ
                 If BS.PictureAllYear > 0 AndAlso cImageListItem.ImageInfo.ImageDate < DateAdd(DateInterval.Year, BS.PictureAllYear * -1, Today) Then
-                    ZZZ = False
+                    IsShown = False
                 End If
             End If
 
-            If ZZZ Then
+            If IsShown Then
                 cImageListItem.MainBorder.Visibility = Visibility.Visible
             Else
                 cImageListItem.MainBorder.Visibility = Visibility.Collapsed

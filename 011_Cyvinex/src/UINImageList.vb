@@ -569,9 +569,9 @@ Public Class UINImageList
                     ' If loading fails, BigThumbnailImage stays Nothing and the item keeps its
                     ' small thumbnail.
                     Try
-                        Dim Zgo As New BitmapImage
-                        Functions.ReadBitmapImageFromStream(Zgo, ThumFile)
-                        cII.BigThumbnailImage = Zgo
+                        Dim BigImage As New BitmapImage
+                        Functions.ReadBitmapImageFromStream(BigImage, ThumFile)
+                        cII.BigThumbnailImage = BigImage
 
 
                     Catch ex As Exception

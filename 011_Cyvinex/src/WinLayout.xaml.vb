@@ -288,10 +288,10 @@ Public Class WinLayout
     Private Sub Cmb_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles Cmb.SelectionChanged
         ' Items holds every loaded template, and only those whose GroupMei equals the chosen group
         ' name get buttons.
-        Dim ZZZ = Items.Where(Function(c) c.GroupMei = Cmb.SelectedItem)
-        Dim ZZZ2 = ZZZ.OrderBy(Function(c) c.SortNo)
+        Dim GroupItems = Items.Where(Function(c) c.GroupMei = Cmb.SelectedItem)
+        Dim SortedItems = GroupItems.OrderBy(Function(c) c.SortNo)
         IL.Children.Clear()
-        For Each Item In ZZZ2
+        For Each Item In SortedItems
             Dim NextItem As New BtnItem
             NextItem.Item = Item
 

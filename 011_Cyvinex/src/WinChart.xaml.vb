@@ -54,7 +54,7 @@ Public Class WinChart
         Dim SC As New List(Of Integer)
         Dim nSC As New List(Of Integer)
         Dim Plaque As New List(Of Integer)
-        Dim bob As New List(Of Integer)
+        Dim Bop As New List(Of Integer)
         Dim Pisa As New List(Of Integer)
 
         ' An index outside 0-4, such as -1, leaves the axis maximum unchanged; 110 for "100％"
@@ -145,7 +145,7 @@ Public Class WinChart
                 ' A bleeding-only exam supplies BOP but repeats the previous pocket and PISA
                 ' values, or 0 on the first date.
                 If di.OnlyB Then
-                    bob.Add(di.BOP)
+                    Bop.Add(di.BOP)
                     If i = 0 Then
                         nSC.Add(0)
                         SC.Add(0)
@@ -158,7 +158,7 @@ Public Class WinChart
                 Else
                     nSC.Add(di.PI4)
                     SC.Add(di.PI6)
-                    bob.Add(di.BOP)
+                    Bop.Add(di.BOP)
                     Pisa.Add(di.PISA)
                 End If
 
@@ -173,12 +173,12 @@ Public Class WinChart
                 If i = 0 Then
                     nSC.Add(0)
                     SC.Add(0)
-                    bob.Add(0)
+                    Bop.Add(0)
                     Pisa.Add(0)
                 Else
                     nSC.Add(nSC(i - 1))
                     SC.Add(SC(i - 1))
-                    bob.Add(bob(i - 1))
+                    Bop.Add(Bop(i - 1))
                     Pisa.Add(Pisa(i - 1))
                 End If
             End If
@@ -215,7 +215,7 @@ Public Class WinChart
             For j = 0 To Flg1 - 1
                 nSC(j) = nSC(Flg1)
                 SC(j) = SC(Flg1)
-                bob(j) = bob(Flg1)
+                Bop(j) = Bop(Flg1)
                 Pisa(j) = Pisa(Flg1)
             Next
         End If
@@ -261,7 +261,7 @@ Public Class WinChart
 
         ds2.ValuesSource = nSC.ToArray
         ds3.ValuesSource = SC.ToArray
-        ds4.ValuesSource = bob.ToArray
+        ds4.ValuesSource = Bop.ToArray
 
         C1C.Data.ItemNames = La
         C1C.Data.Children.Add(ds2)

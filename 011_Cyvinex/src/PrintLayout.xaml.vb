@@ -283,7 +283,7 @@ Partial Public Class PrintLayout
             Dim Btn As BtnItem = Button.DataContext
             Dim Unq As Integer
             Dim fName As String
-            Dim step1 As String = Path.GetDirectoryName(Btn.Item.FileName).GetFullPath(Path.GetFileNameWithoutExtension(Btn.Item.FileName))
+            Dim BasePath As String = Path.GetDirectoryName(Btn.Item.FileName).GetFullPath(Path.GetFileNameWithoutExtension(Btn.Item.FileName))
             ' Finds the first unused suffix by checking only the .xml file, e.g. with A-1.xml
             ' present the copy becomes A-2. If 1 to 100 are all taken, Unq stays 0 and the copy is
             ' named A-0.
@@ -297,10 +297,10 @@ Partial Public Class PrintLayout
             ' Base path without extension; the .xml, .pdf, .docx and .jpg of the template are each
             ' copied under it.
             fName = Path.GetDirectoryName(Btn.Item.FileName).GetFullPath(Path.GetFileNameWithoutExtension(Btn.Item.FileName) & "-" & Unq)
-            NFil.FileCopy(step1 & ".xml", fName & ".xml", False)
-            NFil.FileCopy(step1 & ".pdf", fName & ".pdf", False)
-            NFil.FileCopy(step1 & ".docx", fName & ".docx", False)
-            NFil.FileCopy(step1 & ".jpg", fName & ".jpg", False)
+            NFil.FileCopy(BasePath & ".xml", fName & ".xml", False)
+            NFil.FileCopy(BasePath & ".pdf", fName & ".pdf", False)
+            NFil.FileCopy(BasePath & ".docx", fName & ".docx", False)
+            NFil.FileCopy(BasePath & ".jpg", fName & ".jpg", False)
             Dim SI As Integer = Cmb.SelectedIndex
             MakeList()
             ' The index is restored by position in the rebuilt, sorted group list, so it points to
@@ -318,13 +318,13 @@ Partial Public Class PrintLayout
             Dim ContextMenuData = DirectCast(EventMenuItem.Parent, ContextMenu)
             Dim Button = DirectCast(ContextMenuData.PlacementTarget, RadioButton)
             Dim Btn As BtnItem = Button.DataContext
-            Dim step1 As String = Path.GetDirectoryName(Btn.Item.FileName).GetFullPath(Path.GetFileNameWithoutExtension(Btn.Item.FileName))
+            Dim BasePath As String = Path.GetDirectoryName(Btn.Item.FileName).GetFullPath(Path.GetFileNameWithoutExtension(Btn.Item.FileName))
             ' The four files sharing the base name are deleted only after confirmation.
             If MessageBox.Show("削除してもよろしいですか", "", MessageBoxButton.YesNo, MessageBoxImage.Question) = MessageBoxResult.Yes Then
-                NFil.FileDelete(step1 & ".xml")
-                NFil.FileDelete(step1 & ".pdf")
-                NFil.FileDelete(step1 & ".docx")
-                NFil.FileDelete(step1 & ".jpg")
+                NFil.FileDelete(BasePath & ".xml")
+                NFil.FileDelete(BasePath & ".pdf")
+                NFil.FileDelete(BasePath & ".docx")
+                NFil.FileDelete(BasePath & ".jpg")
                 Dim SI As Integer = Cmb.SelectedIndex
                 MakeList()
                 Cmb.SelectedIndex = SI

@@ -66,7 +66,7 @@ Public Class WinPrintDateSelect4
         Dim Cmd As Controls.Button = sender
 
         ' With no default set, the click only runs Clear.
-        If DefDate <> CDate(#12:00:00 AM#) Then
+        If DefDate <> #12:00:00 AM# Then
             Select Case Cmd.Name
                 Case "CmdM1"
                     SelectedDate(0) = DefDate

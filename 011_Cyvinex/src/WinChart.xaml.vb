@@ -401,9 +401,9 @@ Public Class WinChart
             If ClinicalPath.Exists Then
                 For Each SelFile As FileInfo In ClinicalPath.GetFiles("PLAQUE*.xml")
 
-                    Dim sdri As PlaqueItem = DirectCast(GlobalRegistry.NXmlClass.LoadXmlClass(SelFile.FullName, GetType(PlaqueItem)), PlaqueItem)
-                    If sdri IsNot Nothing Then
-                        Me.PlaqueList.Add(sdri)
+                    Dim Exam As PlaqueItem = DirectCast(GlobalRegistry.NXmlClass.LoadXmlClass(SelFile.FullName, GetType(PlaqueItem)), PlaqueItem)
+                    If Exam IsNot Nothing Then
+                        Me.PlaqueList.Add(Exam)
                     End If
 
                 Next
@@ -415,12 +415,12 @@ Public Class WinChart
             If ClinicalPath.Exists Then
                 For Each SelFile As FileInfo In ClinicalPath.GetFiles("POCKET*.xml")
 
-                    Dim sdri As PocketItem = DirectCast(GlobalRegistry.NXmlClass.LoadXmlClass(SelFile.FullName, GetType(PocketItem)), PocketItem)
-                    If sdri IsNot Nothing Then
+                    Dim Exam As PocketItem = DirectCast(GlobalRegistry.NXmlClass.LoadXmlClass(SelFile.FullName, GetType(PocketItem)), PocketItem)
+                    If Exam IsNot Nothing Then
                         ' CalcPocket is run on each loaded pocket exam before it is added to the
                         ' list.
-                        PPFunction.CalcPocket(sdri, KI, BS)
-                        Me.PocketList.Add(sdri)
+                        PPFunction.CalcPocket(Exam, KI, BS)
+                        Me.PocketList.Add(Exam)
                     End If
 
                 Next

@@ -278,7 +278,6 @@ Public Class KokuImage
                 Return False
             End If
             RISave = New RasterImage(RasterMemoryFlags.Conventional, RI1.ImageWidth, RI1.ImageHeight * 2 + 100, 24, RasterByteOrder.Bgr, RasterViewPerspective.TopLeft, Nothing, IntPtr.Zero, 0)
-            Dim Fillcmmd As New Leadtools.ImageProcessing.FillCommand
             FillCmd.Color = New RasterColor(255, 255, 255)
             FillCmd.Run(RISave)
             ' This local hides the shared BaseCombine field, so the chart's own combine target is
@@ -735,7 +734,6 @@ Public Class KokuImage
             RI1.AddColorToRegion(regionColor, RasterRegionCombineMode.SetNot)
             Dim RG1 As RasterRegion = RI1.GetRegion(Nothing)
             Dim RI2 As New RasterImage(RasterMemoryFlags.Conventional, W(sNo), H(sNo), 24, RasterByteOrder.Bgr, RasterViewPerspective.TopLeft, Nothing, IntPtr.Zero, 0)
-            Dim FillCmmd As New Leadtools.ImageProcessing.FillCommand
             Dim CombineCmmd As New CombineFastCommand
             RI1.MakeRegionEmpty()
             ' Nothing, which is Color.Empty, means no tint. Any color built with FromArgb counts

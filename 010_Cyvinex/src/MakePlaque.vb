@@ -92,7 +92,6 @@ Public Class MakePlaque
             Dim gFont As New System.Drawing.Font("Meiryo", CSng(UnitSize / 6))
             With G.Graphics
                 Dim P As New System.Drawing.Pen(Brushes.Black, 1)
-                Dim BP As New System.Drawing.Pen(Brushes.Gray, 1)
                 Dim blackBrush As SolidBrush = Brushes.Black
                 Dim redBrush As SolidBrush = Brushes.Red
                 Dim graybrush As SolidBrush = Brushes.Gray

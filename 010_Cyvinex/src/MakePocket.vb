@@ -171,7 +171,6 @@ Public Class MakePocket
             Dim graphics As System.Drawing.Graphics = container.Graphics
 
             Dim myPen As New System.Drawing.Pen(Brushes.Black, 1)
-            Dim mypen2 As New System.Drawing.Pen(Brushes.Gray, 1)
             ' Bleeding, pus and combined colours come from BS as HTML colour strings parsed by
             ' ColorTranslator.FromHtml.
             Dim _SyuketsuColor As New System.Drawing.SolidBrush(ColorTranslator.FromHtml(BS.ColorInfo.PocketSyuketsu))
@@ -179,9 +178,7 @@ Public Class MakePocket
             Dim _SyuketsuHainoColor As New System.Drawing.SolidBrush(ColorTranslator.FromHtml(BS.ColorInfo.PocketSyuketsuHaino))
 
             Dim _BlackColor As System.Drawing.SolidBrush = Brushes.Black
-            Dim _RedColor As System.Drawing.SolidBrush = Brushes.Red
             Dim _GrayColor As System.Drawing.SolidBrush = Brushes.Gray
-            Dim _WhiteColor As System.Drawing.SolidBrush = Brushes.White
             Dim _Color As System.Drawing.SolidBrush
             Dim _BackColor(48) As System.Drawing.SolidBrush
             Dim tmpString As String = ""
@@ -697,15 +694,12 @@ Public Class MakePocket
             Dim graphics As System.Drawing.Graphics = container.Graphics
 
             Dim myPen As New System.Drawing.Pen(Brushes.Black, 1)
-            Dim mypen2 As New System.Drawing.Pen(Brushes.Gray, 1)
             Dim _SyuketsuColor As New System.Drawing.SolidBrush(ColorTranslator.FromHtml(BS.ColorInfo.PocketSyuketsu))
             Dim _HainoColor As New System.Drawing.SolidBrush(ColorTranslator.FromHtml(BS.ColorInfo.PocketHaino))
             Dim _SyuketsuHainoColor As New System.Drawing.SolidBrush(ColorTranslator.FromHtml(BS.ColorInfo.PocketSyuketsuHaino))
 
             Dim _BlackColor As System.Drawing.SolidBrush = Brushes.Black
-            Dim _RedColor As System.Drawing.SolidBrush = Brushes.Red
             Dim _GrayColor As System.Drawing.SolidBrush = Brushes.Gray
-            Dim _WhiteColor As System.Drawing.SolidBrush = Brushes.White
             Dim _Color As System.Drawing.SolidBrush
             Dim _BackColor(48) As System.Drawing.SolidBrush
             Dim tmpString As String = ""

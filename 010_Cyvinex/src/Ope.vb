@@ -194,7 +194,6 @@ Public Class Ope
                 img.DoyoImageMode = bs.PocketDoyoImgMode
                 img.DoyoRomaMode = bs.PocketDoyoRomaMode
                 img.PocketOnlyB = pj.OnlyB
-                Dim pocket(50, 3) As Integer
 
                 For nD As Integer = 1 To 4
                     For nW As Integer = 1 To 8
@@ -337,8 +336,6 @@ Public Class Ope
                 img.Doyo0Mode = bs.PocketDoyo0Mode
                 img.DoyoImageMode = bs.PocketDoyoImgMode
                 img.DoyoRomaMode = bs.PocketDoyoRomaMode
-
-                Dim pocket(50, 3) As Integer
 
                 For nD As Integer = 1 To 4
                     For nW As Integer = 1 To 8

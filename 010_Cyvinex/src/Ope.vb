@@ -368,21 +368,21 @@ Public Class Ope
                                 img.Mode(n) = 9
                         End Select
                         Dim pMax As Integer = 0
-                        ' pMin starts at 0 and keeps the largest AL value, in the same way pMax
+                        ' alMax starts at 0 and keeps the largest AL value, in the same way pMax
                         ' does for pockets, so negative AL values are drawn as 0.
-                        Dim pMin As Integer = 0
+                        Dim alMax As Integer = 0
                         If pj.Pocket(1, n) > pMax Then pMax = pj.Pocket(1, n)
                         If pj.Pocket(2, n) > pMax Then pMax = pj.Pocket(2, n)
                         If pj.Pocket(3, n) > pMax Then pMax = pj.Pocket(3, n)
                         If pj.Pocket(4, n) > pMax Then pMax = pj.Pocket(4, n)
                         If pj.Pocket(5, n) > pMax Then pMax = pj.Pocket(5, n)
                         If pj.Pocket(6, n) > pMax Then pMax = pj.Pocket(6, n)
-                        If pj.AL(1, n) > pMin Then pMin = pj.AL(1, n)
-                        If pj.AL(2, n) > pMin Then pMin = pj.AL(2, n)
-                        If pj.AL(3, n) > pMin Then pMin = pj.AL(3, n)
-                        If pj.AL(4, n) > pMin Then pMin = pj.AL(4, n)
-                        If pj.AL(5, n) > pMin Then pMin = pj.AL(5, n)
-                        If pj.AL(6, n) > pMin Then pMin = pj.AL(6, n)
+                        If pj.AL(1, n) > alMax Then alMax = pj.AL(1, n)
+                        If pj.AL(2, n) > alMax Then alMax = pj.AL(2, n)
+                        If pj.AL(3, n) > alMax Then alMax = pj.AL(3, n)
+                        If pj.AL(4, n) > alMax Then alMax = pj.AL(4, n)
+                        If pj.AL(5, n) > alMax Then alMax = pj.AL(5, n)
+                        If pj.AL(6, n) > alMax Then alMax = pj.AL(6, n)
                         Dim s As Integer = 0
                         If pj.Syuketsu(1, n) = 1 And pj.Haino(1, n) = 1 Then s = 3
                         If pj.Syuketsu(2, n) = 1 And pj.Haino(2, n) = 1 Then s = 3
@@ -412,8 +412,8 @@ Public Class Ope
                         ' 6 and Pocket5 4. Pocket is later replaced by Pocket3 and then Pocket5
                         ' before the line and bar steps. The difference therefore reaches only
                         ' MakeShiretsuImages, SetSyuketsu, SetDoyoNumber and the reversed branch.
-                        img.Pocket(n, 1) = pMin - pMax
-                        img.Pocket3(n, 1) = pMin
+                        img.Pocket(n, 1) = alMax - pMax
+                        img.Pocket3(n, 1) = alMax
                         img.Pocket5(n, 1) = pMax
 
                     Next

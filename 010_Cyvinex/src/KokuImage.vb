@@ -1743,7 +1743,7 @@ Public Class KokuImage
     End Sub
 
     Public Sub SetByomei(ByVal sNo As Integer)
-        Dim NoLick As Integer = sNo \ 10
+        Dim Quadrant As Integer = sNo \ 10
         Using Img As New RasterImageGdiPlusGraphicsContainer(RIShiretsu)
             ' The Return still disposes the graphics container, because it sits inside the Using
             ' block.
@@ -1753,7 +1753,7 @@ Public Class KokuImage
             Dim Top As Single
             Dim DFont As Font
             Dim XCnt = 0
-            If NoLick < 3 Then
+            If Quadrant < 3 Then
                 Top = T(sNo)
             Else
                 Top = T(sNo) + H34Height
@@ -1772,7 +1772,7 @@ Public Class KokuImage
                     Exit Do
                 Loop
 
-                If NoLick < 3 Then
+                If Quadrant < 3 Then
                     g1.DrawString(Str1, DFont, Brushes.Black, L(sNo) + W(sNo) / 2 - Sz.Width / 2, Top)
                     Top += Sz.Height
                 Else

@@ -1156,12 +1156,12 @@ Public Class MakePocket
 
 
     ''' <summary>
-    ''' Chooses which of the four triangles site No (1-4) is drawn in for quadrant Mode. Quadrant 1
+    ''' Chooses which of the four triangles site No (1-4) is drawn in for Quadrant. Quadrant 1
     ''' is the identity. Quadrant 2 swaps 1 and 3, a left-right mirror. Quadrant 4 swaps 2 and 4, a
     ''' top-bottom mirror. Quadrant 3 applies both swaps. Any other input gives 1.
     ''' </summary>
-    Private Function GetPosition(ByVal Mode As Integer, No As Integer) As Integer
-        Select Case Mode
+    Private Function GetPosition(ByVal Quadrant As Integer, No As Integer) As Integer
+        Select Case Quadrant
             Case 1
                 Return No
             Case 2
@@ -1206,8 +1206,8 @@ Public Class MakePocket
     ''' therefore grow away from the centre in every quadrant. In quadrants 1 and 4 positions
     ''' outside 1-8 give 0; in quadrants 2 and 3 they are returned unchanged.
     ''' </summary>
-    Private Function ReverseNo(ByVal Mode As Integer, No As Integer) As Integer
-        If Mode = 1 Or Mode = 4 Then
+    Private Function ReverseNo(ByVal Quadrant As Integer, No As Integer) As Integer
+        If Quadrant = 1 Or Quadrant = 4 Then
             Select Case No
                 Case 1
                     Return 8
@@ -1236,8 +1236,8 @@ Public Class MakePocket
     ''' Column (0-2) of site 1-6 within a tooth's 3 x 2 grid. Quadrants 2 and 3 mirror quadrants 1
     ''' and 4, so there sites 1-3 run right to left. Unknown quadrants or sites give 0.
     ''' </summary>
-    Private Function GetHPosition(ByVal Mode As Integer, No As Integer) As Integer
-        If Mode = 1 Or Mode = 4 Then
+    Private Function GetHPosition(ByVal Quadrant As Integer, No As Integer) As Integer
+        If Quadrant = 1 Or Quadrant = 4 Then
             Select Case No
                 Case 1
                     Return 0
@@ -1252,7 +1252,7 @@ Public Class MakePocket
                 Case 6
                     Return 2
             End Select
-        ElseIf Mode = 2 Or Mode = 3 Then
+        ElseIf Quadrant = 2 Or Quadrant = 3 Then
             Select Case No
                 Case 1
                     Return 2
@@ -1275,8 +1275,8 @@ Public Class MakePocket
     ''' the bottom row in the lower ones. So they always lie on the side away from the tooth line.
     ''' Unknown input gives 0.
     ''' </summary>
-    Private Function GetVPosition(ByVal Mode As Integer, No As Integer) As Integer
-        If Mode = 1 Or Mode = 2 Then
+    Private Function GetVPosition(ByVal Quadrant As Integer, No As Integer) As Integer
+        If Quadrant = 1 Or Quadrant = 2 Then
             Select Case No
                 Case 1
                     Return 0
@@ -1291,7 +1291,7 @@ Public Class MakePocket
                 Case 6
                     Return 1
             End Select
-        ElseIf Mode = 3 Or Mode = 4 Then
+        ElseIf Quadrant = 3 Or Quadrant = 4 Then
             Select Case No
                 Case 1
                     Return 1

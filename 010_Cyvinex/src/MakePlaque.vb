@@ -228,8 +228,8 @@ Public Class MakePlaque
     ''' keep tooth 1 next to the midline. Example: quadrant 1 tooth 1 goes in column 8, quadrant 2
     ''' tooth 1 in column 1. Values outside 1 to 8 give 0.
     ''' </summary>
-    Private Function ReverseNo(ByVal Mode As Integer, ByVal No As Integer) As Integer
-        If Mode = 1 Or Mode = 4 Then
+    Private Function ReverseNo(ByVal Quadrant As Integer, ByVal No As Integer) As Integer
+        If Quadrant = 1 Or Quadrant = 4 Then
             Select Case No
                 Case 1
                     Return 8
@@ -259,10 +259,10 @@ Public Class MakePlaque
     ''' Quadrant 1 keeps k as is, quadrant 2 swaps left and right, quadrant 4 swaps top and bottom,
     ''' and quadrant 3 swaps both. Any k other than 1 to 4 passes through unchanged.
     ''' </summary>
-    Private Function GetPosition(ByVal Mode As Integer, ByVal No As Integer) As Integer
-        If Mode = 1 Then
+    Private Function GetPosition(ByVal Quadrant As Integer, ByVal No As Integer) As Integer
+        If Quadrant = 1 Then
             Return No
-        ElseIf Mode = 2 Then
+        ElseIf Quadrant = 2 Then
             If No = 2 Then
                 Return 4
             ElseIf No = 4 Then
@@ -270,7 +270,7 @@ Public Class MakePlaque
             Else
                 Return No
             End If
-        ElseIf Mode = 3 Then
+        ElseIf Quadrant = 3 Then
             If No = 1 Then
                 Return 3
             ElseIf No = 2 Then

@@ -2240,8 +2240,8 @@ Public Class KokuImage
     End Sub
 
 
-    Private Function ReverseNo(ByVal Mode As Integer, ByVal No As Integer) As Integer
-        If Mode = 2 Or Mode = 3 Then
+    Private Function ReverseNo(ByVal Quadrant As Integer, ByVal No As Integer) As Integer
+        If Quadrant = 2 Or Quadrant = 3 Then
             Return No
         Else
             Select Case No

@@ -170,20 +170,20 @@ Public Class FrmMain
 
 
     Private Sub CmdAll_Click(sender As System.Object, e As System.EventArgs) Handles CmdAll.Click
-        Dim st As String, AddFlg As Boolean, KekkanIDFlg As Boolean, ExtFlg As Boolean
+        Dim st As String, AviFlg As Boolean, XmlFlg As Boolean, CsvFlg As Boolean
         Dim tmpExt() As String
         ' Entries are lowercased and trimmed, so ".XML, .jpg" gives ".xml" and ".jpg", and ".jpg"
         ' counts as present.
         tmpExt = StrConv(tExtention.Text, VbStrConv.Lowercase).Split(",")
-        KekkanIDFlg = False
-        ExtFlg = False
-        AddFlg = False
+        XmlFlg = False
+        CsvFlg = False
+        AviFlg = False
         Dim AllPicFlg As Boolean = False
         For Each st In tmpExt
             st = st.Trim()
             '動画ファイル
             If st = ".avi" Then
-                AddFlg = True
+                AviFlg = True
             End If
             If st = ".jpg" Then
                 AllPicFlg = True
@@ -191,22 +191,22 @@ Public Class FrmMain
 
 
             If st = ".xml" Then
-                KekkanIDFlg = True
+                XmlFlg = True
             End If
             If st = ".csv" Then
-                ExtFlg = True
+                CsvFlg = True
             End If
         Next
-        If KekkanIDFlg = False Then
+        If XmlFlg = False Then
             tExtention.Text += ",.xml"
         End If
-        If ExtFlg = False Then
+        If CsvFlg = False Then
             tExtention.Text += ",.csv"
         End If
         If AllPicFlg = False Then
             tExtention.Text += ",.jpg"
         End If
-        If AddFlg = False Then
+        If AviFlg = False Then
             tExtention.Text += ",.avi"
         End If
         ' Appending to empty text leaves a leading comma. The text is never empty here, because
@@ -232,25 +232,24 @@ Public Class FrmMain
         tExtention.Text = Replace(tExtention.Text, vbCr, "")
         tExtention.Text = Replace(tExtention.Text, vbLf, "")
         tExtention.Text = Replace(tExtention.Text, vbTab, "")
-        Dim st As String, AddFlg As Boolean, KekkanIDFlg As Boolean, ExtFlg As Boolean
+        Dim st As String, JpgFlg As Boolean, AviFlg As Boolean, XmlFlg As Boolean
         Dim tmpExt() As String
         Dim PeriodSplit() As String
         tmpExt = StrConv(tExtention.Text, VbStrConv.Lowercase).Split(",")
-        AddFlg = False
-        ExtFlg = False
-        KekkanIDFlg = False
-        ' Here KekkanIDFlg tracks ".avi", AddFlg ".jpg" and ExtFlg ".xml", unlike in CmdAll_Click.
+        JpgFlg = False
+        XmlFlg = False
+        AviFlg = False
         For Each st In tmpExt
             st = st.Trim()
             '動画ファイル
             If st = ".avi" Then
-                KekkanIDFlg = True
+                AviFlg = True
             End If
             If st = ".jpg" Then
-                AddFlg = True
+                JpgFlg = True
             End If
             If st = ".xml" Then
-                ExtFlg = True
+                XmlFlg = True
             End If
 
             ' Rejects entries with more than one period; ".tar.gz" splits into three parts. An
@@ -264,13 +263,13 @@ Public Class FrmMain
         ' With all data selected, the list is neither checked nor extended, but it is still saved
         ' below.
         If ChkExtAll.Checked = False Then
-            If ExtFlg = False Then
+            If XmlFlg = False Then
                 tExtention.Text += ",.xml"
             End If
 
 
             ' Yes keeps the list as is, No offers to add the extension, and Cancel aborts.
-            If AddFlg = False Then
+            If JpgFlg = False Then
                 Select Case MessageBox.Show("画像情報はクラウドバックアップ対象に含まれていません。よろしいですか", "", _
                                     MessageBoxButtons.YesNoCancel)
                     Case Windows.Forms.DialogResult.No
@@ -285,7 +284,7 @@ Public Class FrmMain
                         Return False
                 End Select
             End If
-            If KekkanIDFlg = False Then
+            If AviFlg = False Then
                 Select Case MessageBox.Show("動画情報はクラウドバックアップ対象に含まれていません。よろしいですか", "", _
                                    MessageBoxButtons.YesNoCancel)
                     Case Windows.Forms.DialogResult.No

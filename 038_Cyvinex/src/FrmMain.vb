@@ -118,9 +118,9 @@ Public Class FrmMain
         End If
     End Sub
     Private Sub PD_PrintPage(sender As System.Object, e As System.Drawing.Printing.PrintPageEventArgs) Handles PD.PrintPage
-        Dim MFont1 As New Font("ＭＳ ゴシック", 10, FontStyle.Regular, GraphicsUnit.Point)
-        Dim MFont14 As New Font("ＭＳ ゴシック", 16, FontStyle.Regular, GraphicsUnit.Point)
-        Dim MFont16 As New Font("ＭＳ ゴシック", 14, FontStyle.Regular, GraphicsUnit.Point)
+        Dim MFont10 As New Font("ＭＳ ゴシック", 10, FontStyle.Regular, GraphicsUnit.Point)
+        Dim MFont16 As New Font("ＭＳ ゴシック", 16, FontStyle.Regular, GraphicsUnit.Point)
+        Dim MFont14 As New Font("ＭＳ ゴシック", 14, FontStyle.Regular, GraphicsUnit.Point)
         Dim canvas As Graphics = e.Graphics
         ' Under Mono (libgdiplus) text on the printed page goes in points, lines and MeasureString in the page's 1/100 inch; in points scaled by 0.72 all go in 1/100 inch
         If Type.GetType("Mono.Runtime") IsNot Nothing Then canvas.PageUnit = GraphicsUnit.Point : canvas.ScaleTransform(0.72F, 0.72F)
@@ -169,33 +169,33 @@ Public Class FrmMain
         startX = 0.0
         startY = 40 - topmar
         ' 文字の描画
-        canvas.DrawString(string1, MFont1, Brushes.Black, startX, startY)
+        canvas.DrawString(string1, MFont10, Brushes.Black, startX, startY)
 
         string1 = Format(Today, "yyyy年M月d日")
-        startX = (pageWidth - mar * 2) - StrWidth(canvas, string1, MFont1)
+        startX = (pageWidth - mar * 2) - StrWidth(canvas, string1, MFont10)
         startY = 40 - (topmar)
         ' 文字の描画
-        canvas.DrawString(string1, MFont1, Brushes.Black, startX, startY)
+        canvas.DrawString(string1, MFont10, Brushes.Black, startX, startY)
 
         string1 = "FAX : 000-000-0000"
         startX = 0.0
         startY += 20
         ' 文字の描画
-        canvas.DrawString(string1, MFont1, Brushes.Black, startX, startY)
+        canvas.DrawString(string1, MFont10, Brushes.Black, startX, startY)
 
         string1 = "ライセンス登録申請用紙"
-        startX = (pageWidth / 2) - (StrWidth(canvas, string1, MFont14) / 2) - mar
+        startX = (pageWidth / 2) - (StrWidth(canvas, string1, MFont16) / 2) - mar
 
         startY += 100
 
         ' 文字の描画
-        canvas.DrawString(string1, MFont14, Brushes.Black, startX, startY)
+        canvas.DrawString(string1, MFont16, Brushes.Black, startX, startY)
 
         string1 = hname
-        startX = (pageWidth / 2) - (StrWidth(canvas, string1, MFont16) / 2) - mar
+        startX = (pageWidth / 2) - (StrWidth(canvas, string1, MFont14) / 2) - mar
         startY += 30
         ' 文字の描画
-        canvas.DrawString(string1, MFont16, Brushes.Black, startX, startY)
+        canvas.DrawString(string1, MFont14, Brushes.Black, startX, startY)
 
         sp1 = 40
         sp2 = 30
@@ -206,10 +206,10 @@ Public Class FrmMain
 
         string1 = "医院名"
         ' 文字の描画
-        canvas.DrawString(string1, MFont16, Brushes.Black, startX, startY)
+        canvas.DrawString(string1, MFont14, Brushes.Black, startX, startY)
 
         string1 = IInfo.Name
-        canvas.DrawString(string1, MFont16, Brushes.Black, top1, startY)
+        canvas.DrawString(string1, MFont14, Brushes.Black, top1, startY)
         canvas.DrawLine(Pens.Black, startX, top2, pageWidth - mar * 2 - 80, top2)
 
         startY += sp1
@@ -217,10 +217,10 @@ Public Class FrmMain
 
         string1 = "郵便番号"
         ' 文字の描画
-        canvas.DrawString(string1, MFont16, Brushes.Black, startX, startY)
+        canvas.DrawString(string1, MFont14, Brushes.Black, startX, startY)
 
         string1 = "〒" & Mid(IInfo.ZIP, 1, 3) & "-" & Mid(IInfo.ZIP, 4, 4)
-        canvas.DrawString(string1, MFont16, Brushes.Black, top1, startY)
+        canvas.DrawString(string1, MFont14, Brushes.Black, top1, startY)
         canvas.DrawLine(Pens.Black, startX, top2, pageWidth - mar * 2 - 80, top2)
 
         startY += sp1
@@ -228,17 +228,17 @@ Public Class FrmMain
 
         string1 = "住所"
         ' 文字の描画
-        canvas.DrawString(string1, MFont16, Brushes.Black, startX, startY)
+        canvas.DrawString(string1, MFont14, Brushes.Black, startX, startY)
 
         string1 = IInfo.J1
-        canvas.DrawString(string1, MFont16, Brushes.Black, top1, startY)
+        canvas.DrawString(string1, MFont14, Brushes.Black, top1, startY)
         canvas.DrawLine(Pens.Black, startX, top2, pageWidth - mar * 2 - 80, top2)
 
         startY += sp1
         top2 = startY + sp2
 
         string1 = IInfo.J2
-        canvas.DrawString(string1, MFont16, Brushes.Black, top1, startY)
+        canvas.DrawString(string1, MFont14, Brushes.Black, top1, startY)
         canvas.DrawLine(Pens.Black, startX, top2, pageWidth - mar * 2 - 80, top2)
 
         startY += sp1
@@ -246,10 +246,10 @@ Public Class FrmMain
 
         string1 = "TEL"
         ' 文字の描画
-        canvas.DrawString(string1, MFont16, Brushes.Black, startX, startY)
+        canvas.DrawString(string1, MFont14, Brushes.Black, startX, startY)
 
         string1 = IInfo.TEL
-        canvas.DrawString(string1, MFont16, Brushes.Black, top1, startY)
+        canvas.DrawString(string1, MFont14, Brushes.Black, top1, startY)
         canvas.DrawLine(Pens.Black, startX, top2, pageWidth - mar * 2 - 80, top2)
 
         startY += sp1
@@ -257,10 +257,10 @@ Public Class FrmMain
 
         string1 = "FAX"
         ' 文字の描画
-        canvas.DrawString(string1, MFont16, Brushes.Black, startX, startY)
+        canvas.DrawString(string1, MFont14, Brushes.Black, startX, startY)
 
         string1 = IInfo.FAX
-        canvas.DrawString(string1, MFont16, Brushes.Black, top1, startY)
+        canvas.DrawString(string1, MFont14, Brushes.Black, top1, startY)
         canvas.DrawLine(Pens.Black, startX, top2, pageWidth - mar * 2 - 80, top2)
 
         startY += sp1
@@ -268,10 +268,10 @@ Public Class FrmMain
 
         string1 = "メール"
         ' 文字の描画
-        canvas.DrawString(string1, MFont16, Brushes.Black, startX, startY)
+        canvas.DrawString(string1, MFont14, Brushes.Black, startX, startY)
 
         string1 = IInfo.Mail
-        canvas.DrawString(string1, MFont16, Brushes.Black, top1, startY)
+        canvas.DrawString(string1, MFont14, Brushes.Black, top1, startY)
         canvas.DrawLine(Pens.Black, startX, top2, pageWidth - mar * 2 - 80, top2)
 
         startY += sp1
@@ -279,10 +279,10 @@ Public Class FrmMain
 
         string1 = "URL"
         ' 文字の描画
-        canvas.DrawString(string1, MFont16, Brushes.Black, startX, startY)
+        canvas.DrawString(string1, MFont14, Brushes.Black, startX, startY)
 
         string1 = IInfo.URL
-        canvas.DrawString(string1, MFont16, Brushes.Black, top1, startY)
+        canvas.DrawString(string1, MFont14, Brushes.Black, top1, startY)
         canvas.DrawLine(Pens.Black, startX, top2, pageWidth - mar * 2 - 80, top2)
 
         startY += sp1
@@ -290,10 +290,10 @@ Public Class FrmMain
 
         string1 = "プロダクトID"
         ' 文字の描画
-        canvas.DrawString(string1, MFont16, Brushes.Black, startX, startY)
+        canvas.DrawString(string1, MFont14, Brushes.Black, startX, startY)
 
         string1 = Mid(IInfo.PID, 1, 4) & "-" & Mid(IInfo.PID, 5, 4) & "-" & Mid(IInfo.PID, 9, 4)
-        canvas.DrawString(string1, MFont16, Brushes.Black, top1, startY)
+        canvas.DrawString(string1, MFont14, Brushes.Black, top1, startY)
         canvas.DrawLine(Pens.Black, startX, top2, pageWidth - mar * 2 - 80, top2)
 
         startY += sp1
@@ -301,35 +301,35 @@ Public Class FrmMain
 
         string1 = "PC情報"
         ' 文字の描画
-        canvas.DrawString(string1, MFont16, Brushes.Black, startX, startY)
+        canvas.DrawString(string1, MFont14, Brushes.Black, startX, startY)
 
         string1 = NSys.GetComputerInfo
-        canvas.DrawString(string1, MFont1, Brushes.Black, top1, startY)
+        canvas.DrawString(string1, MFont10, Brushes.Black, top1, startY)
 
         startY += (sp1 / 2)
 
         string1 = NSys.GetOS
-        canvas.DrawString(string1, MFont1, Brushes.Black, top1, startY)
+        canvas.DrawString(string1, MFont10, Brushes.Black, top1, startY)
 
         startY += (sp1 / 2)
 
         string1 = NSys.GetCpuName
-        canvas.DrawString(string1, MFont1, Brushes.Black, top1, startY)
+        canvas.DrawString(string1, MFont10, Brushes.Black, top1, startY)
 
         startY += (sp1 / 2)
 
         string1 = "Memory : " & NSys.GetMemoryStatus
-        canvas.DrawString(string1, MFont1, Brushes.Black, top1, startY)
+        canvas.DrawString(string1, MFont10, Brushes.Black, top1, startY)
 
         startY += (sp1 / 2)
 
         string1 = "解像度 : " & NSys.GetScreenSize.Width & "*" & NSys.GetScreenSize.Height & " " & NSys.GetScreenFontSize & "dpi"
-        canvas.DrawString(string1, MFont1, Brushes.Black, top1, startY)
+        canvas.DrawString(string1, MFont10, Brushes.Black, top1, startY)
 
         startY += (sp1 / 2)
 
         string1 = "インストール先 : " & Application.StartupPath
-        canvas.DrawString(string1, MFont1, Brushes.Black, top1, startY)
+        canvas.DrawString(string1, MFont10, Brushes.Black, top1, startY)
         top2 = startY + sp2
 
         canvas.DrawLine(Pens.Black, startX, top2, pageWidth - mar * 2 - 80, top2)
@@ -339,10 +339,10 @@ Public Class FrmMain
 
         string1 = "材料店情報"
         ' 文字の描画
-        canvas.DrawString(string1, MFont16, Brushes.Black, startX, startY)
+        canvas.DrawString(string1, MFont14, Brushes.Black, startX, startY)
 
         string1 = IInfo.Zairyoten
-        canvas.DrawString(string1, MFont16, Brushes.Black, top1, startY)
+        canvas.DrawString(string1, MFont14, Brushes.Black, top1, startY)
         canvas.DrawLine(Pens.Black, startX, top2, pageWidth - mar * 2 - 80, top2)
 
         startY += sp1
@@ -350,16 +350,16 @@ Public Class FrmMain
 
         string1 = ""
         ' 文字の描画
-        canvas.DrawString(string1, MFont16, Brushes.Black, startX, startY)
+        canvas.DrawString(string1, MFont14, Brushes.Black, startX, startY)
 
         string1 = IInfo.ZairyotenTantosya & "(" & IInfo.ZairyotenTEL & ")"
-        canvas.DrawString(string1, MFont16, Brushes.Black, top1, startY)
+        canvas.DrawString(string1, MFont14, Brushes.Black, top1, startY)
         canvas.DrawLine(Pens.Black, startX, top2, pageWidth - mar * 2 - 80, top2)
 
         string1 = "＊＊＊＊＊ご意見・ご要望がありましたらお聞かせ下さい＊＊＊＊＊"
-        startX = (pageWidth / 2) - (StrWidth(canvas, string1, MFont16) / 2) - mar
+        startX = (pageWidth / 2) - (StrWidth(canvas, string1, MFont14) / 2) - mar
         startY += 100
-        canvas.DrawString(string1, MFont16, Brushes.Black, startX, startY)
+        canvas.DrawString(string1, MFont14, Brushes.Black, startX, startY)
         sp1 = 60
         startY += (sp1 + 10)
         canvas.DrawLine(Pens.Black, 100 - mar, startY, pageWidth - mar * 2 - 80, startY)
@@ -368,9 +368,9 @@ Public Class FrmMain
 
 
         e.HasMorePages = False
-        MFont1.Dispose()
-        MFont14.Dispose()
+        MFont10.Dispose()
         MFont16.Dispose()
+        MFont14.Dispose()
     End Sub
     Private Function StrWidth(ByVal g As Graphics, ByVal Str As String, ByVal Ft As Font) As Single
         Dim sf As SizeF

@@ -88,12 +88,12 @@ Public Class WinDataSub
     End Sub
 
     Private Sub CmdCal1_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles CmdCal1.Click
-        UI.Owner = CType(Me, Window)
+        UI.Owner = Me
         ' Text that is not a date opens the calendar on today.
         If IsDate(tDate.Text) Then
             UI.SelectedDate = CType(tDate.Text, Date)
         Else
-            UI.SelectedDate = CType(Today, Date)
+            UI.SelectedDate = Today
         End If
         If UI.ShowCalendar Then
             tDate.Text = UI.SelectedDate.ToString("yyyy/MM/dd")
@@ -103,7 +103,7 @@ Public Class WinDataSub
     Private Sub CmdKarute_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles CmdKarute.Click
         ' A new helper is made for each search. The UI property is used only for the calendar.
         Dim UI As New UIHelper(gr, BS)
-        UI.Owner = CType(Me, Window)
+        UI.Owner = Me
         If UI.PatientSearch Then
             KaruteNo = UI.KI.KaruteNo
             tKanjya.Text = UI.KI.KanjyaMei

@@ -72,7 +72,7 @@ Partial Public Class MainWindow
     UI = New UIHelper(gr, BS)
     ' この呼び出しはデザイナーで必要です。
     InitializeComponent()
-    WinOpe = New WindowOperation(CType(Me, Window), "Ortho")
+    WinOpe = New WindowOperation(Me, "Ortho")
 
     IC.PenWidthAdjust = 3
     IC.TextFontLockMode = True
@@ -930,7 +930,7 @@ Partial Public Class MainWindow
             Next
 
             Using fnt As New System.Drawing.Font(p.FontFamily, CType(p.FontSize, Single))
-            Dim fn As New TrueTypeFont(CType(fnt, System.Drawing.Font), True, True)
+            Dim fn As New TrueTypeFont(fnt, True, True)
             FO = PrintFunctions.SetAlign(p.Position, FO)
 
             FO.KeepWhiteSpaces = True

@@ -39,15 +39,15 @@ Partial Public Class MainWindow
 
 
   Sub MakeList()
-    Dim files As System.IO.DirectoryInfo
-    files = New System.IO.DirectoryInfo(System.IO.Path.Combine(gr.GetPatientFolder(KNo), "Clinical"))
+    Dim ClinicalDir As System.IO.DirectoryInfo
+    ClinicalDir = New System.IO.DirectoryInfo(System.IO.Path.Combine(gr.GetPatientFolder(KNo), "Clinical"))
     PL.Clear()
 
-    If files.Exists Then
+    If ClinicalDir.Exists Then
       Dim ff As System.IO.FileInfo()
       ' The pattern is matched without regard to case, so it finds the "Ortho" plus yyyyMMdd files
       ' written by DataSave.
-      ff = files.GetFiles("ORTHO*.xml")
+      ff = ClinicalDir.GetFiles("ORTHO*.xml")
       For Each f In ff
         Dim PI As OrthoItem
         PI = CType(GlobalRegistry.NXmlClass.LoadXmlClass(f.FullName, GetType(OrthoItem)), OrthoItem)

@@ -90,7 +90,7 @@ Public Class FrmMain
             Dim logPath As String
             Try
                 'ログファイルが存在する場合ナンバリング
-東:
+NextLogName:
                 ' The log is named PicyyyyMMdd-i.txt. i counts up from 1 until the name is unused,
                 ' giving -1, then -2, and so on.
                 logPath = Path.Combine(gr.GetBaseFolder, "LOG\Import\" & "Pic" & Today.ToString("yyyyMMdd") & "-" & i & ".txt")
@@ -108,7 +108,7 @@ Public Class FrmMain
                     End If
                 Else
                     i += 1
-                    GoTo 東
+                    GoTo NextLogName
                 End If
             Catch ex As Exception
                 MessageBox.Show("ログファイルを開けませんでした")

@@ -203,13 +203,13 @@ NextLogName:
             If PicLst.Count = 0 Then Exit Try
             ' Sorting by capture date keeps same-day pictures adjacent, so the counter below
             ' numbers them in capture order.
-            Dim pToat As IEnumerable(Of PicItem) = PicLst.OrderBy(Function(c) c.Satsueibi)
-            If pToat Is Nothing Then
+            Dim SortedPics As IEnumerable(Of PicItem) = PicLst.OrderBy(Function(c) c.Satsueibi)
+            If SortedPics Is Nothing Then
                 Exit Try
             End If
             Dim n As Long = 0
             Dim bSat As String = ""
-            For Each p As PicItem In pToat
+            For Each p As PicItem In SortedPics
                 Try
                     Dim ir As New ImageInfomation
                     ir.ImageDate = p.Satsueibi

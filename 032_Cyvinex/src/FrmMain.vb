@@ -70,7 +70,6 @@ Public Class FrmMain
             Dim T As New System.Threading.Thread(AddressOf TStart)
 
             T.Start()
-            Dim flg As Boolean = False
             Do While T.IsAlive
                 System.Threading.Thread.Sleep(500)
                 PB.Value = PBValue

@@ -312,7 +312,7 @@ Partial Public Class MainWindow
             If IsIconic(CType(h, IntPtr)) '最小化している場合：
                 ' 9 is the Win32 restore command, which un-minimizes the window before focusing
                 ' it.
-                ShowWindowAsync(CType(h, IntPtr), 9)
+                ShowWindowAsync(CType(h, IntPtr), SW_RESTORE)
             End If
             SetForegroundWindow(CType(h, IntPtr))
         End If

@@ -63,7 +63,7 @@ Partial Public Class MainWindow
         ' strokes 0 to 2.
         If Cnt > 0 Then
             For i As Integer = 0 To Cnt - 1
-                With CType(IC.InkC.Strokes(i).StylusPoints, StylusPointCollection)
+                With IC.InkC.Strokes(i).StylusPoints
                     ' StylusPoint is a structure, so the copy is changed and put back. Setting
                     ' .Item(1).Y directly would leave the stroke unchanged. With exactly two
                     ' points, removing index 1 and appending puts the moved end back at index 1.

@@ -245,7 +245,7 @@ Partial Public Class MainWindow
                     ' At 0 the transform is removed rather than set to a zero rotation.
                     c.RenderTransform = Nothing
                 Else
-                    Dim r As New RotateTransform(CDbl(ktit.RotateAngle))
+                    Dim r As New RotateTransform(ktit.RotateAngle)
                     c.RenderTransform = r
                 End If
             End If

@@ -58,7 +58,6 @@ Partial Public Class MainWindow
     End Sub
     Private Function DataSave(Optional ByVal BKFlg As Boolean = True) As Boolean
         Dim rt As Boolean = False
-        Dim fname As String = Path.GetFileName("KN" & CStr(NowKni.No) & ".isf")
         Dim fext As String = Path.GetExtension(".isf")
         Dim fname2 As String = Path.GetFileNameWithoutExtension("KN" & CStr(NowKni.No))
 

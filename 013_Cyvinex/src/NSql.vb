@@ -335,13 +335,7 @@ Public Class NSql
             Return True
 
         Catch ex As Exception
-            If _Trans IsNot Nothing Then
-                Try
-                    _Trans.Dispose()
-                Catch
-                End Try
-                _Trans = Nothing
-            End If
+            DropTrans(False)
             _IsError = True
             _LastError = ex.Message.ToString()
             Debug.Print(ex.Message.ToString())
@@ -361,13 +355,7 @@ Public Class NSql
             Return True
 
         Catch ex As Exception
-            If _Trans IsNot Nothing Then
-                Try
-                    _Trans.Dispose()
-                Catch
-                End Try
-                _Trans = Nothing
-            End If
+            DropTrans(False)
             _IsError = True
             _LastError = ex.Message.ToString()
             Debug.Print(ex.Message.ToString())
@@ -375,6 +363,23 @@ Public Class NSql
         End Try
 
     End Function
+
+    ''' <summary>
+    ''' Drops the open transaction, if any, rolling it back first when asked. Errors of a
+    ''' transaction that is already dead are ignored, so BeginTrans can start a new one.
+    ''' </summary>
+    Private Sub DropTrans(ByVal Rollback As Boolean)
+        If _Trans Is Nothing Then Exit Sub
+        Try
+            If Rollback Then _Trans.Rollback()
+        Catch
+        End Try
+        Try
+            _Trans.Dispose()
+        Catch
+        End Try
+        _Trans = Nothing
+    End Sub
 
     Public Function Query(sSql As String) As Boolean
         ErrorClear()
@@ -395,17 +400,7 @@ Public Class NSql
             ' A failure inside a transaction rolls back and drops the whole transaction, not just
             ' this statement. A later CommitTrans then has nothing to commit, and the caller has
             ' to call BeginTrans again.
-            If _Trans IsNot Nothing Then
-                Try
-                    _Trans.Rollback()
-                Catch
-                End Try
-                Try
-                    _Trans.Dispose()
-                Catch
-                End Try
-                _Trans = Nothing
-            End If
+            DropTrans(True)
             _IsError = True
             _LastError = ex.Message.ToString()
             Debug.Print(ex.Message.ToString())
@@ -739,17 +734,7 @@ Public Class NSql
         Catch ex As Exception
             ' As with Query(sSql), a failure here rolls back and discards the whole open
             ' transaction.
-            If _Trans IsNot Nothing Then
-                Try
-                    _Trans.Rollback()
-                Catch
-                End Try
-                Try
-                    _Trans.Dispose()
-                Catch
-                End Try
-                _Trans = Nothing
-            End If
+            DropTrans(True)
             _IsError = True
             _LastError = ex.Message.ToString()
             Debug.Print(ex.Message.ToString())
@@ -774,17 +759,7 @@ Public Class NSql
             End If
 
         Catch ex As Exception
-            If _Trans IsNot Nothing Then
-                Try
-                    _Trans.Rollback()
-                Catch
-                End Try
-                Try
-                    _Trans.Dispose()
-                Catch
-                End Try
-                _Trans = Nothing
-            End If
+            DropTrans(True)
             _IsError = True
             _LastError = ex.Message.ToString()
             Debug.Print(ex.Message.ToString())

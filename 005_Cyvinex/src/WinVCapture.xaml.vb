@@ -379,19 +379,27 @@ Partial Public Class WinVCapture
             tStatus.Text = "録画終了処理中です"
             DoEvents()
 
-            CC.StopCapture()
-            CC.StartCapture(CaptureMode.Still)
-            NowRecording = False
-            Acs.Visibility = Visibility.Collapsed
-            CmdCapture.IsEnabled = True
-            ' The automatic path disabled CmdRec, so it is enabled again here.
-            CmdRec.IsEnabled = True
-            CmdAutoRec.IsEnabled = True
-            CmdRec.Tag = "録画"
-            CmdC1.IsEnabled = True
-            CmdC2.IsEnabled = True
-            CmdClose.IsEnabled = True
+            EndRecording()
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Stops the recording, goes back to still mode and enables the buttons that a recording
+    ''' disabled.
+    ''' </summary>
+    Private Sub EndRecording()
+        CC.StopCapture()
+        CC.StartCapture(CaptureMode.Still)
+        NowRecording = False
+        Acs.Visibility = Visibility.Collapsed
+        CmdCapture.IsEnabled = True
+        ' The automatic path disabled CmdRec, so it is enabled again here.
+        CmdRec.IsEnabled = True
+        CmdAutoRec.IsEnabled = True
+        CmdRec.Tag = "録画"
+        CmdC1.IsEnabled = True
+        CmdC2.IsEnabled = True
+        CmdClose.IsEnabled = True
     End Sub
 
 
@@ -673,17 +681,7 @@ Partial Public Class WinVCapture
         TAuto.IsEnabled = False
         T5S.IsEnabled = False
         If NowRecording = True Then
-            CC.StopCapture()
-            CC.StartCapture(CaptureMode.Still)
-            NowRecording = False
-            Acs.Visibility = Visibility.Collapsed
-            CmdRec.Tag = "録画"
-            CmdCapture.IsEnabled = True
-            CmdRec.IsEnabled = True
-            CmdAutoRec.IsEnabled = True
-            CmdC1.IsEnabled = True
-            CmdC2.IsEnabled = True
-            CmdClose.IsEnabled = True
+            EndRecording()
         End If
 
         CCHost.Visibility = Visibility.Collapsed

@@ -138,7 +138,7 @@ Public Class Form1
                             ' Adds 1000 to the trailing digits so copied images get new numbers.
                             ' For example, "IMG12.jpg" becomes "IMG1012.jpg" with info file
                             ' "IMG1012.xml".
-                            NumberNo = AddThousand(NumberNo)
+                            NumberNo = (Numerics.BigInteger.Parse(NumberNo) + 1000).ToString
                             Dim xmlName As String = NumberMei & NumberNo & ".xml"
                             MI = NumberMei & NumberNo & Path.GetExtension(fi.Name)
                             System.IO.File.Copy(fi.FullName, Path.Combine(Import, MI), True)
@@ -164,18 +164,6 @@ Public Class Form1
         tM.Text = ""
         tMOld.Text = ""
     End Sub
-    Private Function AddThousand(Digits As String) As String
-        Dim Result As String = ""
-        Dim Carry As Integer = 1000
-        For i As Integer = Digits.Length To 1 Step -1
-            Dim Sum As Integer = CInt(Mid(Digits, i, 1)) + Carry
-            Result = (Sum Mod 10).ToString & Result
-            Carry = Sum \ 10
-        Next
-        If Carry > 0 Then Result = Carry.ToString & Result
-        Return Result.TrimStart("0"c)
-    End Function
-
     ''' <summary>
     ''' Accepts only ASCII digits and is False on empty. IsNumeric would also accept signs and
     ''' decimals.

@@ -58,7 +58,6 @@ Public Class setimageController
                                         prevPoint = lp
                                         hasPrev = True
                                     Next
-                                    prevPoint = Nothing
                                     hasPrev = False
                                 End Using
                             Next

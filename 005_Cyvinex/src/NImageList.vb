@@ -1392,9 +1392,8 @@ Partial Public Class NImageList
 
 
                     ' The image and its XML are both copied into the trash folder before either is
-                    ' deleted.
-                    NFil.FileCopy(item.FileName, FS, False)
-                    NFil.FileCopy(item.ImageInfo.XmlFile, FX, False)
+                    ' deleted; if either copy fails, neither is deleted.
+                    If Not NFil.FileCopy(item.FileName, FS, False) OrElse Not NFil.FileCopy(item.ImageInfo.XmlFile, FX, False) Then Exit Try
                     NFil.FileDelete(item.FileName)
                     NFil.FileDelete(item.ImageInfo.XmlFile)
                     NFil.FileDelete(NFil.GetFullPath(FI.Directory.FullName, "Thumbnail\" + FI.Name))

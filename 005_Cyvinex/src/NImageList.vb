@@ -1616,11 +1616,13 @@ Partial Public Class NImageList
                                                                                Dim img As RasterImage = codecs.Load(item.FileName)
                                                                                If img IsNot Nothing Then
                                                                                    ' Reached when no thumbnail file exists and none can
-                                                                                   ' be made. The original file is rewritten in place
-                                                                                   ' as a 24-bit-per-pixel JPEG under its own name, and
-                                                                                   ' the thumbnail is then made again from it.
-                                                                                   codecs.Save(img, item.FileName, RasterImageFormat.Jpeg, 24)
-                                                                                   MakeThumbnail.GetThumImage500(item.FileName, MakeThumbnail.GetThumFileName500(item.FileName))
+                                                                                   ' be made. The picture is saved as a 24-bit-per-pixel
+                                                                                   ' JPEG in a temporary file and the thumbnail is made
+                                                                                   ' from that; the original file is left as it is.
+                                                                                   Dim tmp As String = System.IO.Path.GetTempFileName()
+                                                                                   codecs.Save(img, tmp, RasterImageFormat.Jpeg, 24)
+                                                                                   MakeThumbnail.GetThumImage500(tmp, MakeThumbnail.GetThumFileName500(item.FileName))
+                                                                                   NFil.FileDelete(tmp)
                                                                                End If
                                                                                img.Dispose()
                                                                            End Using
@@ -1652,10 +1654,12 @@ Partial Public Class NImageList
                                                                        Using codecs As New RasterCodecs()
                                                                            Dim img As RasterImage = codecs.Load(item.FileName)
                                                                            If img IsNot Nothing Then
-                                                                               ' Same in-place JPEG rewrite as the big-thumbnail
-                                                                               ' path, for the small thumbnail.
-                                                                               codecs.Save(img, item.FileName, RasterImageFormat.Jpeg, 24)
-                                                                               MakeThumbnail.GetThumImage(item.FileName, MakeThumbnail.GetThumFileName(item.FileName))
+                                                                               ' Same temporary JPEG as the big-thumbnail path, for
+                                                                               ' the small thumbnail.
+                                                                               Dim tmp As String = System.IO.Path.GetTempFileName()
+                                                                               codecs.Save(img, tmp, RasterImageFormat.Jpeg, 24)
+                                                                               MakeThumbnail.GetThumImage(tmp, MakeThumbnail.GetThumFileName(item.FileName))
+                                                                               NFil.FileDelete(tmp)
                                                                                img.Dispose()
                                                                            End If
                                                                        End Using

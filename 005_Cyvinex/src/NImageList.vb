@@ -1303,6 +1303,10 @@ Partial Public Class NImageList
                     End If
 
                 Next
+                For n As Integer = 0 To Me.Items.Count - 1
+                    Me.Items(n).ID = n
+                Next
+                Me.LastSelectedID = -1
             End If
 
             MessageBox.Show("移動処理が完了しました")
@@ -1403,6 +1407,10 @@ Partial Public Class NImageList
 
             Next
 
+            For n As Integer = 0 To Me.Items.Count - 1
+                Me.Items(n).ID = n
+            Next
+            Me.LastSelectedID = -1
             Me.SelectedAll(False)
         Else
             MessageBox.Show("削除するデータを選択して下さい", "")

@@ -56,9 +56,11 @@ Partial Public Class MainWindow
         gr.regkey2.SetValue("KarteNoteEraseWidth", IC.EraseWidth, Microsoft.Win32.RegistryValueKind.DWord)
         gr.regkey2.SetValue("KarteNoteShishikiFontSize", ShishikiFontSize, Microsoft.Win32.RegistryValueKind.DWord)
         ' This runs after the close can no longer be cancelled. If stopping takes time, it may
-        ' finish after the window has closed.
+        ' finish after the window has closed, so the application is kept running until it has.
         If IsRecording Then
+            Application.Current.ShutdownMode = ShutdownMode.OnExplicitShutdown
             Await StopRecording()
+            Application.Current.Shutdown()
         End If
         ' The debug log is closed last, after recording has been stopped.
         If DebugFlg Then

@@ -654,7 +654,7 @@ DirectCast(Scl.Template.FindName("PART_HorizontalScrollBar", Scl), Primitives.Sc
         Next
         If UndoBufferList.Count > 0 Then
             Try
-                ' Entries come from StrokeCollected, SetEllipse, SetText and SetImage. An entry
+                ' Entries come from StrokeCollected, SetEllipse, SetRectange, SetText and SetImage. An entry
                 ' may refer to an item already removed by Delete or Clear. Any exception from
                 ' removing it is swallowed, and the entry is dropped.
                 Dim Obj As Object = UndoBufferList.Pop
@@ -734,6 +734,7 @@ DirectCast(Scl.Template.FindName("PART_HorizontalScrollBar", Scl), Primitives.Sc
             MyStroke.DrawingAttributes.FitToCurve = False
             MyStroke.DrawingAttributes.StylusTip = StylusTip.Rectangle
             InkC.Strokes.Add(MyStroke)
+            UndoBufferList.Push(MyStroke)
             DataChange = True
             Me.Owner.WriteLog("四角形描画")
             Return True

@@ -188,6 +188,18 @@ Public Class TabletApiTests
     End Sub
 
     <Fact>
+    Public Sub AnImageOutsideTheDataFolderIsNotAnnotated()
+        Dim Outside As String = Directory.CreateDirectory(Base.Folder & "-out").FullName
+        Using bmp As New Bitmap(40, 30)
+            bmp.Save(Path.Combine(Outside, "A.jpg"), Imaging.ImageFormat.Jpeg)
+        End Using
+        GlobalRegistry.NXmlClass.SaveXmlClass(Path.Combine(Outside, "A.xml"), New ImageInfomation With {.KNo = "7"}, GetType(ImageInfomation))
+        Assert.False(Post("setimage", New RequesutData With {.PatientNo = "7", .BaseJPG = Path.Combine(Outside, "A.jpg"), .BaseXML = Path.Combine(Outside, "A.xml"), .BASE64 = "-"}).ReturnBool)
+        Assert.False(File.Exists(Path.Combine(Outside, "A-1.jpg")))
+        Directory.Delete(Outside, True)
+    End Sub
+
+    <Fact>
     Public Sub VideoArrivesInChunksAndIsStoredWithItsRecord()
         Dim Token As String = Client.GetAsync("http://localhost/api/videofile").Result.Content.ReadAsAsync(Of String)().Result
         Dim Chunks As Byte()() = {New Byte() {1, 2, 3}, New Byte() {4, 5}}

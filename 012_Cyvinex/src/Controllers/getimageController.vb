@@ -51,7 +51,7 @@ Public Class getimageController
 
     End Function
 
-    Private Function IsUnderFolder(ByVal baseFolder As String, ByVal target As String) As Boolean
+    Friend Shared Function IsUnderFolder(ByVal baseFolder As String, ByVal target As String) As Boolean
         Try
             Dim root As String = Path.GetFullPath(Path.Combine(If(baseFolder, ""), "."))
             If root.EndsWith(Path.DirectorySeparatorChar.ToString()) = False Then

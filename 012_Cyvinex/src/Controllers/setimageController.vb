@@ -9,7 +9,8 @@ Public Class setimageController
     Function PostParm(<FromBody> ld As RequesutData) As ReturnData
         Dim g As New GlobalRegistry(, True, True)
         Dim returnValue As New ReturnData
-        If (Not String.IsNullOrEmpty(ld.BaseJPG) AndAlso Not String.IsNullOrEmpty(ld.BASE64)) AndAlso Not String.IsNullOrEmpty(ld.BaseXML) Then
+        If (Not String.IsNullOrEmpty(ld.BaseJPG) AndAlso Not String.IsNullOrEmpty(ld.BASE64)) AndAlso Not String.IsNullOrEmpty(ld.BaseXML) AndAlso
+            getimageController.IsUnderFolder(g.GetBaseFolder, ld.BaseJPG) AndAlso getimageController.IsUnderFolder(g.GetBaseFolder, ld.BaseXML) Then
             Dim img As ImageInfomation = DirectCast(GlobalRegistry.NXmlClass.LoadXmlClass(ld.BaseXML, GetType(ImageInfomation)), ImageInfomation)
             If img IsNot Nothing Then
                 Dim savePath As String = ""

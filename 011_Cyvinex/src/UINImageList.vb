@@ -106,6 +106,7 @@ Public Class UINImageList
         End Get
         Set(value As BaseSettingInfo)
             Me._BS = value
+            UI.BS = value
         End Set
     End Property
 
@@ -116,6 +117,7 @@ Public Class UINImageList
         End Get
         Set(value As GlobalRegistry)
             Me._gr = value
+            UI.gr = value
         End Set
     End Property
 

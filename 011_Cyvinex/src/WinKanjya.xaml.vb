@@ -353,6 +353,8 @@ Public Class WinKanjya
         ' For a Date, Nothing is the minimum date, and that value means no evaluation date.
         If Not KI.PHanteibi = Nothing Then
             tPHyokabi.Text = KI.PHanteibi.ToString("yyyy/MM/dd")
+        Else
+            tPHyokabi.Text = ""
         End If
 
         ' Only a record without a number gets an editable number field and the new-number button.

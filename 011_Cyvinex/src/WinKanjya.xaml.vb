@@ -402,8 +402,10 @@ Public Class WinKanjya
         WKL.UI = UI
         WKL.gr = gr
         WKL.Owner = Me
-        If WKL.ShowDialog AndAlso WKL.ReturnMasterFlg Then
+        If WKL.ShowDialog AndAlso WKL.ReturnMasterFlg AndAlso CheckAndSave() Then
             KI = WKL.KI
+            MI = Nothing
+            ChangeMonshinFlg = False
             OpenData()
         End If
     End Sub

@@ -586,6 +586,12 @@ Public Class WinKanjya
             MessageBox.Show("カルテ番号を入力してください")
             Return False
         End If
+        ' Full-width digits become half-width before the numeric test, e.g. "１２３" becomes "123".
+        tKarute.Text = StrConv(tKarute.Text, VbStrConv.Narrow)
+        If Not IsNumeric(tKarute.Text) Then
+            MessageBox.Show("カルテ番号は数字を入力してください")
+            Return False
+        End If
         ' Checked only while the number is editable, because an existing record's own file would
         ' otherwise match.
         If Not tKarute.IsReadOnly Then
@@ -596,12 +602,6 @@ Public Class WinKanjya
         End If
         If tName.Text = "" Then
             MessageBox.Show("患者名を入力してください")
-            Return False
-        End If
-        ' Full-width digits become half-width before the numeric test, e.g. "１２３" becomes "123".
-        tKarute.Text = StrConv(tKarute.Text, VbStrConv.Narrow)
-        If Not IsNumeric(tKarute.Text) Then
-            MessageBox.Show("カルテ番号は数字を入力してください")
             Return False
         End If
         '保存するかどうかの判定チェック

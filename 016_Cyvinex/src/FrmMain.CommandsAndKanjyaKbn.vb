@@ -233,6 +233,10 @@ Partial Public Class FrmMain
         If Not Check(True) Then Return
 
         Using oc As New NOleDb("provider=microsoft.jet.oledb.4.0;data source=" + Path.Combine(NDFolder, "Kanjya.mdb"))
+            If oc.Status = False Then
+                Log.WriteLine("患者データ(Kanjya.mdb)を開けませんでした")
+                ErrFlg = True
+            End If
             LblStatus.Text = "患者データをコンバート中です"
 
             Dim dt As DataTable = oc.GetDataTable("SELECT * FROM KANJYA WHERE MUKO_FLG = 0 ")

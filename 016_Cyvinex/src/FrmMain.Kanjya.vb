@@ -13,6 +13,10 @@ Partial Public Class FrmMain
     Private Function KanjyaConvert() As Boolean
         ' The Jet 4.0 OLE DB provider loads only in a 32-bit process.
         Using nd As New NOleDb("provider=microsoft.jet.oledb.4.0;data source=" & System.IO.Path.Combine(NDFolder, "Kanjya.mdb"))
+            If nd.Status = False Then
+                Log.WriteLine("患者データ(Kanjya.mdb)を開けませんでした")
+                ErrFlg = True
+            End If
             For mi As Integer = 1 To 3
                 Dim bm2 As List(Of BikoMasterItem) = Nothing
 

@@ -282,4 +282,13 @@ Public Class ConvertTests
         Assert.Equal(9, Directory.GetFiles(Path.Combine(Base.Folder, "101", "Clinical")).Length)
         Assert.True(File.Exists(Path.Combine(Base.Folder, "101", "OralT", "000001.jpg")))
     End Sub
+
+    <Fact>
+    Public Sub AMissingPatientDatabaseIsReportedAsAnError()
+        File.Delete(Path.Combine(Old, "Kanjya.mdb"))
+        Click(Main.CmdKanjyaCheck)
+        Click(Main.CmdPlaque)
+        Assert.Equal(2, Seen.Where(Function(s) s = "エラーが発生しています。ログファイルを開きますか").Count)
+        Assert.Contains("患者データ(Kanjya.mdb)を開けませんでした", Log())
+    End Sub
 End Class

@@ -310,10 +310,10 @@ Partial Public Class FrmMain
                     If Fusen <> "" Then
                         Dim FSN() As String = Fusen.Split(CChar(","))
                         If ImageInfo.Fusen Is Nothing Then ImageInfo.Fusen = New List(Of String)
-                        ' Every digit character is looked up as its own tag ID and commas are
-                        ' ignored, e.g. "2,5" gives IDs 2 and 5.
-                        For lp As Integer = 0 To Fusen.Length - 1
-                            Dim strChar As String = Fusen.Chars(lp)
+                        ' Each comma-separated item is looked up as one tag ID, e.g. "2,12"
+                        ' gives IDs 2 and 12.
+                        For lp As Integer = 0 To FSN.Length - 1
+                            Dim strChar As String = FSN(lp)
                             If IsNumeric(strChar) Then
                                 Dim FsnID As String = GetFusen(CInt(strChar))
                                 If FsnID <> "" Then

@@ -291,4 +291,19 @@ Public Class ConvertTests
         Assert.Equal(2, Seen.Where(Function(s) s = "エラーが発生しています。ログファイルを開きますか").Count)
         Assert.Contains("患者データ(Kanjya.mdb)を開けませんでした", Log())
     End Sub
+
+    <Fact>
+    Public Sub APhotoGetsItsTagOfTwoDigits()
+        AddRow("Data.mdb", "KOMOKU", Sub(r)
+                                         r("KANRI_ID") = 12
+                                         r("MEISYO") = "経過観察"
+                                     End Sub)
+        AddRow("Data.mdb", "PICTURE", Sub(r)
+                                          r("PICTURE") = 2
+                                          r("KOMOKU") = "2,12"
+                                      End Sub)
+        OldData.Picture(Path.Combine(Old, "DATA", "10", "000002.jpg"), ImageFormat.Jpeg)
+        Click(Main.CmdPicture)
+        Assert.Equal({"要確認", "経過観察"}, Load(Of ImageInfomation)("101", "OralT", "000002.xml").Fusen)
+    End Sub
 End Class

@@ -75,7 +75,7 @@ Public Class NDBGet
             Return 0
         End Try
     End Function
-    Public Function SetDouble(ByVal ColName As String) As Integer
+    Public Function SetDouble(ByVal ColName As String) As Double
         Try
             If Not TypeOf r(ColName) Is System.DBNull Then
                 Return CDbl(r(ColName))

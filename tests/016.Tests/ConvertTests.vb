@@ -306,4 +306,12 @@ Public Class ConvertTests
         Click(Main.CmdPicture)
         Assert.Equal({"要確認", "経過観察"}, Load(Of ImageInfomation)("101", "OralT", "000002.xml").Fusen)
     End Sub
+
+    <Fact>
+    Public Sub AFractionalDoubleIsReadWhole()
+        Using t As New DataTable
+            t.Columns.Add("V", GetType(Double))
+            Assert.Equal(12.5, New NDBGet(t.Rows.Add(12.5)).SetDouble("V"))
+        End Using
+    End Sub
 End Class

@@ -87,7 +87,7 @@ Public Class NDBGet
             Return 0
         End Try
     End Function
-    Public Function SetDecimal(ByVal ColName As String) As Integer
+    Public Function SetDecimal(ByVal ColName As String) As Decimal
         Try
             If Not TypeOf r(ColName) Is System.DBNull Then
                 Return CDec(r(ColName))

@@ -314,4 +314,12 @@ Public Class ConvertTests
             Assert.Equal(12.5, New NDBGet(t.Rows.Add(12.5)).SetDouble("V"))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub AFractionalDecimalIsReadWhole()
+        Using t As New DataTable
+            t.Columns.Add("V", GetType(Decimal))
+            Assert.Equal(12.5D, New NDBGet(t.Rows.Add(12.5D)).SetDecimal("V"))
+        End Using
+    End Sub
 End Class

@@ -85,9 +85,9 @@ Partial Public Class MainWindow
                             End If
                         Case "-d", "/d"
                             If Args.Length > fCnt + 1 Then
-                                ' A value that is not a number throws here, and the outer Catch
-                                ' then skips the rest of the constructor.
-                                Device = CInt(Args(fCnt + 1))
+                                ' A value that is not a number gives 0 rather than throwing, so
+                                ' the rest of the constructor still runs.
+                                Integer.TryParse(Args(fCnt + 1), Device)
                             End If
                     End Select
                 Next

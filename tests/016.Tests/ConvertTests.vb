@@ -308,18 +308,13 @@ Public Class ConvertTests
     End Sub
 
     <Fact>
-    Public Sub AFractionalDoubleIsReadWhole()
+    Public Sub FractionalNumbersAreReadWhole()
         Using t As New DataTable
-            t.Columns.Add("V", GetType(Double))
-            Assert.Equal(12.5, New NDBGet(t.Rows.Add(12.5)).SetDouble("V"))
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub AFractionalDecimalIsReadWhole()
-        Using t As New DataTable
-            t.Columns.Add("V", GetType(Decimal))
-            Assert.Equal(12.5D, New NDBGet(t.Rows.Add(12.5D)).SetDecimal("V"))
+            t.Columns.Add("D", GetType(Double))
+            t.Columns.Add("M", GetType(Decimal))
+            Dim r As New NDBGet(t.Rows.Add(12.5, 12.5D))
+            Assert.Equal(12.5, r.SetDouble("D"))
+            Assert.Equal(12.5D, r.SetDecimal("M"))
         End Using
     End Sub
 End Class

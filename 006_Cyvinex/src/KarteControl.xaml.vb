@@ -654,9 +654,9 @@ DirectCast(Scl.Template.FindName("PART_HorizontalScrollBar", Scl), Primitives.Sc
         Next
         If UndoBufferList.Count > 0 Then
             Try
-                ' Entries come from StrokeCollected, SetEllipse, SetRectange, SetText and SetImage. An entry
-                ' may refer to an item already removed by Delete or Clear. Any exception from
-                ' removing it is swallowed, and the entry is dropped.
+                ' Entries come from StrokeCollected, SetEllipse, SetRectange, SetText and SetImage.
+                ' An entry may refer to an item already removed by Delete or Clear. Any exception
+                ' from removing it is swallowed, and the entry is dropped.
                 Dim Obj As Object = UndoBufferList.Pop
                 If TypeOf (Obj) Is Windows.Ink.Stroke Then
                     Me.InkC.Strokes.Remove(Obj)

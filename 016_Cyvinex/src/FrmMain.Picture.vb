@@ -313,9 +313,9 @@ Partial Public Class FrmMain
                         ' Each comma-separated item is looked up as one tag ID, e.g. "2,12"
                         ' gives IDs 2 and 12.
                         For lp As Integer = 0 To FSN.Length - 1
-                            Dim strChar As String = FSN(lp)
-                            If IsNumeric(strChar) Then
-                                Dim FsnID As String = GetFusen(CInt(strChar))
+                            Dim strID As String = FSN(lp)
+                            If IsNumeric(strID) Then
+                                Dim FsnID As String = GetFusen(CInt(strID))
                                 If FsnID <> "" Then
                                     ImageInfo.Fusen.Add(FsnID)
                                 End If

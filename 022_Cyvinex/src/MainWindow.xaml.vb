@@ -415,8 +415,9 @@ Partial Public Class MainWindow
         'ここで表示処理をする
         If Video1.Source Is Nothing Then Return
 
-        ' A zero length would divide by zero, so the slider is left as it is.
-        If Video1.NaturalDuration.TimeSpan.TotalSeconds > 0 Then
+        ' A zero length would divide by zero, and a newly dropped video has no length until it has
+        ' opened, so the slider is left as it is.
+        If Video1.NaturalDuration.HasTimeSpan AndAlso Video1.NaturalDuration.TimeSpan.TotalSeconds > 0 Then
             NotAction1 = True
             ' The slider holds a fraction from 0 to 1 of the whole video: 30 s into a 120 s video
             ' gives 0.25.
@@ -429,7 +430,7 @@ Partial Public Class MainWindow
     Private Sub T2_Tick(sender As Object, e As EventArgs) Handles T2.Tick
         'ここで表示処理をする
         If Video2.Source Is Nothing Then Return
-        If Video2.NaturalDuration.TimeSpan.TotalSeconds > 0 Then
+        If Video2.NaturalDuration.HasTimeSpan AndAlso Video2.NaturalDuration.TimeSpan.TotalSeconds > 0 Then
             NotAction2 = True
             Sli2.Value = Video2.Position.TotalSeconds / Video2.NaturalDuration.TimeSpan.TotalSeconds
             NotAction2 = False

@@ -1594,7 +1594,8 @@ Partial Public Class NImageList
         For Each item As ImageListItem In Me.Items
             Dim btn As Button
             btn = item.Button
-            If btn.ContextMenu.IsOpen = True Then
+            ' Items from the second Add overload have no context menu.
+            If btn.ContextMenu IsNot Nothing AndAlso btn.ContextMenu.IsOpen = True Then
                 btn.ContextMenu.IsOpen = False
             End If
 

@@ -863,8 +863,9 @@ Partial Public Class NImageList
 
         _BigThumFlg = True
         ' TimerCheck compares this total with ThreadItemEndCount, which the work items raise one
-        ' by one.
+        ' by one from zero for each load.
         Me.ThreadItemCount = Me.Items.Count
+        Me.ThreadItemEndCount = 0
         For Each item In Me.Items
             ThreadPool.QueueUserWorkItem(AddressOf ThreadPoolWorkItem, item)
         Next

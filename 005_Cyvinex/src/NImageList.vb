@@ -1656,6 +1656,11 @@ Partial Public Class NImageList
                                                                    ' 16. ItemHeight 250 with a 500x375 thumbnail gives
                                                                    ' 250 / 375 * 500 + 16 ≈ 349.
                                                                    item.MainBorder.Width = Me.ItemHeight / bi.PixelHeight * bi.PixelWidth + 16
+                                                               Else
+                                                                   ' Loaded by ChangeThumbnail while the item was hidden,
+                                                                   ' so only the swap is left to do.
+                                                                   item.Image.Source = item.BigThumbnailImage
+                                                                   item.MainBorder.Width = Me.ItemHeight / item.BigThumbnailImage.PixelHeight * item.BigThumbnailImage.PixelWidth + 16
                                                                End If
                                                            ElseIf item.SmallThumbnailImage Is Nothing AndAlso (item.SmallThumbnailImage IsNot item.Image.Source Or item.Image.Source Is Nothing) Then
                                                                Dim bi As BitmapImage

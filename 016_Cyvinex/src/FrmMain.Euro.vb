@@ -48,7 +48,7 @@ Partial Public Class FrmMain
                                 Where C.Meisyo = NGetSqlObject.SetString(R("MEISYO"))).FirstOrDefault
                     If S1 Is Nothing Then
                         Dim Ins As New BikoMasterItem
-                        Ins.Meisyo = CStr(R("MEISYO"))
+                        Ins.Meisyo = NGetSqlObject.SetString(R("MEISYO"))
                         Select Case NGetSqlObject.SetInteger(R("KBN"))
                             Case 1
                                 BikoList2.Add(Ins)
@@ -129,7 +129,7 @@ Partial Public Class FrmMain
                                 Where C.Meisyo = NGetSqlObject.SetString(R("MEMO_WORD"))).FirstOrDefault
                     If S1 Is Nothing Then
                         Dim Ins As New BikoMasterItem
-                        Ins.Meisyo = CStr(R("MEMO_WORD"))
+                        Ins.Meisyo = NGetSqlObject.SetString(R("MEMO_WORD"))
                         Select Case NGetSqlObject.SetInteger(R("KBN"))
                             Case 1
                                 KM1.Add(Ins)

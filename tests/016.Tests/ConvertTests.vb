@@ -195,6 +195,15 @@ Public Class ConvertTests
     End Sub
 
     <Fact>
+    Public Sub MasterRowsWithoutANameDoNotStopTheEuroConversion()
+        AddRow("Sweden.mdb", "MEISYO_MASTER", Sub(r) r("MEISYO") = DBNull.Value)
+        AddRow("Sweden.mdb", "MEMO_MASTER", Sub(r) r("MEMO_WORD") = DBNull.Value)
+        Click(Main.CmdEuro)
+        Assert.Equal({"インプラントA", ""}, Names("Master", "ImpProduct.xml"))
+        Assert.Equal("腫れ", Load(Of KarteItem)("101", "Clinical", "Karte.xml").Items.Single.Comment)
+    End Sub
+
+    <Fact>
     Public Sub GeneralDataKeepsFractionsAndKnownPatients()
         Click(Main.CmdHanyo)
         Dim HD As HanyoData = Load(Of List(Of HanyoData))("Master", "HanyoData.xml").Single

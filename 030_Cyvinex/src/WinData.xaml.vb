@@ -587,8 +587,9 @@ Public Class WinData
             End If
 
             ' With patient filtering on, an item moved to another chart number no longer matches.
-            ' It is removed from the display; it stays in hdLst, so later saves keep it.
-            If RbKYes.IsChecked AndAlso KI.KaruteNo <> WinS.hdGbl.KaruteNo Then
+            ' It is removed from the display; it stays in hdLst, so later saves keep it. With no
+            ' patient chosen the list is not filtered, so the row stays.
+            If RbKYes.IsChecked AndAlso KI IsNot Nothing AndAlso KI.KaruteNo <> WinS.hdGbl.KaruteNo Then
                 StcKomoku.Children.Remove(lstI.MB)
                 ' Removing a row shifts the indices below it, so every remaining row is restriped.
                 For i As Integer = 0 To StcKomoku.Children.Count - 1
